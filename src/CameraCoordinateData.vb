@@ -1,0 +1,2 @@
+Public Class CameraCoordinateData
+End Class

@@ -1,0 +1,2 @@
+Public Class Datum
+End Class

@@ -1,0 +1,2 @@
+Public Class GeoidInfo
+End Class

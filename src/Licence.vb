@@ -1,0 +1,2 @@
+Public Class Licence
+End Class

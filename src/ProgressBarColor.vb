@@ -1,0 +1,3 @@
+Public Enum ProgressBarColor
+    Green
+End Enum

@@ -1,0 +1,2 @@
+Public Class RetryPolicy
+End Class

@@ -1,0 +1,2 @@
+Public Class Rinex
+End Class

@@ -1,0 +1,2 @@
+Public Class RinexInfo
+End Class

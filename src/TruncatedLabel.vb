@@ -1,0 +1,3 @@
+Public Class TruncatedLabel
+    Inherits Label
+End Class
