@@ -222,6 +222,13 @@ Partial Public Class Base_station_frm
         End If
     End Sub
 
+    Private Sub enter_base_coords_chk_CheckedChanged(sender As Object, e As EventArgs) Handles enter_base_coords_chk.CheckedChanged
+        If enter_base_coords_chk.Checked = True Then
+            load_st_box.Checked = False
+            rnx_hdr_projected.Checked = False
+        End If
+    End Sub
+
     Private Sub Label15_Click(sender As Object, e As EventArgs) Handles Label15.Click
         'convert rinex coords
         Dim rnx_pos(1), rnx_hell(0) As Double
@@ -349,7 +356,7 @@ Partial Public Class Base_station_frm
         End If
     End Sub
 
-    Private Sub Button1_Click(sender As Object, e As EventArgs)
+    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Ok_btn.Click
         ' Either the decimal boxes or the DMS boxes (TextBox1 and TextBox6), plus height and a
         ' base log, allow processing outside single mode.
         If single_radio.Checked = False And E_cs.Text <> "" And N_cs.Text <> "" And H_cs.Text <> "" And BaseLog.Text <> "" Then

@@ -63,6 +63,38 @@ Partial Class Base_station_frm
     Friend WithEvents Label6 As Label
     Friend WithEvents net_usr As TextBox
     Friend WithEvents Label5 As Label
+    Friend WithEvents CorsCountLabel As Label
+    Friend WithEvents CorsGridView As DataGridView
+    Friend WithEvents CorsLoadingLabel As Label
+    Friend WithEvents CorsLoadingPictureBox As PictureBox
+    Friend WithEvents Country_lst As ListBox
+    Friend WithEvents DataGridViewTextBoxColumn1 As DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn2 As DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn3 As DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn4 As DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn5 As DataGridViewTextBoxColumn
+    Friend WithEvents ID As DataGridViewTextBoxColumn
+    Friend WithEvents Int As DataGridViewTextBoxColumn
+    Friend WithEvents Label17 As Label
+    Friend WithEvents Label19 As Label
+    Friend WithEvents Label20 As Label
+    Friend WithEvents Label21 As Label
+    Friend WithEvents Label3 As Label
+    Friend WithEvents Label4 As Label
+    Friend WithEvents Label9 As Label
+    Friend WithEvents LinkLabel1 As LinkLabel
+    Friend WithEvents Ok_btn As RoundedButton
+    Friend WithEvents PictureBox3 As PictureBox
+    Friend WithEvents TabPage1 As TabPage
+    Friend WithEvents TabPage2 As TabPage
+    Friend WithEvents TabPage4 As TabPage
+    Friend WithEvents connect_btn As RoundedButton
+    Friend WithEvents dst As DataGridViewTextBoxColumn
+    Friend WithEvents ht As DataGridViewTextBoxColumn
+    Friend WithEvents latt As DataGridViewTextBoxColumn
+    Friend WithEvents net_pass As TextBox
+    Friend WithEvents prov As DataGridViewTextBoxColumn
+    Friend WithEvents Ellipsoid_radio As RadioButton
 
 
 End Class

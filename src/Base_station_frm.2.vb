@@ -542,7 +542,7 @@ Partial Public Class Base_station_frm
     End Function
     Private Sub download_jftp(ByVal f As String, ByVal downloadpath As String)
         Try
-            Dim request = DirectCast(FtpWebRequest.Create("ftp://ftp.vrs-service.example/VRS/" & f), FtpWebRequest)
+            Dim request = DirectCast(FtpWebRequest.Create(My.Settings.VrsFtpUrl & f), FtpWebRequest)
             request.Credentials = New NetworkCredential("<FTP_USER>", "<FTP_PASSWORD>")
             request.Method = WebRequestMethods.Ftp.DownloadFile
             Using responseStream = request.GetResponse().GetResponseStream()

@@ -169,17 +169,17 @@ Partial Public Class Base_station_frm
         End If
     End Function
 
-    Private Sub download_allday_Click(sender As Object, e As EventArgs)
+    Private Sub download_allday_Click(sender As Object, e As EventArgs) Handles download_allday.Click
 
         get_alldayfile()
 
     End Sub
 
 
-    Private Sub show_allday_lst_Click(sender As Object, e As EventArgs)
+    Private Sub show_allday_lst_Click(sender As Object, e As EventArgs) Handles show_allday_lst.Click
         Try
             show_allday_lst.Enabled = False
-            Dim url As String = "https://rinex-api.alldayrtk.com.au/List.Sites"
+            Dim url As String = My.Settings.AllDayRtkApi & "/List.Sites"
 
             ' -1 covers every failure in getst_list, not only a rejected token.
             If Me.getst_list(url) = -1 Then
@@ -291,8 +291,8 @@ Partial Public Class Base_station_frm
         End If
     End Sub
 
-    Private Sub LinkLabel1_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs)
-        System.Diagnostics.Process.Start("https://app.ppkportal.example/app")
+    Private Sub LinkLabel1_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles LinkLabel1.LinkClicked
+        System.Diagnostics.Process.Start(My.Settings.PortalAppUrl)
     End Sub
 
     Public Function getAccount()
@@ -341,7 +341,7 @@ Partial Public Class Base_station_frm
         End If
     End Function
 
-    Private Sub connect_btn_Click(sender As Object, e As EventArgs)
+    Private Sub connect_btn_Click(sender As Object, e As EventArgs) Handles connect_btn.Click
         Try
             Dim token = auth(cID.Text, Secret.Text)
             If token <> "" Then

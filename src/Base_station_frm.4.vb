@@ -218,7 +218,7 @@ Partial Public Class Base_station_frm
     End Sub
 
 
-    Private Async Sub Base_station_frm_Load(sender As Object, e As EventArgs)
+    Private Async Sub Base_station_frm_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         If My.Computer.FileSystem.FileExists("api.lst") Then
             Dim lines() As String = IO.File.ReadAllLines(Application.StartupPath & "\api.lst")

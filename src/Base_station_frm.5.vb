@@ -182,7 +182,7 @@ Partial Public Class Base_station_frm
                     Get_cors_btn.Enabled = True
                     Return -1
                 End If
-                For id = 0 To filecol.Count - 1
+                For id As Integer = 0 To filecol.Count - 1
 
                     Dim new_file_url = htp + "://" + Leica.Program.XposHostname + String.Format("/xpos/api/downloads/rinex/zulu/{0}", filecol(id))
                     Dim Mount_file_name = Form1.cors_dir & "_CORS\" & id.ToString + ".zip"
@@ -298,7 +298,7 @@ Partial Public Class Base_station_frm
         Return 0
     End Function
 
-    Private Async Sub Get_cors_btn_Click(sender As Object, e As EventArgs)
+    Private Async Sub Get_cors_btn_Click(sender As Object, e As EventArgs) Handles Get_cors_btn.Click
         Dim envfilecontent = File.ReadAllLines(Application.StartupPath + "\cnts.lst")
         If Country_lst.SelectedIndex < 0 Then
             MessageBox.Show("Please select your country.")
@@ -317,7 +317,7 @@ Partial Public Class Base_station_frm
             Exit Sub
         End If
 
-        For id = 0 To envfilecontent.Count - 1
+        For id As Integer = 0 To envfilecontent.Count - 1
 
             If envfilecontent(id).Contains(Country_lst.SelectedItem.ToString) Then
                 Leica.Program.XposHostname = envfilecontent(id - 2).Split(":")(1).Replace(",", "").Replace("""", "").Replace("""", "").Replace(" ", "")

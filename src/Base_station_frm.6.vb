@@ -4,7 +4,7 @@ Imports System.Threading
 Partial Public Class Base_station_frm
     Inherits System.Windows.Forms.Form
 
-    Private Async Sub getcors_btn_Click(sender As Object, e As EventArgs)
+    Private Async Sub getcors_btn_Click(sender As Object, e As EventArgs) Handles getcors_btn.Click
 
         Dim starttime = Format(Form1.t_start, "yyyy-MM-dd HH:mm:ss")
         starttime.ToString()

@@ -57,7 +57,7 @@ Partial Public Class Base_station_frm
 			Dim basex As Double = Allday_gridview(2, rowIndex).Value
 			Dim baseh As Double = Allday_gridview(3, rowIndex).Value
 
-			Dim apiBaseUrl = "https://rinex-api.alldayrtk.com.au/Get.Files"
+			Dim apiBaseUrl = My.Settings.AllDayRtkApi & "/Get.Files"
 
 			Try
 				'Download the Allday zip file and copy the rinex files to the CORS folder
@@ -201,7 +201,7 @@ Partial Public Class Base_station_frm
 		' Apply the new location
 		Me.base_station_cs_change_button.Location = New Point(newLocationX, Me.base_station_cs_change_button.Location.Y)
 	End Sub
-	Private Async Sub TabControl1_SelectedIndexChanged(sender As Object, ByVal e As EventArgs)
+	Private Async Sub TabControl1_SelectedIndexChanged(sender As Object, ByVal e As EventArgs) Handles TabControl1.SelectedIndexChanged
 		If TabControl1.SelectedTab.TabIndex = TabPage1.TabIndex Then
 			Await get_cors_stations_async
 		End If

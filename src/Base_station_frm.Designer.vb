@@ -1,3 +1,4 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Class Base_station_frm
     Inherits System.Windows.Forms.Form
 
@@ -41,6 +42,7 @@ Partial Class Base_station_frm
         Me.single_radio = New System.Windows.Forms.RadioButton()
         Me.rinex_radio = New System.Windows.Forms.RadioButton()
         Me.network_radio = New System.Windows.Forms.RadioButton()
+        Me.Ellipsoid_radio = New System.Windows.Forms.RadioButton()
         Me.GroupBox1 = New System.Windows.Forms.GroupBox()
         Me.Label1 = New System.Windows.Forms.Label()
         Me.base_panel = New System.Windows.Forms.GroupBox()
@@ -462,6 +464,12 @@ Partial Class Base_station_frm
         Me.network_radio.TabIndex = 148
         Me.network_radio.Text = "Online Correction (CORS Providers / No Local Base)"
         Me.network_radio.UseVisualStyleBackColor = True
+        '
+        'Ellipsoid_radio (height reference: Ellipsoid; state only)
+        '
+        Me.Ellipsoid_radio.Name = "Ellipsoid_radio"
+        Me.Ellipsoid_radio.Text = "Ellipsoid"
+        Me.Ellipsoid_radio.Visible = False
         '
         'GroupBox1
         '
@@ -1378,6 +1386,7 @@ Partial Class Base_station_frm
         Me.Controls.Add(Me.TabControl1)
         Me.Controls.Add(Me.base_panel)
         Me.Controls.Add(Me.GroupBox1)
+        Me.Controls.Add(Me.Ellipsoid_radio)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedSingle
         Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
         Me.MaximizeBox = False

@@ -18,6 +18,14 @@ Public Class FlightData
             Return System.IO.Path.GetFileName(FolderPath)
         End Get
     End Property
+    ''' <summary>
+    ''' The photos are logged in the flight's own folder. Nothing when no path is set.
+    ''' </summary>
+    Public ReadOnly Property PhotoFolder As System.IO.DirectoryInfo
+        Get
+            Return If(FolderPath Is Nothing, Nothing, New System.IO.DirectoryInfo(FolderPath))
+        End Get
+    End Property
     Public Property EventFilePath As String
     Public Property Events As New List(Of EventData)
     Public Property StartTime As Date

@@ -44,7 +44,11 @@ Public Class FlightStatusBox
         si.cbSize = Marshal.SizeOf(GetType(SCROLLINFO))
         si.fMask = SIF_ALL
         ' If scroll info can't be read, keep auto-scrolling.
-        If Not GetScrollInfo(Handle, SB_VERT, si) Then Return True
+        Try
+            If Not GetScrollInfo(Handle, SB_VERT, si) Then Return True
+        Catch ex As EntryPointNotFoundException ' Mono has no GetScrollInfo
+            Return True
+        End Try
         ' Content that fits in the view has nothing to scroll.
         If si.nMax <= si.nPage Then Return True
         ' Within one line of the end counts as the bottom: nMax 500, nPage 200, a 15px font gives

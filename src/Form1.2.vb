@@ -12,7 +12,7 @@ Partial Public Class Form1
 
     Public Sub New()
         rover_cords = New ArrayList()
-        server = "https://portal.example"
+        server = My.Settings.PortalServer
         productId = 0L
         ' This is the start of GPS time, used as the base for GPS week and seconds-of-week values.
         startDate = New Date(1980, 1, 6, 0, 0, 0)
@@ -260,34 +260,34 @@ Partial Public Class Form1
                 Dim destDir As String = Nothing
 
                 If geoid_name.Contains("EGM2008") Then
-                    srcUri = "https://downloads.example/geoids/EGM2008.zip"
+                    srcUri = My.Settings.GeoidUrl & "EGM2008.zip"
                     destDir = "Geoids\EGM2008"
                 ElseIf geoid_name.Contains("CGG2013") Then
-                    srcUri = "https://downloads.example/geoids/CGG2013.zip"
+                    srcUri = My.Settings.GeoidUrl & "CGG2013.zip"
                     destDir = "Geoids\CGG2013"
                 ElseIf geoid_name.Contains("Geoid99") Then
-                    srcUri = "https://downloads.example/geoids/Geoid99.zip"
+                    srcUri = My.Settings.GeoidUrl & "Geoid99.zip"
                     destDir = "Geoids\Geoid99"
                 ElseIf geoid_name.Contains("Geoid03") Then
-                    srcUri = "https://downloads.example/geoids/Geoid03.zip"
+                    srcUri = My.Settings.GeoidUrl & "Geoid03.zip"
                     destDir = "Geoids\Geoid03"
                 ElseIf geoid_name.Contains("Geoid09") Then
-                    srcUri = "https://downloads.example/geoids/Geoid09.zip"
+                    srcUri = My.Settings.GeoidUrl & "Geoid09.zip"
                     destDir = "Geoids\Geoid09"
                 ElseIf geoid_name.Contains("Geoid12a") Then
-                    srcUri = "https://downloads.example/geoids/Geoid12a.zip"
+                    srcUri = My.Settings.GeoidUrl & "Geoid12a.zip"
                     destDir = "Geoids\Geoid12a"
                 ElseIf geoid_name.Contains("Geoid12b") Then
-                    srcUri = "https://downloads.example/geoids/Geoid12b.zip"
+                    srcUri = My.Settings.GeoidUrl & "Geoid12b.zip"
                     destDir = "Geoids\Geoid12b"
                 ElseIf geoid_name.Contains("HTv2-1997") Then
-                    srcUri = "https://downloads.example/geoids/HTv2-1997.zip"
+                    srcUri = My.Settings.GeoidUrl & "HTv2-1997.zip"
                     destDir = "Geoids\HTv2-1997"
                 ElseIf geoid_name.Contains("HTv2-2002") Then
-                    srcUri = "https://downloads.example/geoids/HTv2-2002.zip"
+                    srcUri = My.Settings.GeoidUrl & "HTv2-2002.zip"
                     destDir = "Geoids\HTv2-2002"
                 ElseIf geoid_name.Contains("HTv2-2010") Then
-                    srcUri = "https://downloads.example/geoids/HTv2-2010.zip"
+                    srcUri = My.Settings.GeoidUrl & "HTv2-2010.zip"
                     destDir = "Geoids\HTv2-2010"
                 End If
 

@@ -676,7 +676,7 @@ Partial Public Class Form1
     End Sub
 
 
-    Private Sub DataGridView1_CellContentClick(sender As Object, e As DataGridViewCellEventArgs)
+    Private Sub DataGridView1_CellContentClick(sender As Object, e As DataGridViewCellEventArgs) Handles DataGridView1.CellClick
 
         Try
             ' A header click gives RowIndex -1, which throws and is swallowed. A selected row

@@ -497,7 +497,7 @@ Partial Public Class Form1
         Dim culture_info As CultureInfo
         culture_info = New System.Globalization.CultureInfo("es-ES")
         Thread.CurrentThread.CurrentUICulture = culture_info
-        Dim resources As New ComponentModel.ComponentResourceManager(Me.GetType())
+        Dim resources As New System.ComponentModel.ComponentResourceManager(Me.GetType())
 
 
         ' Only direct children of the form are re-localized; controls nested in panels keep their
@@ -507,7 +507,7 @@ Partial Public Class Form1
         Next
 
     End Sub
-    Private Sub reproject()
+    Private Sub reproject_grid()
         Dim form_count = 0
         Dim res As New ArrayList
         Dim i As Integer

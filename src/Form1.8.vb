@@ -421,7 +421,7 @@ Partial Public Class Form1
             Base_station_frm.rnx_hdr_projected.Checked = True
         End If
 
-        geotagged = False
+        VerityCloud.geotagged = False
 
         ppp_ProgressBar.Value = 0
         ' geo_cnt 0 makes the first japan_geoid call of this run query the geoid again instead of

@@ -41,6 +41,40 @@ Partial Public Class VerityCloud
     Friend WithEvents ImageControl2 As ImageControl
     Friend WithEvents Button2 As Button
     Public WithEvents ImageGridView As DataGridView
+    Friend WithEvents Button6 As Button
+    Friend WithEvents Button7 As Button
+    Friend WithEvents CheckBox1 As CheckBox
+    Friend WithEvents CheckBox2 As CheckBox
+    Friend WithEvents CheckBox3 As CheckBox
+    Friend WithEvents CheckBox5 As CheckBox
+    Friend WithEvents CheckBox6 As CheckBox
+    Friend WithEvents CheckBox7 As CheckBox
+    Friend WithEvents Column1 As DataGridViewTextBoxColumn
+    Friend WithEvents Column2 As DataGridViewTextBoxColumn
+    Friend WithEvents Column3 As DataGridViewTextBoxColumn
+    Friend WithEvents Column4 As DataGridViewTextBoxColumn
+    Friend WithEvents Column5 As DataGridViewTextBoxColumn
+    Friend WithEvents GroupBox3 As GroupBox
+    Friend WithEvents GroupBox4 As GroupBox
+    Friend WithEvents GroupBox5 As GroupBox
+    Friend WithEvents Label1 As Label
+    Friend WithEvents Label16 As Label
+    Friend WithEvents Label2 As Label
+    Friend WithEvents Label20 As Label
+    Friend WithEvents Label3 As Label
+    Friend WithEvents Label4 As Label
+    Friend WithEvents Label5 As Label
+    Friend WithEvents Label6 As Label
+    Friend WithEvents Label7 As Label
+    Friend WithEvents LogoPanel As Panel
+    Friend WithEvents Panel1 As Panel
+    Friend WithEvents Panel2 As Panel
+    Friend WithEvents import_folder As Button
+    Friend WithEvents import_gcp_file As Button
+    Friend WithEvents import_imgcoords As Button
+    Friend WithEvents pname As DataGridViewTextBoxColumn
+    Friend WithEvents stat As DataGridViewTextBoxColumn
+    Friend WithEvents workflow_label As Label
 
     Public start_time
     Public img_path As String

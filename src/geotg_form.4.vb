@@ -404,7 +404,7 @@ Partial Public Class geotg_form
         End Try
     End Sub
 
-    Private Sub geotg_form_Load(sender As Object, e As EventArgs)
+    Private Sub geotg_form_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' Needs at least one row, since Rows(0) is read. Sleep blocks the UI thread for one
         ' second.
         If DataGridView2.Rows(0).Cells(3).Value Is Nothing Then
@@ -492,7 +492,7 @@ Partial Public Class geotg_form
     Private Sub Label35_Click(sender As Object, e As EventArgs) Handles Label35.Click
 
     End Sub
-    Private Sub geotag_label_Click(sender As Object, e As EventArgs) Handles geotag_label.Click
+    Private Sub geotag_label_Click(sender As Object, e As EventArgs) Handles geotag_label.Click, geotag_lbl2.Click
         ' Clicking the coordinate system label opens reprojection, as the button does.
         reproject_btn_Click(Nothing, Nothing)
     End Sub

@@ -1,3 +1,4 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Class geotg_form
     Inherits System.Windows.Forms.Form
 
@@ -45,7 +46,7 @@ Partial Class geotg_form
         Me.Button1 = New PhotoPPK.RoundedButton()
         Me.SortGridView = New System.Windows.Forms.DataGridView()
         Me.geotag_lbl2 = New System.Windows.Forms.Label()
-        Me.imu_pnl = New System.Windows.Forms.Panel()
+        Me.imu_pnl = New PhotoPPK.ImuOverlapPanel()
         Me.Label11 = New System.Windows.Forms.Label()
         Me.Label10 = New System.Windows.Forms.Label()
         Me.Label8 = New System.Windows.Forms.Label()

@@ -54,7 +54,7 @@ Partial Public Class geotg_form
     Public WithEvents IMU_Button As PhotoPPK.RoundedButton
     Friend WithEvents SortGridView As System.Windows.Forms.DataGridView
     Friend WithEvents geotag_lbl2 As System.Windows.Forms.Label
-    Friend WithEvents imu_pnl As System.Windows.Forms.Panel
+    Friend WithEvents imu_pnl As ImuOverlapPanel
     Friend WithEvents Label11 As System.Windows.Forms.Label
     Friend WithEvents Label10 As System.Windows.Forms.Label
     Friend WithEvents Label8 As System.Windows.Forms.Label

@@ -13,6 +13,87 @@ Namespace My
 
         ' Addresses of outside services: the default is the address in the code; a PhotoPPK.exe.config or a test points them elsewhere.
         '<settings>
+        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://portal.example")>
+        Public Property LicenceServer() As String
+            Get
+                Return CStr(Me("LicenceServer"))
+            End Get
+            Set(value As String)
+                Me("LicenceServer") = value
+            End Set
+        End Property
+        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://portal.example")>
+        Public Property UpdateServer() As String
+            Get
+                Return CStr(Me("UpdateServer"))
+            End Get
+            Set(value As String)
+                Me("UpdateServer") = value
+            End Set
+        End Property
+        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("time.vendor.example")>
+        Public Property NtpServer() As String
+            Get
+                Return CStr(Me("NtpServer"))
+            End Get
+            Set(value As String)
+                Me("NtpServer") = value
+            End Set
+        End Property
+        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://portal.example")>
+        Public Property PortalServer() As String
+            Get
+                Return CStr(Me("PortalServer"))
+            End Get
+            Set(value As String)
+                Me("PortalServer") = value
+            End Set
+        End Property
+        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://app.ppkportal.example/app")>
+        Public Property PortalAppUrl() As String
+            Get
+                Return CStr(Me("PortalAppUrl"))
+            End Get
+            Set(value As String)
+                Me("PortalAppUrl") = value
+            End Set
+        End Property
+        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://rinex-api.alldayrtk.com.au")>
+        Public Property AllDayRtkApi() As String
+            Get
+                Return CStr(Me("AllDayRtkApi"))
+            End Get
+            Set(value As String)
+                Me("AllDayRtkApi") = value
+            End Set
+        End Property
+        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("ftp://ftp.vrs-service.example/VRS/")>
+        Public Property VrsFtpUrl() As String
+            Get
+                Return CStr(Me("VrsFtpUrl"))
+            End Get
+            Set(value As String)
+                Me("VrsFtpUrl") = value
+            End Set
+        End Property
+        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://downloads.example/geoids/")>
+        Public Property GeoidUrl() As String
+            Get
+                Return CStr(Me("GeoidUrl"))
+            End Get
+            Set(value As String)
+                Me("GeoidUrl") = value
+            End Set
+        End Property
+        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://downloads.example/brdc/{yyyy}/{ddd}/BRDC00IGS_R_{yyyy}{ddd}0000_01D_MN.rnx.gz")>
+        Public Property EphemerisUrl() As String
+            Get
+                Return CStr(Me("EphemerisUrl"))
+            End Get
+            Set(value As String)
+                Me("EphemerisUrl") = value
+            End Set
+        End Property
     End Class
 
     <Global.Microsoft.VisualBasic.HideModuleNameAttribute()>

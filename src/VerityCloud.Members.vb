@@ -1,0 +1,3 @@
+Partial Public Class VerityCloud
+    Delegate Sub u()
+End Class
