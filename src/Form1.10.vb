@@ -398,7 +398,7 @@ Partial Public Class Form1
             events_dt.Columns.Add("C5", GetType(Double))
             events_dt.Columns.Add("C6", GetType(Double))
             events_dt.Columns.Add("C7", GetType(Double))
-            geotg_form.SortGridView.DataSource = "null"
+            geotg_form.SortGridView.DataSource = Nothing
 
             For Each e In events
                 ' Column C1 holds the GPS time in seconds. C2 to C7 follow the same offset and

@@ -318,7 +318,7 @@ Partial Public Class Form1
         dx.Columns.Add("C3", GetType(Double))
         dx.Columns.Add("C4", GetType(Double))
         dx.Columns.Add("C5", GetType(Double))
-        geotg_form.SortGridView.DataSource = "null"
+        geotg_form.SortGridView.DataSource = Nothing
 
         Dim freefly = New Dictionary(Of String, String())()
 

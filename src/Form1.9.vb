@@ -340,7 +340,7 @@ Partial Public Class Form1
             camerasTable.Columns.Add("C6", GetType(Double))
 
             ' Try removing datasource
-            geotg_form.SortGridView.DataSource = "null"
+            geotg_form.SortGridView.DataSource = Nothing
 
             ' Clear out the extracted camera data
             extractedForwardCameraCoordinates.Clear()

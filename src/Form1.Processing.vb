@@ -98,6 +98,7 @@ Partial Public Class Form1
             PopulateEventCollections(flightSet.AllEvents)
             t_start = flightSet.UnionStartTime
             t_end = flightSet.UnionEndTime
+            time_label_gps.Text = t_start.ToLocalTime().ToString("yyyy.M.d HH:mm") & " to " & t_end.ToLocalTime().ToString("yyyy.M.d HH:mm")
         End If
         AircraftLog.Text = flightSet.Flights(0).ObsPath
         DroneLogPathLabel.Text = String.Join(", ", flightSet.Flights.Select(Function(f) f.SelectedLogPath))

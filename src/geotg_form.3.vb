@@ -535,7 +535,7 @@ Partial Public Class geotg_form
     ''' <summary>
     ''' Flat list holding three values per photo.
     ''' </summary>
-    Public Shared geo_coords As ArrayList
+    Public Shared geo_coords As New ArrayList
     ''' <summary>
     ''' Holds the {y, x} pairs returned by to_jgd, one per converted photo.
     ''' </summary>
