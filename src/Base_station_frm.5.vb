@@ -241,7 +241,7 @@ Partial Public Class Base_station_frm
         Dim d As New DirectoryInfo(Form1.cors_dir & "_CORS")
         Dim weekStartDate = Form1.t_start.ToString("yy")
         Dim extractedList = d.GetFiles("*.*").
-            Where(Function(filename) filename.ToString().Contains(weekStartDate)).
+            Where(Function(filename) filename.Name.Contains(weekStartDate)).
             Select(Function(f) f.FullName).
             ToList
 

@@ -28,10 +28,10 @@ Public Class ExifToolIOOptions
     <System.Xml.Serialization.XmlAttribute("CommandFileName")> Public CommandFileName As String = "-"
     ''' <summary>
     ''' If <see cref="UseResourcesExifToolExe"/> is true, this is ignored. Otherwise, it specifies from where to start exiftool
-    ''' <para>Defaults to bin\exiftool.exe</para>
+    ''' <para>Defaults to bin\exiftool.exe beside the program</para>
     ''' </summary>
     ''' <seealso cref="ExifToolIOOptions.UseResourcesExifToolExe"/>
-    <System.Xml.Serialization.XmlAttribute("ExifToolExeFileName")> Public ExifToolExeFileName As String = "bin\exiftool.exe"
+    <System.Xml.Serialization.XmlAttribute("ExifToolExeFileName")> Public ExifToolExeFileName As String = Application.StartupPath & "\bin\exiftool.exe"
     ''' <summary>
     ''' If true, a temporary exiftool executable in the local application data folder is started, otherwise the value of <see cref="ExifToolIOOptions.ExifToolExeFileName"/>.
     ''' <para>Defaults to false.</para>

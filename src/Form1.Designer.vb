@@ -69,6 +69,7 @@ Partial Class Form1
         Me.ImportBaseButton = New PhotoPPK.RoundedButton()
         Me.ProcessButton = New PhotoPPK.RoundedButton()
         Me.OpenImageFolderButton = New PhotoPPK.RoundedButton()
+        Me.photogrammetry_btn = New System.Windows.Forms.Button()
         Me.InfoPanel = New PhotoPPK.CustomPanel()
         Me.status_lbl = New System.Windows.Forms.Label()
         Me.BaseFilePathLabel = New PhotoPPK.TruncatedLabel()
@@ -728,6 +729,7 @@ Partial Class Form1
         Me.WorkflowPanel.Controls.Add(Me.ImportBaseButton)
         Me.WorkflowPanel.Controls.Add(Me.ProcessButton)
         Me.WorkflowPanel.Controls.Add(Me.OpenImageFolderButton)
+        Me.WorkflowPanel.Controls.Add(Me.photogrammetry_btn)
         Me.WorkflowPanel.Dock = System.Windows.Forms.DockStyle.Left
         Me.WorkflowPanel.Location = New System.Drawing.Point(0, 0)
         Me.WorkflowPanel.Margin = New System.Windows.Forms.Padding(4)
@@ -880,6 +882,17 @@ Partial Class Form1
         Me.OpenImageFolderButton.Text = "5. Open Image Folder"
         Me.OpenImageFolderButton.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         Me.OpenImageFolderButton.ToggledIcon = CType(resources.GetObject("OpenImageFolderButton.ToggledIcon"), System.Drawing.Image)
+        '
+        'photogrammetry_btn
+        '
+        Me.photogrammetry_btn.BackColor = System.Drawing.Color.FromArgb(CType(CType(243, Byte), Integer), CType(CType(122, Byte), Integer), CType(CType(47, Byte), Integer))
+        Me.photogrammetry_btn.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.0!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.photogrammetry_btn.ForeColor = System.Drawing.Color.White
+        Me.photogrammetry_btn.Location = New System.Drawing.Point(13, 426)
+        Me.photogrammetry_btn.Name = "photogrammetry_btn"
+        Me.photogrammetry_btn.Size = New System.Drawing.Size(248, 40)
+        Me.photogrammetry_btn.Text = "6. Photogrammetry"
+        Me.photogrammetry_btn.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         '
         'InfoPanel
         '

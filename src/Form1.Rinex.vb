@@ -27,6 +27,11 @@ Partial Public Class Form1
         t_end = info.LastEpoch
         obsInterval = info.Interval
         leap_sec = info.LeapSeconds
+        ' The rover's header position places the flight for the online bases (SmartNet: lon, lat, h; Japan VRS: ECEF).
+        If info.PositionXYZ.HasValue Then
+            rover_ecef = New ArrayList From {info.PositionXYZ.Value.X, info.PositionXYZ.Value.Y, info.PositionXYZ.Value.Z}
+            rover_cords = from_ecef(info.PositionXYZ.Value.X, info.PositionXYZ.Value.Y, info.PositionXYZ.Value.Z)
+        End If
         time_label_gps.Text = t_start.ToLocalTime().ToString("yyyy.M.d HH:mm") & " to " & t_end.ToLocalTime().ToString("yyyy.M.d HH:mm")
         MissionDurationWarningLabel.Visible = (t_end - t_start).TotalSeconds < 900
         ObsIntervalWarningLabel.Text = $"Warning: Observation interval of {obsInterval} sec > 1 sec recommendation"

@@ -15,7 +15,7 @@ Partial Public Class VerityCloud
     Inherits System.Windows.Forms.Form
 
     Dim marker_added As Boolean
-    Dim mark_list As ArrayList
+    Dim mark_list As New ArrayList
     Dim mark_id As Integer
     Dim marks_imported As Boolean
     Public Shared selected_project As String
@@ -129,7 +129,7 @@ Partial Public Class VerityCloud
         Next
         Return cords_list
     End Function
-    Private Sub ListView1_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub ListView1_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ListView1.SelectedIndexChanged
         Dim image_ras As Image
         If Not ListView1.FocusedItem Is Nothing Then
             ' A mark placed but not yet accepted is stored before another image replaces it.
@@ -424,7 +424,7 @@ Partial Public Class VerityCloud
     Private Sub undo_mark()
 
     End Sub
-    Private Sub Cancel_mark_Click(sender As Object, e As EventArgs)
+    Private Sub Cancel_mark_Click(sender As Object, e As EventArgs) Handles Cancel_mark.Click
         Dim cnt As Integer
         cnt = 0
         ' undo stays True when no mark for this image is found. The marker header remains even
@@ -511,7 +511,7 @@ Partial Public Class VerityCloud
     Private Sub imagecontrol2_Paint(g As Graphics) Handles ImageControl2.PaintOverlay
     End Sub
 
-    Private Sub Filter_by_gcp_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub Filter_by_gcp_CheckedChanged(sender As Object, e As EventArgs) Handles Filter_by_gcp.CheckedChanged
         Dim imageList1 As New ImageList
         ' With no GCP row selected nothing changes, even when the box is unchecked.
         If GCP_GridView.SelectedRows.Count = 0 Then
@@ -583,27 +583,27 @@ Partial Public Class VerityCloud
         End Try
     End Sub
 
-    Private Sub GCP_GridView_SelectionChanged(sender As Object, e As EventArgs)
+    Private Sub GCP_GridView_SelectionChanged(sender As Object, e As EventArgs) Handles GCP_GridView.SelectionChanged
         ImageControl2.Image = Nothing
         AddHandler GCP_GridView.CellContentClick, AddressOf Me.get_selected_gcp
     End Sub
 
 
-    Private Sub Button6_Click(sender As Object, e As EventArgs)
+    Private Sub Button6_Click(sender As Object, e As EventArgs) Handles Button6.Click
 
         ImageControl2.ZoomIn()
 
     End Sub
 
-    Private Sub Button7_Click(sender As Object, e As EventArgs)
+    Private Sub Button7_Click(sender As Object, e As EventArgs) Handles Button7.Click
         ImageControl2.ZoomOut()
     End Sub
 
-    Private Sub GCP_GridView_CellClick(sender As Object, e As DataGridViewCellEventArgs)
+    Private Sub GCP_GridView_CellClick(sender As Object, e As DataGridViewCellEventArgs) Handles GCP_GridView.CellClick
         GCP_GridView_CellContentClick(sender, e)
     End Sub
 
-    Private Sub import_imgcoords_Click(sender As Object, e As EventArgs)
+    Private Sub import_imgcoords_Click(sender As Object, e As EventArgs) Handles import_imgcoords.Click
         gcp_coords = False
         img_coords = True
         If ImageGridView.Rows.Count = 0 Then
@@ -735,7 +735,7 @@ Partial Public Class VerityCloud
     End Sub
 
     Private Sub user_auth()
-        Dim auth_uri As New Uri("https://api.4dmapper.com/v1/auth/")
+        Dim auth_uri As New Uri(My.Settings.FourDMapperApi & "/v1/auth/")
         Dim str As New StringBuilder
 
         Dim strwr As New StringWriter(str)
@@ -787,7 +787,7 @@ Partial Public Class VerityCloud
     ''' </summary>
     Function get_user_credit()
 
-        Dim request_account As HttpWebRequest = WebRequest.Create("https://app.4dmapper.com/v1/user/account")
+        Dim request_account As HttpWebRequest = WebRequest.Create(My.Settings.FourDMapperApp & "/v1/user/account")
         request_account.Headers.Add("X-Authentication", token)
         ' Keep-alive probes start after 1000 ms idle and repeat every 5000 ms. The whole request
         ' times out after 30000 ms.
@@ -814,7 +814,7 @@ Partial Public Class VerityCloud
     End Function
 
 
-    Private Sub upload_button_Click(sender As Object, e As EventArgs)
+    Private Sub upload_button_Click(sender As Object, e As EventArgs) Handles upload_button.Click
         desktop_upload = True
         UploadProgressBar.Value = 0
         ' The button is re-enabled on each early exit below.

@@ -20,7 +20,7 @@ Partial Public Class VerityCloud
 
     Sub to_4dm()
 
-        Dim authurl As New Uri("https://api.4dmapper.com/v1/auth/")
+        Dim authurl As New Uri(My.Settings.FourDMapperApi & "/v1/auth/")
         upload_button.BeginInvoke(New u(Sub()
                                             upload_button.ForeColor = Color.Black
                                             upload_button.Text = "Uploading..."
@@ -123,7 +123,7 @@ Partial Public Class VerityCloud
     Function get_report(sid As String)
         Dim request As WebRequest
 
-        request = WebRequest.Create(New Uri("https://developer.api.autodesk.com/photo-to-3d/v1/photoscene/" + sid + "?format=report"))
+        request = WebRequest.Create(New Uri(My.Settings.AutodeskApi & "/photo-to-3d/v1/photoscene/" + sid + "?format=report"))
         request.PreAuthenticate = True
         request.Headers.Add("Authorization", "Bearer " & autodesk_token)
         request.ContentType = "application/json"
@@ -353,7 +353,7 @@ Partial Public Class VerityCloud
 
         Dim data As Byte() = Encoding.UTF8.GetBytes(sb.ToString())
         Dim response As String
-        Dim createUploadUrl As Uri = New Uri("https://api.4dmapper.com/v1/createUpload")
+        Dim createUploadUrl As Uri = New Uri(My.Settings.FourDMapperApi & "/v1/createUpload")
 ' x is declared above this label, so it counts across attempts. Each retry requests a new upload.
 ' After 11 failed replies with 5 s pauses (55 s in all), the twelfth shows the warning and gives
 ' up.
@@ -423,13 +423,13 @@ TryAgain:
 
             End Using
             data = Encoding.UTF8.GetBytes(sb.ToString)
-            Dim finishUploadUrl As Uri = New Uri("https://api.4dmapper.com/v1/finishUpload")
+            Dim finishUploadUrl As Uri = New Uri(My.Settings.FourDMapperApi & "/v1/finishUpload")
             response = post(finishUploadUrl, data, "application/json", "POST")
 
 
             ' The photo scene is given this CDN address to fetch the image, rather than the file
             ' bytes. img_count becomes the file index.
-            Dim dwnld_url = "https://cdnsec-a.4dmapper.com/" + uid + "/" + uploadId + "/" + filename
+            Dim dwnld_url = My.Settings.FourDMapperCdn & "/" + uid + "/" + uploadId + "/" + filename
             upload_to_autodesk(dwnld_url, img_count)
 
         End If
@@ -439,7 +439,7 @@ TryAgain:
     '  Autodesk Token
     Sub autodesk_auth()
         Dim tk As String
-        Dim url As New Uri("https://developer.api.autodesk.com/authentication/v1/authenticate")
+        Dim url As New Uri(My.Settings.AutodeskApi & "/authentication/v1/authenticate")
         Dim postdata As String = "client_id=YOUR_CLIENT_ID&client_secret=YOUR_CLIENT_SECRET&grant_type=client_credentials&scope=data:read data:write"
         Dim data As Byte() = Encoding.UTF8.GetBytes(postdata)
         Dim request As WebRequest = WebRequest.Create(url)
@@ -479,7 +479,7 @@ TryAgain:
 
         End If
 
-        Dim url As New Uri("https://developer.api.autodesk.com/photo-to-3d/v1/photoscene")
+        Dim url As New Uri(My.Settings.AutodeskApi & "/photo-to-3d/v1/photoscene")
         Dim gpstype = "regular"
         gpstype = "precise"
         ' selected_project and gsd are inserted without URL encoding. A project name containing
@@ -522,7 +522,7 @@ TryAgain:
 ' also refreshes both tokens. After the last failure it shows a message and returns, and to_4dm
 ' moves on to the next image.
 TryAgain:
-        Dim client As New RestSharp.RestClient("https://developer.api.autodesk.com/photo-to-3d/v1/file")
+        Dim client As New RestSharp.RestClient(My.Settings.AutodeskApi & "/photo-to-3d/v1/file")
         Dim request As New RestSharp.RestRequest
         request.Method = RestSharp.Method.POST
         request.AddParameter("photosceneid", scene_id)
@@ -561,7 +561,7 @@ TryAgain:
 
     End Sub
     Sub upload_gcps_rest()
-        Dim client As New RestSharp.RestClient("https://developer.api.autodesk.com/photo-to-3d/v1/file")
+        Dim client As New RestSharp.RestClient(My.Settings.AutodeskApi & "/photo-to-3d/v1/file")
         Dim request As New RestSharp.RestRequest
         Dim x = 0
         request.Method = RestSharp.Method.POST
@@ -603,7 +603,7 @@ TryGCPUpoad:
 ' (18 s in all). Only failures in the response part reach the Catch; failures while writing the
 ' request body reach the caller.
 TryAgain:
-        Dim url As New Uri("https://developer.api.autodesk.com/photo-to-3d/v1/file")
+        Dim url As New Uri(My.Settings.AutodeskApi & "/photo-to-3d/v1/file")
         ' The index i is put into the field name itself. For example, i = 7 sends file[7]=<url>.
         ' Values are not URL-encoded.
         Dim postdata As String = "photosceneid=" + scene_id + "&type=image" & "&file[" & i.ToString & "]=" & s3_url
@@ -649,7 +649,7 @@ TryAgain:
     ''' failures reach the caller.
     ''' </summary>
     Sub upload_GCPS()
-        Dim authurl As New Uri("https://developer.api.autodesk.com/photo-to-3d/v1/")
+        Dim authurl As New Uri(My.Settings.AutodeskApi & "/photo-to-3d/v1/")
         Dim sb = New StringBuilder()
         Dim jw As JsonWriter = New JsonTextWriter(New StringWriter(sb))
         System.Net.ServicePointManager.DefaultConnectionLimit = 400
@@ -667,11 +667,11 @@ TryAgain:
 
         End Using
         Dim data As Byte() = Encoding.UTF8.GetBytes(sb.ToString())
-        Dim createUploadUrl As Uri = New Uri("https://api.4dmapper.com/v1/createUpload")
+        Dim createUploadUrl As Uri = New Uri(My.Settings.FourDMapperApi & "/v1/createUpload")
         Dim jsonResponse = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(post(createUploadUrl, data, "application/json", "POST"))
         Dim uploadId = jsonResponse("uploadId")
         Dim uploadUrl = jsonResponse("uploadUrl")
-        Dim dwnld_url = "https://cdnsec-a.4dmapper.com/" + uid.ToString + "/" + uploadId.ToString
+        Dim dwnld_url = My.Settings.FourDMapperCdn & "/" + uid.ToString + "/" + uploadId.ToString
 
         Dim request = DirectCast(WebRequest.Create(uploadUrl), HttpWebRequest)
         request.Method = "PUT"
@@ -708,7 +708,7 @@ TryAgain:
 
         Dim request1 As WebRequest
 
-        Dim url = New Uri("https://developer.api.autodesk.com/photo-to-3d/v1/file")
+        Dim url = New Uri(My.Settings.AutodeskApi & "/photo-to-3d/v1/file")
         Dim postdata As String = "photosceneid=" + scene_id + "&type=survey" & "&file[0]=" & dwnld_url + "/marks.xml"
         Dim data1 As Byte() = Encoding.UTF8.GetBytes(postdata)
         request1 = WebRequest.Create(url)

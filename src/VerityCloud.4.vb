@@ -31,7 +31,7 @@ Partial Public Class VerityCloud
     Public Function autodesk_process() As String
         ' looking up autodesk status
 
-        Dim request As WebRequest = WebRequest.Create(New Uri("https://developer.api.autodesk.com/photo-to-3d/v1/photoscene/" & scene_id))
+        Dim request As WebRequest = WebRequest.Create(New Uri(My.Settings.AutodeskApi & "/photo-to-3d/v1/photoscene/" & scene_id))
         Dim json_response As String = ""
         request.PreAuthenticate = True
         request.Headers.Add("Authorization", "Bearer " & autodesk_token)
@@ -63,7 +63,7 @@ Partial Public Class VerityCloud
     ''' </summary>
     Private Function autodesk_properties() As String
         ' it seems this is filed with all the data related to a specific job
-        Dim request As WebRequest = WebRequest.Create(New Uri("https://developer.api.autodesk.com/photo-to-3d/v1/photoscene/" & scene_id & "/properties"))
+        Dim request As WebRequest = WebRequest.Create(New Uri(My.Settings.AutodeskApi & "/photo-to-3d/v1/photoscene/" & scene_id & "/properties"))
         Dim json_response As String = ""
         request.PreAuthenticate = True
         request.Headers.Add("Authorization", "Bearer " & autodesk_token)
@@ -149,7 +149,7 @@ Partial Public Class VerityCloud
                                 If status.Contains("100") And status.Contains("ERROR") = False Then
                                     report_link = get_report(pack(1))  ' collecting the reports url if its done
 
-                                    report_4dmapper = "https://app.4dmapper.com"
+                                    report_4dmapper = My.Settings.FourDMapperApp
                                 ElseIf status.Contains("ERROR") Then
 
                                     report_link = "ERROR"
@@ -183,7 +183,7 @@ Partial Public Class VerityCloud
         Catch : End Try
     End Sub
 
-    Private Sub update_button_Click(sender As Object, e As EventArgs)
+    Private Sub update_button_Click(sender As Object, e As EventArgs) Handles update_button.Click
         If My.Computer.FileSystem.FileExists("pq.txt") Then
             Dim row_ind As Integer = 0
             Dim report_link As String = ""  ' making sure the the link is reset. 
@@ -210,7 +210,7 @@ Partial Public Class VerityCloud
                         If status.Contains("100") And status.Contains("ERROR") = False Then
                             report_link = get_report(pack(1))  ' collecting the reports url if its done
 
-                            report_4dmapper = "https://app.4dmapper.com"
+                            report_4dmapper = My.Settings.FourDMapperApp
                         ElseIf status.Contains("ERROR") Then
 
                             report_link = "ERROR"
@@ -243,7 +243,7 @@ Partial Public Class VerityCloud
         End If
     End Sub
 
-    Private Sub status_gridview_CellContentClick(sender As Object, e As DataGridViewCellEventArgs)
+    Private Sub status_gridview_CellContentClick(sender As Object, e As DataGridViewCellEventArgs) Handles status_gridview.CellContentClick
         'opening the results based on the links clicked on
 
         If e.RowIndex >= 0 Then
@@ -268,12 +268,12 @@ Partial Public Class VerityCloud
     ''' </summary>
     Public Sub autodesk_to_4dmapper()
         ' moving the project to 4dmapper account
-        Dim tokenizer = New Uri("https://app.4dmapper.com/v1/auth")
+        Dim tokenizer = New Uri(My.Settings.FourDMapperApp & "/v1/auth")
         Dim counter As Integer = 0
 
         While True
             ' getting the link and the token first-----------------------------------/.
-            Dim uri As Uri = New Uri("https://app.4dmapper.com/v1/extprocessing/autodesk/photo-to-3d/" & scene_id)
+            Dim uri As Uri = New Uri(My.Settings.FourDMapperApp & "/v1/extprocessing/autodesk/photo-to-3d/" & scene_id)
 
             '---------------------------making the payload to start the job
             Dim jsonStringBuilder As StringBuilder = New StringBuilder()
@@ -314,7 +314,7 @@ Partial Public Class VerityCloud
         End While
 
         '--------------------------------------------------charging the account.
-        Dim uri_charge As Uri = New Uri("https://app.4dmapper.com/v1/user/chargeAccount")
+        Dim uri_charge As Uri = New Uri(My.Settings.FourDMapperApp & "/v1/user/chargeAccount")
 
         '---------------------------making the payload to start the job
         Dim jsonStringBuilder_charge As StringBuilder = New StringBuilder()
@@ -384,7 +384,7 @@ Partial Public Class VerityCloud
     End Sub
 
     Private Sub LinkLabel2_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles LinkLabel2.LinkClicked
-        System.Diagnostics.Process.Start("https://app.4dmapper.com")
+        System.Diagnostics.Process.Start(My.Settings.FourDMapperApp)
     End Sub
 
     Private Sub Button2_Click(sender As Object, e As EventArgs)
@@ -403,7 +403,7 @@ Partial Public Class VerityCloud
     ''' <summary>
     ''' SelectedItem is Nothing when the selection is cleared, and ToString then throws.
     ''' </summary>
-    Private Sub gsd_box_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub gsd_box_SelectedIndexChanged(sender As Object, e As EventArgs) Handles gsd_box.SelectedIndexChanged
         'giving UI result for gsd when selected from the options
         gsd = gsd_box.SelectedItem.ToString
     End Sub
@@ -439,7 +439,7 @@ Partial Public Class VerityCloud
 
     End Sub
 
-    Private Sub VerityCloud_FormClosing(sender As Object, e As FormClosingEventArgs)
+    Private Sub VerityCloud_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
         ' The path is relative to the working directory.
         If My.Computer.FileSystem.FileExists("marks.xml") Then
             Kill("marks.xml")
@@ -448,7 +448,7 @@ Partial Public Class VerityCloud
     Private Function autodesk_progress(job_id As Object) As String
         ' looking up autodesk status
 
-        Dim request As WebRequest = WebRequest.Create(New Uri("https://developer.api.autodesk.com/photo-to-3d/v1/photoscene/" + job_id + "/progress"))
+        Dim request As WebRequest = WebRequest.Create(New Uri(My.Settings.AutodeskApi & "/photo-to-3d/v1/photoscene/" + job_id + "/progress"))
         Dim json_response As String = ""
         Dim process_msg As String = ""
         request.PreAuthenticate = True

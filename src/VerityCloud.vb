@@ -91,15 +91,15 @@ Partial Public Class VerityCloud
     Dim mark_accepted As Boolean
     Dim marked As Boolean
 
-    Dim photolist As ArrayList
+    Dim photolist As New ArrayList
 
 
     ''' <summary>
     ''' Each view handler colours its own button orange and the others dark, then shows only its own
     ''' panels.
     ''' </summary>
-    Public Sub Import_Photos_Click(sender As Object, e As EventArgs)
-        button_group.Visible = False
+    Public Sub Import_Photos_Click(sender As Object, e As EventArgs) Handles Import_Photos.Click
+        button_group.Visible = True
         results_group.Visible = False
         Import_Photos.FlatStyle = FlatStyle.Flat
         Import_gcps.FlatStyle = FlatStyle.Flat
@@ -121,11 +121,12 @@ Partial Public Class VerityCloud
 
     End Sub
 
-    Private Sub Import_gcps_Click(sender As Object, e As EventArgs)
+    Private Sub Import_gcps_Click(sender As Object, e As EventArgs) Handles Import_gcps.Click
         ' The GCP view is shown by z-order alone, since GCP_Panel is never hidden through Visible.
         GCP_Panel.BringToFront()
         results_group.Visible = False
         button_group.Visible = False
+        button_group2.Visible = True
         Import_Photos.FlatStyle = FlatStyle.Flat
         Import_gcps.FlatStyle = FlatStyle.Flat
         Results.FlatStyle = FlatStyle.Flat
@@ -147,7 +148,7 @@ Partial Public Class VerityCloud
 
     End Sub
 
-    Public Sub Upload_Click(sender As Object, e As EventArgs)
+    Public Sub Upload_Click(sender As Object, e As EventArgs) Handles Upload.Click
         results_group.Visible = False
         Upload.BackColor = Color.FromArgb(255, 125, 0)
         Import_Photos.BackColor = Color.FromKnownColor(KnownColor.ControlDarkDark)
@@ -207,7 +208,7 @@ Partial Public Class VerityCloud
 
     End Sub
 
-    Private Sub VerityMapper_Load(sender As Object, e As EventArgs)
+    Private Sub VerityMapper_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         ' Keeps only the minute component, 0 to 59.
         start_time = Date.Now().Minute
@@ -249,8 +250,8 @@ Partial Public Class VerityCloud
         Me.BackgroundWorker1.RunWorkerAsync()
     End Sub
 
-    Private Sub import_folder_Click(sender As Object, e As EventArgs)
-
+    Private Sub import_folder_Click(sender As Object, e As EventArgs) Handles import_folder.Click
+        import_from_computer()
     End Sub
 
     Sub import_from_computer()
@@ -356,7 +357,7 @@ Partial Public Class VerityCloud
     ''' The worker only reports progress once. The thumbnail work then runs in ProgressChanged on
     ''' the UI thread, where the grid and ListView may be touched.
     ''' </summary>
-    Private Sub BackgroundWorker1_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub BackgroundWorker1_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
 
         BackgroundWorker1.ReportProgress(1, "")
 
@@ -366,7 +367,7 @@ Partial Public Class VerityCloud
 
     End Sub
 
-    Private Sub BackgroundWorker1_ProgressChanged(sender As Object, e As System.ComponentModel.ProgressChangedEventArgs)
+    Private Sub BackgroundWorker1_ProgressChanged(sender As Object, e As System.ComponentModel.ProgressChangedEventArgs) Handles BackgroundWorker1.ProgressChanged
         Dim jpg_thumbs As String = img_path + "\Thumbs"
 
         Try
@@ -450,7 +451,7 @@ Partial Public Class VerityCloud
 
     End Sub
 
-    Private Sub import_gcp_file_Click(sender As Object, e As EventArgs)
+    Private Sub import_gcp_file_Click(sender As Object, e As EventArgs) Handles import_gcp_file.Click
         gcp_coords = True
         img_coords = False
         image_coords_form.ShowDialog()

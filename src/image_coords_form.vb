@@ -25,6 +25,19 @@ Public Class image_coords_form
         AcceptButton = ok_button
     End Sub
 
+    ' OK then asks for the coordinate file (ID or image name, lat, long, elevation a line) and fills VerityCloud's GCP grid or its photos' coordinates.
+    Private Sub ok_button_Click(sender As Object, e As EventArgs) Handles ok_button.Click
+        Dim v = VerityCloud, d As New OpenFileDialog With {.Filter = "Coordinate files (*.csv;*.txt)|*.csv;*.txt|All files (*.*)|*.*"}
+        If d.ShowDialog() <> DialogResult.OK Then Return
+        If v.gcp_coords Then v.GCP_GridView.Rows.Clear()
+        For Each f In IO.File.ReadAllLines(d.FileName).Select(Function(l) l.Split(New Char() {","c, CChar(vbTab), " "c}, StringSplitOptions.RemoveEmptyEntries)).Where(Function(x) x.Length >= 4 AndAlso IsNumeric(x(1)))
+            If v.gcp_coords Then v.GCP_GridView.Rows.Add(f(0), f(1), f(2), f(3))
+            For Each r As DataGridViewRow In v.ImageGridView.Rows
+                If v.img_coords AndAlso r.Cells(0).Value = f(0) Then r.SetValues(f(0), r.Cells(1).Value, f(1), f(2), f(3))
+            Next
+        Next
+    End Sub
+
     Public Function to_projected(proj As String, xy() As Double, z() As Double) As Double()
         Return Form1.to_projected(proj, xy, z)
     End Function

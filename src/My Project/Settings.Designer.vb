@@ -13,6 +13,42 @@ Namespace My
 
         ' Addresses of outside services: the default is the address in the code; a PhotoPPK.exe.config or a test points them elsewhere.
         '<settings>
+        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://api.4dmapper.com")>
+        Public Property FourDMapperApi() As String
+            Get
+                Return CStr(Me("FourDMapperApi"))
+            End Get
+            Set(value As String)
+                Me("FourDMapperApi") = value
+            End Set
+        End Property
+        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://app.4dmapper.com")>
+        Public Property FourDMapperApp() As String
+            Get
+                Return CStr(Me("FourDMapperApp"))
+            End Get
+            Set(value As String)
+                Me("FourDMapperApp") = value
+            End Set
+        End Property
+        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://cdnsec-a.4dmapper.com")>
+        Public Property FourDMapperCdn() As String
+            Get
+                Return CStr(Me("FourDMapperCdn"))
+            End Get
+            Set(value As String)
+                Me("FourDMapperCdn") = value
+            End Set
+        End Property
+        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://developer.api.autodesk.com")>
+        Public Property AutodeskApi() As String
+            Get
+                Return CStr(Me("AutodeskApi"))
+            End Get
+            Set(value As String)
+                Me("AutodeskApi") = value
+            End Set
+        End Property
         <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://portal.example")>
         Public Property LicenceServer() As String
             Get

@@ -3,10 +3,15 @@
 ' without a port and the client falls back from https to http on 80, or on 443 under Mono: add 80 and 443 for SmartNet).
 ' Everything it serves or keeps is in <dataDir>:
 '   any other GET /x: the file <dataDir>/x (CORS archive, ephemeris, geoids); x.gz is made from x, x.zip from folder x
-'   smartnet/users.txt (user,password), smartnet/sites.txt (id,name,lat,lon,height), smartnet/<id>/ its RINEX files
+'   smartnet/users.txt (user,password[,unpaid]), smartnet/sites.txt (id,name,lat,lon,height), smartnet/<id>/ its RINEX files
 '   allday/tokens.txt, allday/sites.txt (id,lat,lng,height), allday/<id>/<Hourly|Daily>/ files zipped per request
 '   portal/clients.txt (clientId,secret,accountId,credit), portal/base/ base obs + nav for jobs, portal/datasets/ uploads, results
+'   ftp/VRS/USER_<id>/ the Japan VRS FTP folder (served by: python3 -m pyftpdlib -w -d <dataDir>/ftp -u <user> -P <password>):
+'   for each uploaded request <t>.state, <t>/status.csv "rupload" gets qc.zip, "rrun" gets result.zip of vrs/ (vrs.obs, vrs.nav)
 '   updates/<productId>.json the update feed (list of versions); the licence server refuses every key
+'   4dmapper/users.txt (email,password,userId,balance), 4dmapper/uploads/<userId>/<uploadId>/<name> finished uploads (the CDN),
+'   4dmapper/projects/<userId>/<project>/ imported results; autodesk/clients.txt (clientId,secret), autodesk/<sceneId>/ a
+'   photoscene: scene.json, image/ and survey/ uploads, report.json (or error.txt) once processed
 Imports System.Globalization
 Imports System.IO
 Imports System.IO.Compression
@@ -32,6 +37,7 @@ Module Program
         Next
         listener.Start()
         Console.WriteLine("StandIn ready")
+        Call New Threading.Thread(AddressOf Vrs) With {.IsBackground = True}.Start()
         Do
             Dim c = listener.GetContext()
             Try
@@ -87,6 +93,8 @@ Module Program
                 Reply(r, 200, Lines("smartnet/sites.txt").Where(Function(f) SiteFiles(f(0)).Any()).
                       Select(Function(f) New With {.siteId = CInt(f(0)), .siteName = f(1), .latitude = Num(f(2)), .longitude = Num(f(3)), .height = Num(f(4)), .distance = Km(lat, lon, Num(f(2)), Num(f(3))) * 1000}).
                       Where(Function(s) s.distance <= Num(qs("radiusOfInterest"))).OrderBy(Function(s) s.distance))
+            ElseIf route.StartsWith("rinex/zulu/") AndAlso Lines("smartnet/users.txt").Any(Function(f) f(0) = Owner(q.Headers("X-SDC-Auth"), "auth") AndAlso f.Length > 2 AndAlso f(2) = "unpaid") Then
+                Reply(r, 402, "Payment Required")
             ElseIf route.StartsWith("rinex/zulu/") Then
                 Reply(r, 200, New With {.files = SiteFiles(seg.Last()).Select(Function(f, i) New With {.fileId = $"{seg.Last()}-{i}"})})
             ElseIf route.StartsWith("downloads/rinex/zulu/") Then
@@ -121,6 +129,7 @@ Module Program
             Return
         End If
 
+        If Photogrammetry(q, r, p, seg, body, json, bearer) Then Return ' 4DMapper and Autodesk photo-to-3D (Photogrammetry.vb)
         If p = "/access/token" Then ' MakeItAccurate portal
             Dim c = Lines("portal/clients.txt").FirstOrDefault(Function(f) f(0) = CStr(json("client_id")) AndAlso f(1) = CStr(json("client_secret")))
             If c Is Nothing Then Reply(r, 401, New With {.error = "invalid_client"}) Else Reply(r, 200, New With {.payload = New With {.access_token = NewToken("portal", c(2))}})
@@ -187,6 +196,23 @@ Module Program
                     Reply(r, 404, "Not found")
                 End If
         End Select
+    End Sub
+
+    ' Japan VRS processing side: answers the requests uploaded to the FTP folder (see top).
+    Sub Vrs()
+        Do
+            Threading.Thread.Sleep(1000)
+            Dim root = Path.Combine(data, "ftp")
+            For Each state In If(Directory.Exists(root), Directory.GetFiles(root, "*.state", SearchOption.AllDirectories), {})
+                Dim job = Path.Combine(Path.GetDirectoryName(state), Path.GetFileNameWithoutExtension(state)), status = Path.Combine(job, "status.csv")
+                Try
+                    Dim s = If(File.Exists(status), File.ReadAllText(status), "")
+                    If s.Contains("rupload") AndAlso Not File.Exists(Path.Combine(job, "qc.zip")) Then File.Copy(Path.Combine(job, "data.zip"), Path.Combine(job, "qc.zip"))
+                    If s.Contains("rrun") AndAlso Not File.Exists(Path.Combine(job, "result.zip")) Then File.WriteAllBytes(Path.Combine(job, "result.zip"), ZipOf(Directory.GetFiles(Path.Combine(data, "vrs"))))
+                Catch ex As IOException
+                End Try
+            Next
+        Loop
     End Sub
 
     ' PPK of the uploaded rover log against the base in portal/base (position from its RINEX header), with rnx2rtkp.

@@ -25,6 +25,7 @@ Public Class StandInService
         s.UpdateServer = Url
         s.PortalServer = Url
         s.AllDayRtkApi = Url
+        s.FourDMapperApi = Url : s.FourDMapperApp = Url : s.AutodeskApi = Url : s.FourDMapperCdn = Url & "/4dmapper/uploads"
         s.NtpServer = "127.0.0.1"
         s.GeoidUrl = Url & "/geoids/"
         s.EphemerisUrl = Url & "/brdc/{yyyy}/{ddd}/BRDC00IGS_R_{yyyy}{ddd}0000_01D_MN.rnx.gz"
