@@ -459,7 +459,7 @@ Partial Public Class Form1
         ' Extensions are tried in order, and the first one with any match is returned alone. A
         ' folder with both .jpg and .tif files yields only the .jpg files.
         For Each ext In {"*.jpg", "*.jpeg", "*.tif"}
-            Dim matches = dir.GetFiles(ext, scanOption).Where(Function(f) Not IsExcludedPhotoFolder(f.DirectoryName)).ToArray()
+            Dim matches = dir.GetFiles("*", scanOption).Where(Function(f) f.Name.ToLower() Like ext AndAlso Not IsExcludedPhotoFolder(f.DirectoryName)).ToArray()
             If matches.Length > 0 Then
                 Return matches
             End If

@@ -189,69 +189,69 @@ Partial Public Class Form1
             If geoid_name.Contains("AusGeoid09") Then
                 ' A model is extracted only when its folder does not exist yet. An existing
                 ' folder, even one left incomplete, is used as it is.
-                If Not Directory.Exists("Geoids\AusGeoid09") Then
-                    Directory.CreateDirectory("Geoids\AusGeoid09")
-                    ZipFile.ExtractToDirectory("Geoids\AusGeoid09.zip", "Geoids\AusGeoid09\")
+                If Not Directory.Exists(".\Geoids\AusGeoid09") Then
+                    Directory.CreateDirectory(".\Geoids\AusGeoid09")
+                    ZipFile.ExtractToDirectory(".\Geoids\AusGeoid09.zip", ".\Geoids\AusGeoid09\")
                     Thread.Sleep(3000)
                 End If
             ElseIf geoid_name.Contains("AusGeoid98") Then
-                If Not Directory.Exists("Geoids\AusGeoid98") Then
-                    Directory.CreateDirectory("Geoids\AusGeoid98")
-                    ZipFile.ExtractToDirectory("Geoids\AusGeoid98.zip", "Geoids\AusGeoid98\")
+                If Not Directory.Exists(".\Geoids\AusGeoid98") Then
+                    Directory.CreateDirectory(".\Geoids\AusGeoid98")
+                    ZipFile.ExtractToDirectory(".\Geoids\AusGeoid98.zip", ".\Geoids\AusGeoid98\")
                     Thread.Sleep(3000)
                 End If
             ElseIf geoid_name.Contains("AusGeoid2020") Then
-                If Not Directory.Exists("Geoids\AusGeoid2020") Then
-                    Directory.CreateDirectory("Geoids\AusGeoid2020")
-                    ZipFile.ExtractToDirectory("Geoids\AusGeoid2020.zip", "Geoids\AusGeoid2020\")
+                If Not Directory.Exists(".\Geoids\AusGeoid2020") Then
+                    Directory.CreateDirectory(".\Geoids\AusGeoid2020")
+                    ZipFile.ExtractToDirectory(".\Geoids\AusGeoid2020.zip", ".\Geoids\AusGeoid2020\")
                     Thread.Sleep(3000)
                 End If
             ElseIf geoid_name.Contains("RH2000") Then
-                If Not Directory.Exists("Geoids\RH2000") Then
-                    Directory.CreateDirectory("Geoids\RH2000")
-                    ZipFile.ExtractToDirectory("Geoids\RH2000.zip", "Geoids\RH2000\")
+                If Not Directory.Exists(".\Geoids\RH2000") Then
+                    Directory.CreateDirectory(".\Geoids\RH2000")
+                    ZipFile.ExtractToDirectory(".\Geoids\RH2000.zip", ".\Geoids\RH2000\")
                     Thread.Sleep(3000)
                 End If
             ElseIf geoid_name.Contains("EGM96") Then
-                If Not Directory.Exists("Geoids\EGM96") Then
-                    Directory.CreateDirectory("Geoids\EGM96")
-                    ZipFile.ExtractToDirectory("Geoids\EGM96.zip", "Geoids\EGM96\")
+                If Not Directory.Exists(".\Geoids\EGM96") Then
+                    Directory.CreateDirectory(".\Geoids\EGM96")
+                    ZipFile.ExtractToDirectory(".\Geoids\EGM96.zip", ".\Geoids\EGM96\")
                     Thread.Sleep(3000)
                 End If
             ElseIf geoid_name.Contains("NZ2009") Then
-                If Not Directory.Exists("Geoids\NZ2009") Then
-                    Directory.CreateDirectory("Geoids\NZ2009")
-                    ZipFile.ExtractToDirectory("Geoids\NZ2009.zip", "Geoids\NZ2009\")
+                If Not Directory.Exists(".\Geoids\NZ2009") Then
+                    Directory.CreateDirectory(".\Geoids\NZ2009")
+                    ZipFile.ExtractToDirectory(".\Geoids\NZ2009.zip", ".\Geoids\NZ2009\")
                     Thread.Sleep(3000)
                 End If
             ElseIf geoid_name.Contains("NZ2016") Then
-                If Not Directory.Exists("Geoids\NZ2016") Then
-                    Directory.CreateDirectory("Geoids\NZ2016")
-                    ZipFile.ExtractToDirectory("Geoids\NZ2016.zip", "Geoids\NZ2016\")
+                If Not Directory.Exists(".\Geoids\NZ2016") Then
+                    Directory.CreateDirectory(".\Geoids\NZ2016")
+                    ZipFile.ExtractToDirectory(".\Geoids\NZ2016.zip", ".\Geoids\NZ2016\")
                     Thread.Sleep(3000)
                 End If
             ElseIf geoid_name.Contains("NZAuk16") Then
-                If Not Directory.Exists("Geoids\NZAuk16") Then
-                    Directory.CreateDirectory("Geoids\NZAuk16")
-                    ZipFile.ExtractToDirectory("Geoids\NZAuk16.zip", "Geoids\NZAuk16\")
+                If Not Directory.Exists(".\Geoids\NZAuk16") Then
+                    Directory.CreateDirectory(".\Geoids\NZAuk16")
+                    ZipFile.ExtractToDirectory(".\Geoids\NZAuk16.zip", ".\Geoids\NZAuk16\")
                     Thread.Sleep(3000)
                 End If
             ElseIf geoid_name.Contains("Geoid18") Then
-                If Not Directory.Exists("Geoids\Geoid18") Then
-                    Directory.CreateDirectory("Geoids\Geoid18")
-                    ZipFile.ExtractToDirectory("Geoids\Geoid18.zip", "Geoids\Geoid18\")
+                If Not Directory.Exists(".\Geoids\Geoid18") Then
+                    Directory.CreateDirectory(".\Geoids\Geoid18")
+                    ZipFile.ExtractToDirectory(".\Geoids\Geoid18.zip", ".\Geoids\Geoid18\")
                     Thread.Sleep(3000)
                 End If
             ElseIf geoid_name.Contains("NN2000") Then
-                If Not Directory.Exists("Geoids\NN2000") Then
-                    Directory.CreateDirectory("Geoids\NN2000")
-                    ZipFile.ExtractToDirectory("Geoids\NN2000.zip", "Geoids\NN2000\")
+                If Not Directory.Exists(".\Geoids\NN2000") Then
+                    Directory.CreateDirectory(".\Geoids\NN2000")
+                    ZipFile.ExtractToDirectory(".\Geoids\NN2000.zip", ".\Geoids\NN2000\")
                     Thread.Sleep(3000)
                 End If
             ElseIf geoid_name.Contains("OSGM15") Then
-                If Not Directory.Exists("Geoids\OSGM15") Then
-                    Directory.CreateDirectory("Geoids\OSGM15")
-                    ZipFile.ExtractToDirectory("Geoids\OSGM15.zip", "Geoids\OSGM15\")
+                If Not Directory.Exists(".\Geoids\OSGM15") Then
+                    Directory.CreateDirectory(".\Geoids\OSGM15")
+                    ZipFile.ExtractToDirectory(".\Geoids\OSGM15.zip", ".\Geoids\OSGM15\")
                     Thread.Sleep(3000)
                 End If
             Else
@@ -261,34 +261,34 @@ Partial Public Class Form1
 
                 If geoid_name.Contains("EGM2008") Then
                     srcUri = My.Settings.GeoidUrl & "EGM2008.zip"
-                    destDir = "Geoids\EGM2008"
+                    destDir = ".\Geoids\EGM2008"
                 ElseIf geoid_name.Contains("CGG2013") Then
                     srcUri = My.Settings.GeoidUrl & "CGG2013.zip"
-                    destDir = "Geoids\CGG2013"
+                    destDir = ".\Geoids\CGG2013"
                 ElseIf geoid_name.Contains("Geoid99") Then
                     srcUri = My.Settings.GeoidUrl & "Geoid99.zip"
-                    destDir = "Geoids\Geoid99"
+                    destDir = ".\Geoids\Geoid99"
                 ElseIf geoid_name.Contains("Geoid03") Then
                     srcUri = My.Settings.GeoidUrl & "Geoid03.zip"
-                    destDir = "Geoids\Geoid03"
+                    destDir = ".\Geoids\Geoid03"
                 ElseIf geoid_name.Contains("Geoid09") Then
                     srcUri = My.Settings.GeoidUrl & "Geoid09.zip"
-                    destDir = "Geoids\Geoid09"
+                    destDir = ".\Geoids\Geoid09"
                 ElseIf geoid_name.Contains("Geoid12a") Then
                     srcUri = My.Settings.GeoidUrl & "Geoid12a.zip"
-                    destDir = "Geoids\Geoid12a"
+                    destDir = ".\Geoids\Geoid12a"
                 ElseIf geoid_name.Contains("Geoid12b") Then
                     srcUri = My.Settings.GeoidUrl & "Geoid12b.zip"
-                    destDir = "Geoids\Geoid12b"
+                    destDir = ".\Geoids\Geoid12b"
                 ElseIf geoid_name.Contains("HTv2-1997") Then
                     srcUri = My.Settings.GeoidUrl & "HTv2-1997.zip"
-                    destDir = "Geoids\HTv2-1997"
+                    destDir = ".\Geoids\HTv2-1997"
                 ElseIf geoid_name.Contains("HTv2-2002") Then
                     srcUri = My.Settings.GeoidUrl & "HTv2-2002.zip"
-                    destDir = "Geoids\HTv2-2002"
+                    destDir = ".\Geoids\HTv2-2002"
                 ElseIf geoid_name.Contains("HTv2-2010") Then
                     srcUri = My.Settings.GeoidUrl & "HTv2-2010.zip"
-                    destDir = "Geoids\HTv2-2010"
+                    destDir = ".\Geoids\HTv2-2010"
                 End If
 
                 If destDir IsNot Nothing And Not Directory.Exists(destDir) Then

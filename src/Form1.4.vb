@@ -318,7 +318,7 @@ Partial Public Class Form1
         Dim candidates As New Dictionary(Of String, List(Of Tuple(Of String, DateTime)))(StringComparer.OrdinalIgnoreCase)
         ' Only the top level of the folder is searched. Parts are time at index 1, base number at
         ' index 2 and "MS" at index 3.
-        For Each fInfo As System.IO.FileInfo In New DirectoryInfo(folder).GetFiles("*.tif")
+        For Each fInfo As System.IO.FileInfo In New DirectoryInfo(folder).GetFiles().Where(Function(f) f.Extension.ToLower() = ".tif")
             Dim fn_parts() As String = System.IO.Path.GetFileNameWithoutExtension(fInfo.Name).Split("_")
             If fn_parts.Length >= 5 AndAlso fn_parts(3).Equals("MS", StringComparison.OrdinalIgnoreCase) Then
                 Dim msTime As DateTime

@@ -418,7 +418,7 @@ Partial Public Class Form1
             ' ParseExact throws when DateTimeOriginal is missing or in another format, and nothing
             ' in this method catches it.
             Dim dz = (DateTime.ParseExact(datetime_Renamed, "yyyy:M:d HH:mm:ss", System.Globalization.DateTimeFormatInfo.InvariantInfo) - startDate).TotalSeconds
-            dx.Rows.Add(file_Renamed.ToString(), dz, fyaw, fpitch, froll)
+            dx.Rows.Add(file_Renamed.Name, dz, fyaw, fpitch, froll)
             Me.ProgressBar1.Value += 1
         Next
         ' Rows are read back through SortGridView, so DataGridView2 follows that grid's current

@@ -10,7 +10,7 @@ Partial Public Class Form1
     Public Function coords_to_wgs(x As Double, y As Double, h As Double) As Double()
         Try
             If Base_station_frm.datum IsNot Nothing AndAlso Base_station_frm.datum.Format <> DatumFormat.Geographic Then
-                Dim g = from_ecef(x, y, h)
+                Dim g = from_ecef(y, x, h) ' X is typed in the northing box (Label11), Y in the easting box
                 Return {g(0), g(1), g(2)}
             End If
             Dim xy = {x, y}, z = {h}, r As Double()

@@ -1,6 +1,7 @@
 Imports System.IO
 Imports System.IO.Compression
 Imports System.Reflection
+Imports System.Globalization
 Imports System.Text.RegularExpressions
 
 ' Coordinate systems and geoids (issue 5): CS_form as the program opens it, then the program's conversions.
@@ -12,6 +13,11 @@ Public Class CoordinateTests
 
     Public Sub New(fixture As StandInService)
         standIn = fixture
+        Start()
+    End Sub
+
+    ' The program's start: a fresh Form1 (its Load fills the pickers and resets the coordinate system).
+    Private Shared Sub Start()
         Ui.Reset()
         Ui.Run(Sub()
                    With My.MyProject.Forms
@@ -39,16 +45,18 @@ Public Class CoordinateTests
     ' Clicks opener (a button of the program that opens CS_form), sets CS_form with choose as a user would, clicks APPLY.
     Private Shared Sub SetCs(opener As Func(Of Control), choose As Action(Of CS_form))
         Dim err As Exception = Nothing
-        Ui.Answer("CS_form", Sub(f)
-                                 Try
-                                     choose(DirectCast(f, CS_form))
-                                     Click(DirectCast(f, CS_form).Button7)
-                                 Catch ex As Exception
-                                     err = ex : f.Close()
-                                 End Try
-                             End Sub)
+        ' Posted, so that dialogs it opens are answered by the next timer tick.
+        Ui.Answer("CS_form", Sub(f) f.BeginInvoke(New MethodInvoker(Sub()
+                                                                       Try
+                                                                           choose(DirectCast(f, CS_form))
+                                                                           Click(DirectCast(f, CS_form).Button7)
+                                                                       Catch ex As Exception
+                                                                           err = ex
+                                                                       End Try
+                                                                       f.Close()
+                                                                   End Sub)))
         Ui.Run(Sub() Click(opener()))
-        If err IsNot Nothing Then Throw err
+        If err IsNot Nothing Then Throw New Exception(err.ToString())
     End Sub
 
     ' In CS_form: the projection picker, filtered to name, double-click on its first system.
@@ -80,10 +88,30 @@ Public Class CoordinateTests
         Return r
     End Function
 
+    ' Horizontal values within tol, heights (third value) within 1 mm (they are rounded to mm or 0.001 ft).
     Private Shared Sub Near(expected As Double(), actual As Double(), tol As Double)
         For i = 0 To expected.Length - 1
-            Assert.InRange(actual(i), expected(i) - tol, expected(i) + tol)
+            Dim t = If(i = 2, 0.001, tol)
+            Assert.InRange(actual(i), expected(i) - t, expected(i) + t)
         Next
+    End Sub
+
+    ' In CS_form: the height reference tree, double-click on the model name.
+    Private Shared Sub PickGeoid(cs As CS_form, name As String)
+        Ui.Answer("geoid_form", Sub(f)
+                                    Dim t = DirectCast(f, geoid_form).geoid_list
+                                    Click(t, t.Nodes.Cast(Of TreeNode).SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)).First(Function(n) n.Text = name))
+                                End Sub)
+        Click(cs.pick_geoid)
+    End Sub
+
+    ' A geoid grid in the program's layout (lon,lat,N column by column from the north-west corner), 150..152.5 E,
+    ' -33..-35 S every 0.5 degree, N = 20 + 2(lon - 150) + 4(lat + 33), no data (-9999) at 152.5 E.
+    Private Shared Sub WriteGrid(folder As String, name As String)
+        Directory.CreateDirectory(folder)
+        File.WriteAllLines(Path.Combine(folder, name & "_1.dat"),
+            From i In Enumerable.Range(0, 6) From j In Enumerable.Range(0, 5) Let lo = 150 + i * 0.5, la = -33 - j * 0.5
+            Select String.Format(CultureInfo.InvariantCulture, "{0},{1},{2}", lo, la, If(lo > 152, -9999, 20 + 2 * (lo - 150) + 4 * (la + 33))))
     End Sub
 
     ' Base station typed in UTM (picker, set_prjs_btn) converts back to WGS84 (Label15).
@@ -118,7 +146,7 @@ Public Class CoordinateTests
         SetCs(BaseButton("set_prjs_btn"), Sub(cs) PickProjection(cs, "TexasCentralFeet"))
         Assert.True(Form1.is_feet)
         Dim r = ToProjected(-97.7431, 30.2672, 150)
-        Near({3114226.2145, 10070436.1313, 150 / 0.3048}, r, 0.003)
+        Near({3114226.2145, 10070436.1313, 150 / 0.3048}, r, 0.001)
         Near({-97.7431, 30.2672, 150}, ToWgs(r(0), r(1), r(2)), 0.0000001)
     End Sub
 
@@ -141,5 +169,109 @@ Public Class CoordinateTests
         Dim r = ToProjected(9.1, 48.8, 300)
         Near({3507422.085, 5406950.853, 300}, r, 0.001)
         Near({9.1, 48.8, 300}, ToWgs(r(0), r(1), r(2)), 0.00000001)
+    End Sub
+
+    ' Geographic with base coordinates typed as ECEF X, Y, Z (the change button shows the datum choice).
+    <Fact>
+    Public Sub BaseGeographicTypedAsEcefConvertsToWgs84()
+        SetCs(BaseButton("base_station_cs_change_button"), Sub(cs)
+                                                               cs.geographic_radio.Checked = True
+                                                               cs.datum_list.SelectedIndex = 1
+                                                           End Sub)
+        Near({Lon, Lat, 50}, ToProjected(Lon, Lat, 50), 0)
+        Dim shown = ""
+        Ui.Run(Sub()
+                   With Fs.Base_station_frm
+                       Assert.Equal({"X", "Y", "Z"}, { .Label11.Text, .Label10.Text, .Label14.Text})
+                       .N_cs.Text = "-4646087.6559" : .E_cs.Text = "2553226.3367" : .H_cs.Text = "-3534400.2526"
+                       Click(.Label15)
+                       shown = .calculated_cs.Text
+                   End With
+               End Sub)
+        Dim m = Regex.Match(shown, "Long: (\S+)\s+Lat: (\S+)\s+H: (\S+) Ellipsoid")
+        Near({Lon, Lat, 50}, {CDbl(m.Groups(1).Value), CDbl(m.Groups(2).Value), CDbl(m.Groups(3).Value)}, 0.00000001)
+    End Sub
+
+    ' A local system from Local_CS\custom.xml, listed at start; its Lon0 is packed D MM SS (1155130 = 115°51'30").
+    <Fact>
+    Public Sub LocalSystemFromCustomXml()
+        Dim dir = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Local_CS")
+        Directory.CreateDirectory(dir)
+        File.WriteAllLines(Path.Combine(dir, "custom.xml"), {"<Projection>", "<Name>Perth Local</Name>", "<Type>TMERC</Type>", "<Lon0>1155130</Lon0>",
+                           "<Lat0>0</Lat0>", "<Scale>0.9999</Scale>", "<East0>50000</East0>", "<North0>3800000</North0>", "</Projection>"})
+        Try
+            Start()
+            SetCs(BaseButton("set_prjs_btn"), Sub(cs)
+                                                  cs.local_radio.Checked = True
+                                                  cs.local_cslist.SelectedItem = "Perth Local"
+                                              End Sub)
+            Near({50157.558, 264045.514, 20}, ToProjected(115.86, -31.95, 20), 0.001)
+        Finally
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+    ' Results (geotg_form): height reference chosen in the geoid tree; the model is not on disk and is fetched from the stand-in.
+    <Fact>
+    Public Sub ResultHeightsFromDownloadedGeoidModel()
+        WriteGrid(Path.Combine(standIn.Data, "geoids", "EGM2008"), "EGM2008")
+        Try
+            Ui.Run(Sub()
+                       geotg_form.geo_coords = New ArrayList From {Lon, Lat, 50.0}
+                       Fs.geotg_form.DataGridView2.Rows.Add("DJI_0001.JPG", Nothing, Nothing, Lat, Lon, 50.0)
+                       Fs.geotg_form.Show()
+                   End Sub)
+            SetCs(Function() Fs.geotg_form.reproject_btn, Sub(cs) PickGeoid(cs, "EGM2008"))
+            Dim row As Object() = Nothing
+            For i = 1 To 100
+                Threading.Thread.Sleep(100)
+                Ui.Run(Sub() If Fs.geotg_form.imu_panel.Enabled Then row = Fs.geotg_form.DataGridView2.Rows(0).Cells.Cast(Of DataGridViewCell).Select(Function(c) c.Value).ToArray())
+                If row IsNot Nothing Then Exit For
+            Next
+            ' N = 20 + 2 * 1.2093 - 4 * 0.8688 = 18.9434 (bilinear on a plane is exact)
+            Assert.Equal({Lat, Lon, 31.057}, {CDbl(row(3)), CDbl(row(4)), CDbl(row(5))})
+        Finally
+            Directory.Delete("Geoids", True)
+        End Try
+    End Sub
+
+    ' Geoid interpolation over a bundled Geoids\<model>.zip: between nodes, on a node, and where the grid has no data.
+    <Fact>
+    Public Sub BundledGeoidGridInterpolation()
+        Dim tmp = Path.Combine(Path.GetTempPath(), "geo-" & Guid.NewGuid().ToString("N"))
+        WriteGrid(tmp, "AusGeoid2020")
+        Directory.CreateDirectory("Geoids")
+        ZipFile.CreateFromDirectory(tmp, Path.Combine("Geoids", "AusGeoid2020.zip"))
+        Directory.Delete(tmp, True)
+        Try
+            Ui.Run(Sub()
+                       Form1.geoid_name = "AusGeoid2020"
+                       Fs.Form1.define_geoid()
+                       Assert.Equal(18.9434, CDbl(Fs.Form1.interpolate_geoid(Lat, Lon)), 6)
+                       Assert.Equal(21.0, CDbl(Fs.Form1.interpolate_geoid(-33.5, 151.5)), 6)
+                       Assert.Equal(-9999.0, CDbl(Fs.Form1.interpolate_geoid(Lat, 152.4)))
+                       Assert.Equal(-1.0, Fs.Form1.coords_to_wgs(152.4, Lat, 10)(0))
+                   End Sub)
+        Finally
+            Directory.Delete("Geoids", True)
+        End Try
+    End Sub
+
+    ' UTM zone from longitude; the picker's names with codes (ProjectionCatalogue) as Form1's start lists them.
+    <Fact>
+    Public Sub UtmZoneAndPickerNamesWithCodes()
+        Ui.Run(Sub()
+                   With Fs.Form1
+                       Assert.Equal({"1", "31", "56", "60"}, { .get_utm_zone(0, -180), .get_utm_zone(0, 3), .get_utm_zone(Lat, Lon), .get_utm_zone(0, 179.9)})
+                   End With
+                   Dim g = Fs.Projections_form.Groups.ToDictionary(Function(x) x.Name, Function(x) x.Items)
+                   Assert.Contains("GDA2020 MGA Zone 56 [EPSG:7856]", g("Australia"))
+                   Assert.Contains("JapanZone_19 [EPSG:6687]", g("JGD_2011 Japan"))
+                   Assert.Equal({"British Ordnance Survey National Grid 2002 [EPSG:27700]", "British Ordnance Survey National Grid 2015 [EPSG:27700]"}, g("UK_OSTN2/OSTN15"))
+               End Sub)
+        Assert.Equal("GDA2020 MGA Zone 56", ProjectionCatalogue.StripCodeSuffix("GDA2020 MGA Zone 56 [EPSG:7856]"))
+        Assert.Equal("X [EPSG:1]", ProjectionCatalogue.StripCodeSuffix("X [EPSG:1] [ESRI:102022]"))
+        Assert.True(ProjectionCatalogue.IsFeetUnit("Foot_US"))
+        Assert.False(ProjectionCatalogue.IsFeetUnit("Meter"))
     End Sub
 End Class
