@@ -1093,6 +1093,7 @@ Public Class HelpForm
     ''' Populate the update-card RichTextBox with version sections.
     ''' </summary>
     Private Sub PopulateRtb(rtb As RichTextBox, versions As List(Of VersionInfo))
+        rtb.CreateControl() ' Mono: a handle made after the mixed-font text throws in its kerning cache
         rtb.Clear()
         For Each info In versions
             ' The font and colour set here apply to the text AppendText adds next. Each run's

@@ -139,7 +139,7 @@ Partial Public Class VerityCloud
             Dim img_name As String = ListView1.FocusedItem.Text
             ListView1.HideSelection = False
 
-            ImageControl2.Image = System.Drawing.Bitmap.FromFile(img_path & "\" & img_name)
+            ImageControl2.Image = System.Drawing.Bitmap.FromFile(img_path & "/" & img_name)
             ImageControl2.fittoscreen()
             image_label.Text = img_name
             ' The mark point is cleared before check_status, which restores it only when this
@@ -536,7 +536,7 @@ Partial Public Class VerityCloud
                     Dim lstitem As New ListViewItem
                     For Each entr In photolist
 
-                        Dim lvphotos As Image = Bitmap.FromFile(img_path + "\Thumbs\" + entr)
+                        Dim lvphotos As Image = Bitmap.FromFile(img_path + "/Thumbs/" + entr)
 
                         imageList1.Images.Add(lvphotos.Clone)
                         ListView1.Items.Add(entr, it)
@@ -562,13 +562,13 @@ Partial Public Class VerityCloud
                 Dim myphotos() As IO.FileInfo
                 Dim mydirec As New IO.DirectoryInfo(img_path & "\Thumbs")
 
-                myphotos = mydirec.GetFiles("*.jpg")
+                myphotos = mydirec.GetFiles().Where(Function(x) x.Extension.ToLower() = ".jpg").ToArray()
                 Dim it As Integer
                 it = 0
 
                 For Each photo_file In myphotos
 
-                    Dim lvphotos As Image = Bitmap.FromFile(img_path & "\Thumbs\" & photo_file.ToString())
+                    Dim lvphotos As Image = Bitmap.FromFile(img_path & "/Thumbs/" & photo_file.ToString())
 
                     imageList1.Images.Add(lvphotos.Clone)
                     ListView1.Items.Add(photo_file.ToString, it)

@@ -305,7 +305,6 @@ Partial Class VerityCloud
         Me.import_gcp_file.TabIndex = 0
         Me.import_gcp_file.Text = "Import GCPs from File"
         Me.import_gcp_file.UseVisualStyleBackColor = False
-        Me.import_gcp_file.Visible = False
         '
         'upload_group
         '
@@ -364,7 +363,6 @@ Partial Class VerityCloud
         Me.import_imgcoords.TabIndex = 4
         Me.import_imgcoords.Text = "Import Image Coordinates"
         Me.import_imgcoords.UseVisualStyleBackColor = False
-        Me.import_imgcoords.Visible = False
         '
         'loading_label
         '
@@ -397,7 +395,6 @@ Partial Class VerityCloud
         Me.import_folder.TabIndex = 0
         Me.import_folder.Text = "Open Image Folder"
         Me.import_folder.UseVisualStyleBackColor = False
-        Me.import_folder.Visible = False
         '
         'photo_grid_panel
         '

@@ -34,7 +34,7 @@ Partial Module Program
                 Dim saved As New List(Of Object)
                 For Each kv In f.Where(Function(x) x.Key.StartsWith("file["))
                     Dim name = If(TypeOf kv.Value Is String, Path.GetFileName(New Uri(CStr(kv.Value)).LocalPath), CStr(kv.Value(0)))
-                    Dim bytes = If(TypeOf kv.Value Is String, New WebClient().DownloadData(CStr(kv.Value)), DirectCast(kv.Value(1), Byte()))
+                    Dim bytes = If(TypeOf kv.Value Is String, File.ReadAllBytes(Path.Combine(data, New Uri(CStr(kv.Value)).LocalPath.TrimStart("/"c))), DirectCast(kv.Value(1), Byte())) ' a URL of this CDN
                     File.WriteAllBytes(Path.Combine(sdir, Path.GetFileName(name)), bytes)
                     saved.Add(New With {.filename = name, .fileid = NewId(), .filesize = bytes.Length})
                 Next

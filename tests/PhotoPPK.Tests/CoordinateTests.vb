@@ -7,23 +7,35 @@ Imports System.Text.RegularExpressions
 ' Coordinate systems and geoids (issue 5): CS_form as the program opens it, then the program's conversions.
 ' Expected values are from PROJ's cs2cs with the same definitions.
 Public Class CoordinateTests
-    Implements IClassFixture(Of StandInService)
+    Implements IClassFixture(Of StandInService), IDisposable
     Private ReadOnly standIn As StandInService
     Const Lon = 151.2093, Lat = -33.8688
 
+    Private Shared started As Boolean
+
     Public Sub New(fixture As StandInService)
         standIn = fixture
-        Start()
+        If Not started Then Start()
+        started = True
     End Sub
 
     ' The program's start: a fresh Form1 (its Load fills the pickers and resets the coordinate system).
     Private Shared Sub Start()
-        Ui.Reset()
         Ui.Run(Sub()
                    With My.MyProject.Forms
                        .Form1 = Nothing : .CS_form = Nothing : .geoid_form = Nothing : .Projections_form = Nothing : .Base_station_frm = Nothing : .geotg_form = Nothing
                        .Form1.Show()
                    End With
+               End Sub)
+    End Sub
+
+    ' Back to WGS84 with ellipsoidal heights, no base datum, for the tests that follow.
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Ui.Reset()
+        Ui.Run(Sub()
+                   Fs.CS_form.ResetCoordinateSystem()
+                   Fs.CS_form.datum_list.SelectedIndex = 0
+                   Fs.Base_station_frm.datum = Nothing
                End Sub)
     End Sub
 
@@ -231,7 +243,8 @@ Public Class CoordinateTests
             ' N = 20 + 2 * 1.2093 - 4 * 0.8688 = 18.9434 (bilinear on a plane is exact)
             Assert.Equal({Lat, Lon, 31.057}, {CDbl(row(3)), CDbl(row(4)), CDbl(row(5))})
         Finally
-            Directory.Delete("Geoids", True)
+            Ui.Run(Sub() My.MyProject.Forms.geotg_form = Nothing)
+            If Directory.Exists("Geoids") Then Directory.Delete("Geoids", True)
         End Try
     End Sub
 
@@ -253,7 +266,7 @@ Public Class CoordinateTests
                        Assert.Equal(-1.0, Fs.Form1.coords_to_wgs(152.4, Lat, 10)(0))
                    End Sub)
         Finally
-            Directory.Delete("Geoids", True)
+            If Directory.Exists("Geoids") Then Directory.Delete("Geoids", True)
         End Try
     End Sub
 

@@ -1,143 +1,371 @@
+Imports System.Globalization
 Imports System.IO
-Imports System.Reflection
+
+' Issue 4: step 5 and the geotag screen on a gnss-sim flight processed from the program's start (steps 1-4 through
+' the Ppk helpers); each test opens the photo folder through OpenImageFolder and leaves by "<< Back to Processing".
+Public Class ProcessedFlight
+    Implements IDisposable
+    Public ReadOnly Service As New StandInService()
+    Public ReadOnly Flight As New TestFlight()
+    Public ReadOnly Main As Form1
+    Public ReadOnly Photos As String = Path.Combine(Flight.Folder, "100_0001")
+
+    Public Sub New()
+        Main = Start()
+        ImportLog(Main, Flight.RoverObs)
+        Ui.Answer("BaseStationCoordinateSystemPrompt", Sub(p) p.DialogResult = DialogResult.No)
+        ImportBase(Main, Flight.BaseObs, Sub(b) b.rnx_hdr_projected.Checked = True)
+        Ui.Run(Sub() Main.ProcessButton.PerformClick())
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Flight.Dispose()
+        Service.Dispose()
+    End Sub
+End Class
 
 Public Class GeotagTests
-    Implements IClassFixture(Of StandInService)
+    Implements IClassFixture(Of ProcessedFlight)
+    Private ReadOnly fx As ProcessedFlight, f As Form1, inv As CultureInfo = CultureInfo.InvariantCulture
+    Private g As geotg_form
 
-    Shared Sub Log(s As String)
-        File.AppendAllText("/tmp/photo2t/log.txt", s & vbLf)
+    Public Sub New(fixture As ProcessedFlight)
+        fx = fixture
+        f = fixture.Main
     End Sub
 
-    Shared Sub AnswerFile(ParamArray paths As String())
-        Ui.Answer("DialogForm", Sub(f)
-                                    Dim fd = f.GetType().GetField("owner", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(f)
-                                    Log("dialog owner " & fd.GetType().Name)
-                                    If TypeOf fd Is FolderBrowserDialog Then
-                                        CType(fd, FolderBrowserDialog).SelectedPath = paths(0)
-                                        f.DialogResult = DialogResult.OK
-                                        Return
-                                    End If
-                                    Dim box = CType(GetType(FileDialog).GetField("fileNameComboBox", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(fd), ComboBox)
-                                    box.Text = If(paths.Length = 1, paths(0), String.Join(" ", paths.Select(Function(p) """" & p & """")))
-                                    CType(GetType(FileDialog).GetField("openSaveButton", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(fd), Button).PerformClick()
+    ' Step 5 on this folder (the reuse question is answered No); waits for the geotag screen unless a refusal is expected.
+    Private Sub Open(Optional folder As String = Nothing, Optional refused As String = Nothing)
+        Ui.Reset()
+        Ui.Answer("DialogForm", Sub(d)
+                                    CType(Priv(d, "owner"), FolderBrowserDialog).SelectedPath = If(folder, fx.Photos)
+                                    d.DialogResult = DialogResult.OK
                                 End Sub)
+        ClickLater(f.OpenImageFolderButton)
+        If refused IsNot Nothing Then WaitFor(Function() Saw(refused)) : Return
+        WaitFor(Function()
+                    g = My.MyProject.Forms.geotg_form
+                    Return g.Visible AndAlso g.DataGridView2.RowCount > 0 AndAlso g.DataGridView2(3, 0).Value IsNot Nothing
+                End Function)
     End Sub
 
-    Shared Sub ClickLater(c As Control)
-        Ui.Run(Sub() c.BeginInvoke(Sub() GetType(Control).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {EventArgs.Empty})))
+    Private Sub Back()
+        Ui.Run(Sub() Click(g.Button1))
+        WaitFor(Function() Not g.Visible)
     End Sub
 
-    Shared Sub WaitFor(cond As Func(Of Boolean), Optional seconds As Integer = 60)
-        Dim until = Date.Now.AddSeconds(seconds)
-        Dim ok = False
-        Do
-            Ui.Run(Sub() ok = cond())
-            If ok Then Return
-            Threading.Thread.Sleep(100)
-        Loop While Date.Now < until
-        Throw New TimeoutException(String.Join("|", Ui.Shown))
-    End Sub
+    ' Grid cell as a number; processed camera i of Form1 as lat, lon, h, accuracy.
+    Private Function Cell(c As Integer, r As Integer) As Double
+        Dim v As Double
+        Ui.Run(Sub() v = Convert.ToDouble(g.DataGridView2(c, r).Value, inv))
+        Return v
+    End Function
 
-    Shared Sub Click(c As Control)
-        Ui.Run(Sub() GetType(Control).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {EventArgs.Empty}))
+    Private Function Names() As String()
+        Dim n As String() = Nothing
+        Ui.Run(Sub() n = g.DataGridView2.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(0).Value)).ToArray())
+        Return n
+    End Function
+
+    ' A copy of the photos (by number, keeping their capture times) under new names, in a new folder.
+    Private Function CopyPhotos(name As String, numbers As IEnumerable(Of Integer), rename As Func(Of Integer, String)) As String
+        Dim d = Path.Combine(fx.Flight.Folder, name)
+        Directory.CreateDirectory(d)
+        For Each k In numbers
+            Dim src = Path.Combine(fx.Photos, $"DJI_{k:0000}.JPG"), dst = Path.Combine(d, rename(k))
+            File.Copy(src, dst, True)
+            File.SetLastWriteTime(dst, File.GetLastWriteTime(src))
+        Next
+        Return d
+    End Function
+
+    Private Sub Near(expected As Double, actual As Double, tol As Double, what As String)
+        Assert.True(Math.Abs(expected - actual) <= tol, $"{what}: expected {expected}, got {actual}")
     End Sub
 
     <Fact>
-    Public Sub Explore()
-        Using fl As New TestFlight()
-            Dim f As Form1 = Nothing, b As Base_station_frm = Nothing, g As geotg_form = Nothing
-            Ui.Run(Sub()
-                       f = My.MyProject.Forms.Form1
-                       f.Show()
-                       b = My.MyProject.Forms.Base_station_frm
-                   End Sub)
-            AnswerFile(fl.RoverObs)
-            Ui.Run(Sub() f.ImportLogButton.PerformClick())
-            ClickLater(f.ImportBaseButton)
-            WaitFor(Function() b.Visible)
-            Ui.Run(Sub() b.rinex_radio.Checked = True)
-            AnswerFile(fl.BaseObs)
-            ClickLater(b.OpenBase)
-            WaitFor(Function() b.BaseLog.Text <> "" AndAlso Not b.PictureBox1.Visible)
-            Threading.Thread.Sleep(2000)
-            Ui.Answer("BaseStationCoordinateSystemPrompt", Sub(p) p.DialogResult = DialogResult.No)
-            Ui.Run(Sub() b.rnx_hdr_projected.Checked = True)
-            ClickLater(b.Ok_btn)
-            WaitFor(Function() Not b.Visible)
-            Ui.Run(Sub() f.ProcessButton.PerformClick())
-            Ui.Run(Sub() Log($"rows={f.DataGridView1.Rows.Count} shown={String.Join("|", Ui.Shown)}"))
-            Ui.Reset()
-            AnswerFile(Path.Combine(fl.Folder, "100_0001"))
-            ClickLater(f.OpenImageFolderButton)
-            WaitFor(Function()
-                        g = My.MyProject.Forms.geotg_form
-                        Return g.Visible
-                    End Function, 120)
-            Threading.Thread.Sleep(3000)
-            Ui.Run(Sub()
-                       Log($"shown={String.Join("|", Ui.Shown)} lbl={g.geotag_label.Text} / {g.geotag_lbl2.Text}")
-                       For Each r As DataGridViewRow In g.DataGridView2.Rows
-                           Log(String.Join(" ", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) CStr(c.FormattedValue))))
-                       Next
-                   End Sub)
-            Ui.Reset()
-            For Each pb In {g.imu_info, g.reproj_info, g.csv_info, g.chkpoints_info, g.geotag_info, g.mapper_info}
-                Click(pb)
+    Public Sub OpenImageFolderShowsOnePhotoPerEventAtItsProcessedPosition()
+        Open()
+        Try
+            Dim cams = Cameras(f), truth = fx.Flight.Truth()
+            Assert.Equal(truth.Select(Function(t) t("photo")), Names())
+            For i = 0 To 7
+                For c = 0 To 3
+                    Near(cams(i)(c), Cell(3 + c, i), 0.000000005, $"row {i} column {3 + c}")
+                Next
+                Dim m = Miss({Cell(3, i), Cell(4, i), Cell(5, i)}, truth(i))
+                Assert.True(m(0) < 0.03 AndAlso m(1) < 0.05, $"photo {i + 1} is {m(0):F3} m / {m(1):F3} m off")
+                Near(CDbl(truth(i)("yaw")), Cell(8, i), 0.001, "EXIF yaw")
             Next
-            Click(g.geotag_lbl2)
-            Log("info: " & String.Join(" | ", Ui.Shown))
-            Ui.Reset()
-            Dim outp = Path.Combine(fl.Folder, "out")
-            Directory.CreateDirectory(outp)
-            Ui.Answer("separtor_form", Sub(d) d.DialogResult = DialogResult.OK)
-            AnswerFile(Path.Combine(outp, "cams.csv"))
-            Click(g.export)
-            Log("export: " & String.Join(" | ", Ui.Shown))
-            For Each fn In Directory.GetFiles(outp)
-                Log("== " & fn) : Log(File.ReadAllText(fn))
+            Ui.Run(Sub()
+                       Assert.Equal(f.eventEpochs.Cast(Of Object), geotg_form.tsg.Cast(Of Object))
+                       Assert.Equal("Coordinate System : WGS84 Latitude/Longitude", g.geotag_label.Text)
+                       Assert.True(g.geotag.Enabled AndAlso g.export.Enabled)
+                   End Sub)
+        Finally
+            Back()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub FewerPhotosThanEventsAreMatchedToTheirEventsByExposureTime()
+        Open(CopyPhotos("seven", {1, 2, 4, 5, 6, 7, 8}, Function(k) $"DJI_{k:0000}.JPG"))
+        Try
+            Assert.True(Saw("The number of photos (7) does not match the number of GPS events (8)"))
+            Assert.Equal({"DJI_0001.JPG", "DJI_0002.JPG", "DJI_0004.JPG", "DJI_0005.JPG", "DJI_0006.JPG", "DJI_0007.JPG", "DJI_0008.JPG"}, Names())
+            Dim cams = Cameras(f)
+            Near(cams(3)(0), Cell(3, 2), 0.000000005, "latitude of DJI_0004")
+            Near(cams(3)(1), Cell(4, 2), 0.000000005, "longitude of DJI_0004")
+            Ui.Run(Sub() Assert.Equal({0, 1, 3, 4, 5, 6, 7}, f.photoEventIndex))
+        Finally
+            Back()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ImuTextFileMovesEachCameraByTheLeverArmAndIsRefusedForDji()
+        Open()
+        Dim saved As ArrayList = Nothing, before = Enumerable.Range(0, 8).Select(Function(i) {Cell(3, i), Cell(4, i), Cell(5, i)}).ToList()
+        Try
+            Ui.Run(Sub() Click(g.IMU_Button))
+            Assert.True(Saw("IMU corrections already applied."))
+            ' As processing with a non-DJI camera leaves it, with a 0.5 m lever arm (as a settings file sets it).
+            Ui.Run(Sub()
+                       saved = CType(f.coords_geo.Clone(), ArrayList)
+                       f.dj = False
+                       Form1.x_lev = 0.3 : Form1.y_lev = 0.4 : Form1.rh = 0.2
+                   End Sub)
+            Dim imu = Path.Combine(fx.Flight.Folder, "imu.txt")
+            File.WriteAllLines(imu, Enumerable.Range(1, 8).Select(Function(i) $"{i} -33.8 151.2 130 0 0 {i * 40}"))
+            Ui.Answer("DialogForm", Sub(d)
+                                        Dim fd = CType(Priv(d, "owner"), FileDialog)
+                                        fd.FilterIndex = 3
+                                        CType(Priv(fd, "fileNameComboBox"), ComboBox).Text = imu
+                                        CType(Priv(fd, "openSaveButton"), Button).PerformClick()
+                                    End Sub)
+            Ui.Run(Sub() Click(g.IMU_Button))
+            WaitFor(Function() CStr(g.IMU_Button.Tag) = "1" AndAlso g.imu_panel.Enabled AndAlso Not g.PictureBox8.Visible)
+            Assert.True(Saw("Successfully applied the IMU corrections."))
+            For i = 0 To 7
+                Dim dn = (Cell(3, i) - before(i)(0)) * 110925, de = (Cell(4, i) - before(i)(1)) * 92440
+                Near(0.5, Math.Sqrt(dn * dn + de * de), 0.01, $"shift of camera {i + 1}")
+                Near(before(i)(2), Cell(5, i), 0.0015, $"height of camera {i + 1}")
             Next
-            Ui.Reset()
-            Ui.Run(Sub() g.DataGridView2(7, 1).Value = True)
-            Ui.Answer("separtor_form", Sub(d) d.DialogResult = DialogResult.OK)
+        Finally
+            Ui.Run(Sub()
+                       If saved IsNot Nothing Then f.coords_geo = saved
+                       Form1.x_lev = 0 : Form1.y_lev = 0 : Form1.rh = 0
+                       g.IMU_Button.Tag = "0"
+                   End Sub)
+            Back()
+        End Try
+    End Sub
+
+    ' CS_form opened by reproject_btn: the chosen system is applied and the grid reprojected.
+    Private Sub Reproject(choose As Action(Of CS_form), done As Func(Of Boolean))
+        Ui.Answer("CS_form", Sub(d)
+                                 choose(CType(d, CS_form))
+                                 CType(d, CS_form).Button7.PerformClick()
+                             End Sub)
+        Ui.Run(Sub() Click(g.reproject_btn))
+        WaitFor(Function() g.imu_panel.Enabled AndAlso done())
+    End Sub
+
+    <Fact>
+    Public Sub ReprojectShowsTheGridInTheChosenSystemAndGeotaggingThenIsRefused()
+        Open()
+        Dim lat = Cell(3, 0)
+        Try
+            Reproject(Sub(c)
+                          c.epsg_radio.Checked = True
+                          c.epsg_text.Text = "32756"
+                      End Sub, Function() CDbl(g.DataGridView2(3, 7).Value) > 1000000)
+            ' UTM 56S of the cameras' true positions (cs2cs EPSG:4326 EPSG:32756): events 1 and 8.
+            Near(6252181.852, Cell(3, 0), 0.03, "northing 1") : Near(334788.177, Cell(4, 0), 0.03, "easting 1")
+            Near(6252206.844, Cell(3, 7), 0.03, "northing 8") : Near(334787.88, Cell(4, 7), 0.03, "easting 8")
+            Ui.Run(Sub()
+                       Assert.Contains("EPSG:32756", g.geotag_label.Text)
+                       Click(g.geotag)
+                   End Sub)
+            Assert.True(Saw("Geotagging only enabled for geographic coordinates."))
+        Finally
+            Reproject(Sub(c) c.geographic_radio.Checked = True, Function() CDbl(g.DataGridView2(3, 7).Value) < 0)
+            Near(lat, Cell(3, 0), 0.000000005, "latitude back in WGS84")
+            Back()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ExportWritesTheProcessedCoordinatesAndTheInfoReport()
+        Open()
+        Dim file = Path.Combine(fx.Flight.Folder, "cams.txt")
+        Try
+            Ui.Answer("separtor_form", Sub(d)
+                                           CType(Priv(d, "fmt"), ComboBox).SelectedItem = "TXT"
+                                           CType(Priv(d, "sep"), ComboBox).SelectedItem = "Semicolon"
+                                           d.DialogResult = DialogResult.OK
+                                       End Sub)
+            AnswerFile(file)
+            Ui.Run(Sub() Click(g.export))
+            Dim lines = IO.File.ReadAllLines(file), cams = Cameras(f)
+            Assert.Equal(8, lines.Length)
+            For i = 0 To 7
+                Dim p = lines(i).Split(";"c)
+                Assert.Equal($"DJI_{i + 1:0000}.JPG", p(0))
+                For c = 0 To 3
+                    Near(cams(i)(c), Double.Parse(p(c + 1), inv), 0.000000005, $"line {i + 1} field {c + 1}")
+                Next
+            Next
+            Dim info = IO.File.ReadAllText(Path.Combine(fx.Flight.Folder, "cams_info.txt"))
+            Assert.Contains("Base station Log File: " & fx.Flight.BaseObs, info)
+            Assert.Contains("Image_Name Lat Long Elevation", info)
+            Assert.Contains(lines(0).Split(";"c)(0) & ";" & lines(0).Split(";"c)(1), info)
+        Finally
+            Back()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub GroundTargetsAreExportedAtTheGroundBelowTheCamera()
+        Open()
+        Dim file = Path.Combine(fx.Flight.Folder, "gcp.csv")
+        Try
+            Ui.Run(Sub() Click(g.exportgroundphotos))
+            Assert.True(Saw("Please check one or more photos as ground targets"))
+            Ui.Run(Sub() g.DataGridView2(7, 2).Value = True)
             Ui.Answer("CameraGroundHeight", Sub(d)
                                                 CType(d, CameraGroundHeight).CameraToGroundHeightTextBox.Text = "1.5"
                                                 d.DialogResult = DialogResult.OK
                                             End Sub)
-            AnswerFile(Path.Combine(outp, "gcp.txt"))
-            Click(g.exportgroundphotos)
-            Log("ground: " & String.Join(" | ", Ui.Shown))
-            Log(File.ReadAllText(Path.Combine(outp, "gcp.txt")))
-            Ui.Reset()
-            AnswerFile(Path.Combine(outp, "cams.kml"))
-            Click(g.export_to_kml_btn)
-            Log("kml: " & String.Join(" | ", Ui.Shown))
-            Log(File.ReadAllText(Path.Combine(outp, "cams.kml")))
-            Ui.Reset()
-            Click(g.geotag)
-            Log("geotag: " & String.Join(" | ", Ui.Shown))
-            Dim et = Process.Start(New ProcessStartInfo("exiftool", $"-n -csv -GPSLatitude -GPSLongitude -GPSAltitude -XMP:all ""{Path.Combine(fl.Folder, "100_0001")}""") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-            Log(et.StandardOutput.ReadToEnd())
-            Ui.Reset()
-            Ui.Answer("CS_form", Sub(d)
-                                     Dim c = CType(d, CS_form)
-                                     c.epsg_radio.Checked = True
-                                     c.epsg_text.Text = "32756"
-                                     c.Button7.PerformClick()
-                                 End Sub)
-            Click(g.reproject_btn)
-            Threading.Thread.Sleep(3000)
+            Ui.Answer("separtor_form", Sub(d) d.DialogResult = DialogResult.OK)
+            AnswerFile(file)
+            Ui.Run(Sub() Click(g.exportgroundphotos))
+            Dim p = IO.File.ReadAllLines(file).Single().Split(","c)
+            Assert.Equal("0003", p(0))
+            Near(Cell(3, 2), Double.Parse(p(1), inv), 0.00000005, "latitude")
+            Near(Cell(4, 2), Double.Parse(p(2), inv), 0.00000005, "longitude")
+            Near(Math.Round(Cell(5, 2), 2) - 1.5, Double.Parse(p(3), inv), 0.0005, "ground height")
+        Finally
+            Back()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub GeotagWritesTheProcessedPositionsIntoThePhotos()
+        Open()
+        Try
+            Ui.Run(Sub() Click(g.geotag))
+            Assert.True(Saw("Processing is finished."))
+            Dim et = Process.Start(New ProcessStartInfo("exiftool", $"-n -csv -GPSLatitude -GPSLongitude -GPSAltitude -XMP-exif:GPSLatitude -XMP-drone-dji:AbsoluteAltitude -XMP-drone-dji:RtkStdLat -XMP-Camera:GPSXYAccuracy ""{fx.Photos}""") With {
+                .UseShellExecute = False, .RedirectStandardOutput = True})
+            Dim rows = et.StandardOutput.ReadToEnd().Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Skip(1).Select(Function(l) l.Split(","c)).OrderBy(Function(r) r(0)).ToList()
+            et.WaitForExit()
+            Assert.Equal(8, rows.Count)
+            For i = 0 To 7
+                Dim r = rows(i).Skip(1).Select(Function(v) Double.Parse(v, inv)).ToArray()
+                Near(Cell(3, i), r(0), 0.00000002, "GPSLatitude") : Near(Cell(4, i), r(1), 0.00000002, "GPSLongitude")
+                Near(Cell(5, i), r(2), 0.0005, "GPSAltitude") : Near(Cell(3, i), r(3), 0.00000002, "XMP GPSLatitude")
+                Near(Cell(5, i), r(4), 0.005, "AbsoluteAltitude")
+                Assert.Equal({Cell(6, i), Cell(6, i)}, {r(5), r(6)})
+            Next
+        Finally
+            Back()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub KmlHasOnePlacemarkPerPhotoAtItsLongitudeAndLatitude()
+        Open()
+        Dim file = Path.Combine(fx.Flight.Folder, "cams.kml")
+        Try
+            AnswerFile(file)
+            Ui.Run(Sub() Click(g.export_to_kml_btn))
+            Dim k As XNamespace = "http://www.opengis.net/kml/2.2"
+            Dim marks = XDocument.Load(file).Descendants(k + "Placemark").ToList()
+            Assert.Equal(Names(), marks.Select(Function(m) m.Element(k + "name").Value))
+            For i = 0 To 7
+                Assert.Equal({Cell(4, i), Cell(3, i), Cell(5, i)}, marks(i).Descendants(k + "coordinates").Single().Value.Split(","c).Select(Function(v) Double.Parse(v, inv)))
+            Next
+        Finally
+            Back()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub InfoIconsShowTheirHelpAndBackReturnsToProcessing()
+        Open()
+        Ui.Run(Sub()
+                   For Each pb In {g.imu_info, g.reproj_info, g.csv_info, g.chkpoints_info, g.geotag_info, g.mapper_info}
+                       Click(pb)
+                   Next
+               End Sub)
+        For Each t In {"External IMU data", "Change the coordinate system", "comma separated CSV", "collect check points", "photo's header EXIF", "to a KML file"}
+            Assert.True(Saw(t), t)
+        Next
+        Back()
+        Ui.Run(Sub() Assert.True(f.Visible AndAlso f.OpenImageFolderButton.IconToggled))
+    End Sub
+
+    ' Same photo count as events: a photo named in the marker file goes to that event, the others in capture order;
+    ' fewer photos go by exposure time, and are refused when no clock offset puts every photo on its own event.
+    <Theory, InlineData("order"), InlineData("name"), InlineData("time")>
+    Public Sub PhotosPairWithEventsByNameElseCaptureOrderElseExposureTime(rule As String)
+        Dim refs As Object() = Nothing
+        Ui.Run(Sub() refs = f.marks_offset.Cast(Of Object()).Select(Function(m) m(6)).ToArray())
+        Try
+            Select Case rule
+                Case "order" ' names sort opposite to capture time
+                    Open(CopyPhotos(rule, Enumerable.Range(1, 8), Function(k) $"IMG_{9 - k}.JPG"))
+                    Assert.Equal(Enumerable.Range(1, 8).Select(Function(k) $"IMG_{9 - k}.JPG"), Names())
+                Case "name" ' the marker file names each event's photo, in reverse capture order
+                    Dim d = CopyPhotos(rule, Enumerable.Range(1, 8), Function(k) $"M_X_{k:0000}_V.JPG")
+                    Ui.Run(Sub()
+                               For j = 0 To 7
+                                   CType(f.marks_offset(j), Object())(6) = $"{8 - j:0000}_V"
+                               Next
+                           End Sub)
+                    Open(d)
+                    Assert.Equal(Enumerable.Range(0, 8).Select(Function(j) $"M_X_{8 - j:0000}_V.JPG"), Names())
+                Case "time" ' photo 5 was exposed 1 s later than its event
+                    Dim d = CopyPhotos(rule, {1, 2, 3, 5, 6}, Function(k) $"DJI_{k:0000}.JPG")
+                    Dim p = Path.Combine(d, "DJI_0005.JPG")
+                    Process.Start(New ProcessStartInfo("exiftool", $"-overwrite_original -XMP-drone-dji:UTCAtExposure=""2026:03:02 01:00:47.256253"" ""{p}""") With {.UseShellExecute = False}).WaitForExit()
+                    Open(d, "Number of selected photos(5) does not match with the number of GPS events(8)")
+                    Return
+            End Select
+            Back()
+        Finally
             Ui.Run(Sub()
-                       Log($"reproj shown={String.Join("|", Ui.Shown)} lbl={g.geotag_label.Text} / {g.geotag_lbl2.Text} proj={Form1.Projection} custom={Form1.Custom_CS}")
-                       For Each r As DataGridViewRow In g.DataGridView2.Rows
-                           Log(String.Join(" ", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) CStr(c.FormattedValue))))
+                       For j = 0 To 7
+                           CType(f.marks_offset(j), Object())(6) = refs(j)
                        Next
                    End Sub)
-            Ui.Reset()
-            Click(g.geotag)
-            Log("geotag2: " & String.Join(" | ", Ui.Shown))
-            Click(g.Button1)
-            WaitFor(Function() Not g.Visible)
-            Log("back ok")
-        End Using
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ExposureOffsetMovesAPositionAlongTheFlight()
+        Dim cams = Cameras(f)
+        Ui.Run(Sub()
+                   Dim dt = f.eventEpochs(1) - f.eventEpochs(0)
+                   Dim v = {cams(0)(0).ToString("F8", inv), cams(0)(1).ToString("F8", inv), cams(0)(2).ToString("F3", inv)}
+                   ' The first two events lie on one straight line flown at constant speed.
+                   Dim s = f.ShiftForExposureOffset(v, 0, dt)
+                   Near(cams(1)(0), Double.Parse(s(0), inv), 0.000001, "latitude") : Near(cams(1)(1), Double.Parse(s(1), inv), 0.000001, "longitude")
+                   Near(cams(1)(2), Double.Parse(s(2), inv), 0.1, "height")
+                   Assert.Same(v, f.ShiftForExposureOffset(v, 0, 0.0))
+                   Assert.Same(v, f.ShiftForExposureOffset(v, 8, dt))
+                   Dim saved = f.msExifData
+                   f.msExifData = New Dictionary(Of String, String()) From {{"a.JPG", {"2026:03:02 01:00:19.37"}}, {"a_MS.TIF", {"2026:3:2 1:0:19.42"}}, {"b.TIF", {"19.42"}}}
+                   Near(0.05, f.MsExposureOffsetSeconds("a.JPG", "a_MS.TIF"), 0.000001, "offset")
+                   Assert.Equal(0.0, f.MsExposureOffsetSeconds("a.JPG", "b.TIF"))
+                   Assert.Equal(0.0, f.MsExposureOffsetSeconds("a.JPG", "c.TIF"))
+                   f.msExifData = saved
+               End Sub)
+    End Sub
+
+    <Theory, InlineData("1/4", "0.25"), InlineData("-181/2", "-90.5"), InlineData("-", "-"), InlineData("12.5", "12.5"), InlineData("", "")>
+    Public Sub EvalRationalReadsExiftoolRationals(text As String, expected As String)
+        Assert.Equal(expected, geotg_form.EvalRational(text))
     End Sub
 End Class

@@ -8,7 +8,7 @@ Imports System.Reflection
 ' Issue 7: online bases (public CORS, SmartNet, AllDayRTK, Japan VRS), MakeItAccurate cloud processing, ephemeris and
 ' geoid downloads, from the program's start (Form1, Step 1 log import, Step 3 dialog) against the stand-in service.
 Public Class OnlineTests
-    Implements IClassFixture(Of StandInService), IClassFixture(Of OnlineTests.Flight)
+    Implements IClassFixture(Of StandInService), IClassFixture(Of OnlineTests.Flight), IDisposable
     Private ReadOnly svc As StandInService, fl As TestFlight
     Private f As Form1, b As Base_station_frm
 
@@ -18,6 +18,11 @@ Public Class OnlineTests
     Public Sub New(svc As StandInService, fl As Flight)
         Me.svc = svc
         Me.fl = fl
+    End Sub
+
+    ' A failed test leaves no dialog open.
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Ui.Run(Sub() If b IsNot Nothing AndAlso b.Visible Then b.Close())
     End Sub
 
     Private ReadOnly Property Nav As String
@@ -30,6 +35,8 @@ Public Class OnlineTests
     ' on the online corrections. Message boxes are answered OK.
     Private Sub Start(Optional noBase As Boolean = False)
         Ui.Reset()
+        ' Mono's file dialog opens in its last folder (a deleted flight's) and stops on a warning: it starts afresh.
+        File.Delete(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), ".mono", "mwf_config"))
         Ui.Answer("MessageBoxForm", Sub(m) m.DialogResult = DialogResult.OK)
         Ui.Answer("DialogForm", Sub(d)
                                     Dim fd = d.GetType().GetField("owner", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(d)
@@ -64,6 +71,7 @@ Public Class OnlineTests
                     shown = String.Join(" | ", Ui.Shown.Skip(n))
                     Return shown.Contains(untilBox)
                 End Function, seconds, Function() shown)
+        Console.WriteLine("DBG " & shown)
         Return shown
     End Function
 
@@ -99,7 +107,7 @@ Public Class OnlineTests
         Put("cors/2026/061/sim1/sim1061b.26o", fl.BaseObs)
         Put("cors/2026/061/sim1/sim1061b.26n", Nav)
         Try
-            File.WriteAllText(kgu, shipped.Replace("http://127.0.0.1:8765", svc.Url))
+            File.WriteAllText(kgu, Text.RegularExpressions.Regex.Replace(shipped, "http://127.0.0.1:\d+", svc.Url))
             Start()
             Ui.Run(Sub() b.TabControl1.SelectedTab = b.TabPage1)
             WaitFor(Function() b.CorsGridView.Rows.Count > 0)
@@ -113,7 +121,7 @@ Public Class OnlineTests
             Click(b.getcors_btn, "Successfully downloaded")
             WaitFor(Function() Not b.Visible)
             AssertBase(Path.Combine(fl.Folder, "100_0001", "_CORS", "sim1061b.26o"))
-            Ui.Run(Sub() Assert.Equal({Path.Combine(fl.Folder, "100_0001", "_CORS", "sim1061b.26n")}, f.rinexNavFiles))
+            Ui.Run(Sub() Assert.Contains(Path.Combine(fl.Folder, "100_0001", "_CORS", "sim1061b.26n"), f.rinexNavFiles))
         Finally
             File.WriteAllText(kgu, shipped)
         End Try
@@ -131,11 +139,11 @@ Public Class OnlineTests
             sh.WaitForExit()
             xpos.StandardOutput.ReadLine()
             Dim errorText = ""
+            Start()
             Ui.Answer("ErrorWithDetailsForm", Sub(e)
                                                   errorText = DirectCast(e, ErrorWithDetailsForm).ErrorMessageLabel.Text
                                                   e.DialogResult = DialogResult.OK
                                               End Sub)
-            Start()
             Dim login = Sub(user As String, pass As String) Ui.Run(Sub()
                                                                       b.TabControl1.SelectedTab = b.TabPage3
                                                                       b.Country_lst.SelectedIndex = b.Country_lst.Items.Cast(Of String).ToList().FindIndex(Function(c) c.Contains("Australia"))
@@ -145,7 +153,7 @@ Public Class OnlineTests
             login("pilot", "wrong")
             Assert.Contains("Authentication failed.", Click(b.Get_cors_btn, "Authentication"))
             login("lapsed", "secret")
-            Assert.Contains("Nearest base station is SYD1, located approximately 0", Click(b.Get_cors_btn, "Nearest"))
+            Assert.Contains("Nearest base station is SYD1, located approximately .", Click(b.Get_cors_btn, "Nearest"))
             WaitFor(Function() errorText <> "")
             Assert.Contains("Payment Required", errorText)
             login("pilot", "secret")

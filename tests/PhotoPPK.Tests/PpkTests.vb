@@ -1,31 +1,56 @@
 Imports System.IO
 Imports System.Reflection
 
-Public Class PpkTests
-    Implements IClassFixture(Of StandInService)
+' Issue 3: the PPK workflow from the main window (import log, timestamps, base, process, results, preferences)
+' on flights made by gnss-sim, click by click from the program's start.
+Public Module Ppk
+    Private Const Any = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
 
-    Shared Sub Log(s As String)
-        File.AppendAllText("/tmp/ppk2x/log.txt", s & vbLf)
-    End Sub
+    Public Function Priv(o As Object, name As String) As Object
+        Dim t = o.GetType()
+        Do
+            Dim fi = t.GetField(name, Any)
+            If fi IsNot Nothing Then Return fi.GetValue(o)
+            Dim pi = t.GetProperty(name, Any)
+            If pi IsNot Nothing Then Return pi.GetValue(o)
+            t = t.BaseType
+        Loop
+    End Function
 
-    ' Answers the next Mono file dialog (CommonDialog's DialogForm) with these paths.
-    Shared Sub AnswerFile(ParamArray paths As String())
-        Ui.Answer("DialogForm", Sub(f)
-                                    Dim fd = f.GetType().GetField("owner", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(f)
-                                    Dim box = CType(GetType(FileDialog).GetField("fileNameComboBox", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(fd), ComboBox)
-                                    box.Text = If(paths.Length = 1, paths(0), String.Join(" ", paths.Select(Function(p) """" & p & """")))
-                                    CType(GetType(FileDialog).GetField("openSaveButton", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(fd), Button).PerformClick()
+    ' The program started afresh: new default forms, Form1 shown (its Load runs).
+    Public Function Start() As Form1
+        Ui.Reset()
+        Dim f As Form1 = Nothing
+        Ui.Run(Sub()
+                   With My.MyProject.Forms
+                       .Form1 = Nothing : .Base_station_frm = Nothing : .CS_form = Nothing : .Camera_form = Nothing : .geotg_form = Nothing
+                       f = .Form1
+                   End With
+                   f.Show()
+               End Sub)
+        Return f
+    End Function
+
+    ' Answers Mono's file dialogs (CommonDialog's DialogForm) with these paths, typed in the name box and confirmed.
+    Public Sub AnswerFile(ParamArray paths As String())
+        Ui.Answer("DialogForm", Sub(d)
+                                    Dim fd = Priv(d, "owner")
+                                    CType(Priv(fd, "fileNameComboBox"), ComboBox).Text = String.Join(" ", paths.Select(Function(p) If(paths.Length = 1, p, """" & p & """")))
+                                    d.BeginInvoke(Sub() CType(Priv(fd, "openSaveButton"), Button).PerformClick())
                                 End Sub)
     End Sub
 
-    ' Clicks later on the UI thread, so a dialog the click opens stays open while the test goes on.
-    Shared Sub ClickLater(c As Control)
-        Ui.Run(Sub() c.BeginInvoke(Sub() GetType(Control).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {EventArgs.Empty})))
+    ' Raises c's Click after the current UI work returns, so a dialog it opens stays open while the test goes on.
+    Public Sub ClickLater(c As Control)
+        Ui.Run(Sub() c.BeginInvoke(Sub() Click(c)))
     End Sub
 
-    Shared Sub WaitFor(cond As Func(Of Boolean), Optional seconds As Integer = 60)
-        Dim until = Date.Now.AddSeconds(seconds)
-        Dim ok = False
+    Public Sub Click(c As Control)
+        GetType(Control).GetMethod("OnClick", Any).Invoke(c, {EventArgs.Empty})
+    End Sub
+
+    Public Sub WaitFor(cond As Func(Of Boolean), Optional seconds As Integer = 120)
+        Dim ok = False, until = Date.Now.AddSeconds(seconds)
         Do
             Ui.Run(Sub() ok = cond())
             If ok Then Return
@@ -34,41 +59,150 @@ Public Class PpkTests
         Throw New TimeoutException()
     End Sub
 
-    <Fact>
-    Public Sub Explore()
-        Using fl As New TestFlight()
-            Dim f As Form1 = Nothing, b As Base_station_frm = Nothing
-            Ui.Run(Sub()
-                       f = My.MyProject.Forms.Form1
-                       f.Show()
-                       b = My.MyProject.Forms.Base_station_frm
-                   End Sub)
-            AnswerFile(fl.RoverObs)
-            Ui.Run(Sub() f.ImportLogButton.PerformClick())
-            Ui.Run(Sub() Log($"log={f.AircraftLog.Text} t={f.t_start:o}..{f.t_end:o} int={f.obsInterval} ev={f.eventEpochs.Count} lbl={f.events_label.Text} base={f.ImportBaseButton.Enabled} shown={String.Join("|", Ui.Shown)}"))
-            ClickLater(f.ImportBaseButton)
-            WaitFor(Function() b.Visible)
-            Ui.Run(Sub() b.rinex_radio.Checked = True)
-            AnswerFile(fl.BaseObs)
+    Public Function Saw(text As String) As Boolean
+        Return Ui.Shown.Any(Function(s) s.Contains(text))
+    End Function
+
+    ' Step 1 through ImportLogButton with the flight's rover log.
+    Public Sub ImportLog(f As Form1, log As String)
+        AnswerFile(log)
+        Ui.Run(Sub() f.ImportLogButton.PerformClick())
+    End Sub
+
+    ' Step 3: the base dialog opened from Form1, the base file opened there (rinex mode; no file: standalone mode), set() run, OK clicked.
+    Public Function ImportBase(f As Form1, baseObs As String, Optional [set] As Action(Of Base_station_frm) = Nothing) As Base_station_frm
+        Dim b As Base_station_frm = Nothing
+        Ui.Run(Sub() b = My.MyProject.Forms.Base_station_frm)
+        ClickLater(f.ImportBaseButton)
+        WaitFor(Function() b.Visible)
+        Ui.Run(Sub() If baseObs Is Nothing Then b.single_radio.Checked = True Else b.rinex_radio.Checked = True)
+        If baseObs IsNot Nothing Then
+            AnswerFile(baseObs)
             ClickLater(b.OpenBase)
-            WaitFor(Function() b.BaseLog.Text <> "" AndAlso Not b.PictureBox1.Visible)
-            Threading.Thread.Sleep(2000)
-            Ui.Answer("BaseStationCoordinateSystemPrompt", Sub(p) p.DialogResult = DialogResult.No)
-            Ui.Run(Sub() b.rnx_hdr_projected.Checked = True)
-            Ui.Run(Sub() Log($"base={f.base_rinex} nav={String.Join(",", If(f.rinexNavFiles, {}))} N={b.N_cs.Text} E={b.E_cs.Text} H={b.H_cs.Text} bh={b.BaseHeight.Text} dist={f.BaselineDistanceDescriptionLabel.Text} btime={f.base_time_labl.Text} shown={String.Join("|", Ui.Shown)}"))
-            ClickLater(b.Ok_btn)
-            WaitFor(Function() Not b.Visible)
-            Ui.Run(Sub() Log($"process={f.ProcessButton.Enabled}"))
-            Ui.Run(Sub() f.ProcessButton.PerformClick())
-            Ui.Run(Sub() Log($"rows={f.DataGridView1.Rows.Count} shown={String.Join("|", Ui.Shown)}"))
+            WaitFor(Function() b.BaseLog.Text <> "" AndAlso Not b.PictureBox1.Visible AndAlso b.Cursor <> Cursors.WaitCursor)
+        End If
+        If [set] IsNot Nothing Then Ui.Run(Sub() [set](b))
+        ClickLater(b.Ok_btn)
+        WaitFor(Function() Not b.Visible)
+        Return b
+    End Function
+
+    ' The grid's rows as lat, lon, h, accuracy.
+    Public Function Cameras(f As Form1) As List(Of Double())
+        Dim rows As List(Of Double()) = Nothing
+        Ui.Run(Sub() rows = f.DataGridView1.Rows.Cast(Of DataGridViewRow).Select(Function(r) Enumerable.Range(1, 4).Select(Function(i) CDbl(r.Cells(i).Value)).ToArray()).ToList())
+        Return rows
+    End Function
+
+    ' Horizontal and vertical distance (m) of a grid camera from the generator's camera truth.
+    Public Function Miss(cam As Double(), truth As Dictionary(Of String, String)) As Double()
+        Dim lat = CDbl(truth("cam_lat")), lon = CDbl(truth("cam_lon"))
+        Dim dn = (cam(0) - lat) * 111320, de = (cam(1) - lon) * 111320 * Math.Cos(lat * Math.PI / 180)
+        Return {Math.Sqrt(dn * dn + de * de), Math.Abs(cam(2) - CDbl(truth("cam_h")))}
+    End Function
+End Module
+
+Public Class PpkTests
+    Implements IClassFixture(Of StandInService)
+
+    <Fact>
+    Public Sub ImportBaseFromHeaderAndProcessGivesCamerasNearTruthOnTheMap()
+        Using fl As New TestFlight()
+            Dim f = Start()
+            ImportLog(f, fl.RoverObs)
             Ui.Run(Sub()
-                       For Each r As DataGridViewRow In f.DataGridView1.Rows
-                           Log(String.Join(" ", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) CStr(c.FormattedValue))))
-                       Next
+                       Assert.Equal(New Date(2026, 3, 2, 1, 0, 0), f.t_start)
+                       Assert.Equal(New Date(2026, 3, 2, 1, 2, 0), f.t_end)
+                       Assert.Equal(1, f.obsInterval)
+                       Assert.Equal("8", f.events_label.Text)
+                       Assert.True(f.ImportLogButton.IconToggled AndAlso f.ImportTimestampButton.IconToggled AndAlso f.ImportBaseButton.Enabled)
+                       Assert.True(f.MissionDurationWarningLabel.Visible) ' 2 min < 15 min
                    End Sub)
-            For Each t In fl.Truth()
-                Log(String.Join(" ", t.Select(Function(kv) kv.Key & "=" & kv.Value)))
+            Ui.Answer("BaseStationCoordinateSystemPrompt", Sub(p) p.DialogResult = DialogResult.No) ' WGS84, not GDA2020
+            ImportBase(f, fl.BaseObs, Sub(b) b.rnx_hdr_projected.Checked = True)
+            Ui.Run(Sub()
+                       Dim b = My.MyProject.Forms.Base_station_frm
+                       Assert.Equal({"-33.86000000", "151.21000000", "50.000"}, {b.N_cs.Text, b.E_cs.Text, b.H_cs.Text})
+                       Assert.Equal("0.5 km", f.BaselineDistanceDescriptionLabel.Text)
+                       Assert.False(f.BaselineDistanceWarningLabel.Visible)
+                       Assert.True(f.ProcessButton.Enabled)
+                   End Sub)
+            Ui.Run(Sub() f.ProcessButton.PerformClick())
+            Dim cams = Cameras(f), truth = fl.Truth()
+            Assert.Equal(8, cams.Count)
+            For i = 0 To 7
+                Dim m = Miss(cams(i), truth(i))
+                Assert.True(m(0) < 0.03 AndAlso m(1) < 0.05, $"camera {i + 1} is {m(0):F3} m / {m(1):F3} m off")
             Next
+            Ui.Run(Sub()
+                       Assert.Equal("8 (100%)", f.Fixed03StatLabel.Text)
+                       Dim points = CType(Priv(f.VisualMapControl, "Points"), IList).Cast(Of MapControl.MapPoint).ToList()
+                       Assert.Equal(8, points.Count)
+                       Assert.All(points, Sub(p) Assert.Equal(Color.Green.ToArgb(), p.MarkerColor.ToArgb()))
+                       ' A click on the third row blinks its marker.
+                       f.DataGridView1.CurrentCell = f.DataGridView1(1, 2)
+                       GetType(DataGridView).GetMethod("OnCellClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(f.DataGridView1, {New DataGridViewCellEventArgs(1, 2)})
+                       Assert.True(points(2).Blinking)
+                       ' The flight-path plot starts on the processing output.
+                       Assert.True(File.Exists(Path.Combine(fl.Folder, "100_0001", "_processing", "PPK_Out.pos")))
+                       Click(f.view_graph)
+                       Dim plot = CType(Priv(f, "Plot_Process"), Process)
+                       Assert.False(plot.HasExited)
+                       plot.Kill()
+                   End Sub)
+        End Using
+    End Sub
+
+    <Theory, InlineData(True), InlineData(False)>
+    Public Sub ImportLogOffersSiblingFlightsOfTheMission(together As Boolean)
+        Using fl As New TestFlight(), other As New TestFlight("--seconds 90 --photos 3 --no-jpeg --start 2026-03-02T01:20:00")
+            Directory.Move(Path.Combine(other.Folder, "100_0001"), Path.Combine(fl.Folder, "100_0002"))
+            Dim f = Start()
+            Ui.Answer("MultiFlightPrompt", Sub(p) p.DialogResult = If(together, DialogResult.OK, DialogResult.No))
+            ImportLog(f, fl.RoverObs)
+            Assert.True(Saw("MultiFlightPrompt"))
+            Ui.Run(Sub()
+                       Assert.Equal(If(together, 2, 1), f.flightSet.Flights.Count)
+                       Assert.Equal(If(together, 11, 8), f.eventEpochs.Count)
+                       Assert.Equal(If(together, New Date(2026, 3, 2, 1, 21, 30), New Date(2026, 3, 2, 1, 2, 0)), f.t_end)
+                       Assert.Equal(fl.RoverObs, f.AircraftLog.Text)
+                   End Sub)
+            ' A mission takes its timestamps from each flight's marker file: a manual Step 2 is refused.
+            If together Then ClickLater(f.ImportTimestampButton) : WaitFor(Function() Saw("In a multi-flight mission"))
+        End Using
+    End Sub
+
+    <Theory, InlineData("mrk"), InlineData("json"), InlineData("empty")>
+    Public Sub TimestampFileGivesTheEventsAndOneWithoutEventsIsRefused(kind As String)
+        Using fl As New TestFlight("--seconds 90 --photos 3 --no-jpeg")
+            Dim file = fl.Mrk, t = fl.Truth()
+            If kind = "json" Then
+                file = Path.Combine(fl.Folder, "imagelog.json")
+                IO.File.WriteAllText(file, "{""ImageLog"":[{""trigger_index"":1,""time_utc"":1772413219370210,""lat"":-33.85,""lon"":151.21,""alt"":130,""gps_to_camera_offset"":{""north_m"":0.001,""east_m"":0.002,""down_m"":0.194}}]}")
+            ElseIf kind = "empty" Then
+                IO.File.WriteAllText(file, "")
+            End If
+            Dim f = Start()
+            AnswerFile(file)
+            Ui.Run(Sub() f.ImportTimestampButton.PerformClick())
+            Ui.Run(Sub()
+                       Dim n = If(kind = "mrk", 3, If(kind = "json", 1, 0))
+                       Assert.Equal(n.ToString(), f.events_label.Text)
+                       Assert.Equal(n, f.eventEpochs.Count)
+                       Assert.Equal(n > 0, f.ImportTimestampButton.IconToggled)
+                       If n = 0 Then Return
+                       ' GPS seconds and N/E/V offsets (mm) of the first event; the JSON one is at 2026-03-02 01:00:19.37021 UTC.
+                       Dim e = If(kind = "json", {"2408", "90037.37021", "1", "2", "194"}, {t(0)("gps_week"), t(0)("gps_sow"), t(0)("off_n_mm"), t(0)("off_e_mm"), t(0)("off_v_mm")}).Select(Function(x) CDbl(x)).ToArray()
+                       Assert.Equal(e(0) * 604800 + e(1), f.eventEpochs(0), 2)
+                       Assert.Equal(e.Skip(2), CType(f.marks_offset(0), Object()).Take(3).Select(Function(v) Math.Round(CDbl(v))))
+                   End Sub)
+            If kind <> "empty" Then Return
+            ImportLog(f, fl.RoverObs)
+            ImportBase(f, Nothing)
+            Ui.Answer("MessageBoxForm", Sub(m) m.DialogResult = DialogResult.Cancel)
+            Ui.Run(Sub() f.ProcessButton.PerformClick())
+            Assert.True(Saw("No timestamps detected. Did you complete Step 2?"))
+            Assert.False(Directory.Exists(Path.Combine(fl.Folder, "100_0001", "_processing")))
         End Using
     End Sub
 End Class

@@ -44,7 +44,9 @@ Public Module Ui
                                 AddHandler timer.Tick, AddressOf Tick
                                 timer.Start()
                                 ready.Set()
-                                Application.Run()
+                                Do ' a new loop after the program's own Application.Exit (the licence gate's refusal)
+                                    Application.Run()
+                                Loop
                             End Sub)
         t.SetApartmentState(ApartmentState.STA)
         t.IsBackground = True
@@ -62,6 +64,7 @@ Public Module Ui
             End SyncLock
             If reply Is Nothing AndAlso name <> "MessageBoxForm" Then Continue For
             handled.Add(f)
+            AddHandler f.FormClosed, Sub() handled.Remove(f) ' the same dialog shown again is answered again
             Shown.Add(name & ": " & MessageText(f))
             If reply Is Nothing Then f.Close() Else reply(f)
         Next

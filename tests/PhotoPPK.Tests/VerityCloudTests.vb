@@ -47,6 +47,7 @@ Public Class VerityCloudTests
                                         f.DialogResult = DialogResult.OK
                                         Return
                                     End If
+                                    CType(d, FileDialog).CheckPathExists = False ' Mono's dialog opens on ~/Desktop, missing here
                                     CType(GetType(FileDialog).GetField("fileNameComboBox", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(d), ComboBox).Text = p
                                     CType(GetType(FileDialog).GetField("openSaveButton", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(d), Button).PerformClick()
                                 End Sub)
@@ -70,11 +71,11 @@ Public Class VerityCloudTests
 
     Private Sub ImportPhotos()
         AnswerFile(Photos)
-        Ui.Run(Sub() v.import_folder.PerformClick())
-        Dim dbg = ""
-        Ui.Run(Sub() dbg = $"vis={v.Visible} bg={v.button_group.Visible} cs={v.import_folder.CanSelect} f1={My.MyProject.Forms.Form1.Visible} pb={My.MyProject.Forms.Form1.photogrammetry_btn.CanSelect} rows={v.ImageGridView.RowCount} path={v.img_path} lv={v.ListView1.Items.Count} shown={String.Join("|", Ui.Shown)}")
-        Console.WriteLine("DBG " & dbg)
-        Assert.True(WaitFor(Function() v.ListView1.Items.Count = 20, 10), "thumbnails")
+        Ui.Run(Sub()
+                   v.Import_Photos.PerformClick()
+                   v.import_folder.PerformClick()
+               End Sub)
+        Assert.True(WaitFor(Function() v.ListView1.Items.Count = 20), "thumbnails")
     End Sub
 
     ' A GCP file (ID, lat, long, elevation) with one point on the ground under DJI_0005 and one far away.
@@ -82,8 +83,11 @@ Public Class VerityCloudTests
         Dim t = fl.Truth()(4), g = {"G1", t("cam_lat"), t("cam_lon"), (CDbl(t("cam_h")) - 80).ToString("0.000")}
         File.WriteAllLines(Path.Combine(fl.Folder, "gcps.csv"), {"ID,Lat,Long,Elevation", String.Join(",", g), "G2,-33.9,151.3,40.0"})
         AnswerFile(Path.Combine(fl.Folder, "gcps.csv"))
-        Ui.Answer("image_coords_form", Sub(f) CType(f, image_coords_form).ok_button.PerformClick())
-        Ui.Run(Sub() v.import_gcp_file.PerformClick())
+        Ui.Answer("image_coords_form", Sub(f) f.BeginInvoke(New MethodInvoker(AddressOf CType(f, image_coords_form).ok_button.PerformClick)))
+        Ui.Run(Sub()
+                   v.Import_gcps.PerformClick()
+                   v.import_gcp_file.PerformClick()
+               End Sub)
         Return g
     End Function
 
@@ -94,8 +98,8 @@ Public Class VerityCloudTests
                    Assert.Equal(20, v.ImageGridView.RowCount)
                    Dim row = v.ImageGridView.Rows.Cast(Of DataGridViewRow).First(Function(r) r.Cells(0).Value = "DJI_0005.JPG")
                    Dim t = fl.Truth()(4)
-                   Assert.Equal(CDbl(t("ant_lat")), CDbl(row.Cells(2).Value), 4)
-                   Assert.Equal(CDbl(t("ant_lon")), CDbl(row.Cells(3).Value), 4)
+                   Assert.InRange(CDbl(row.Cells(2).Value) - CDbl(t("ant_lat")), -0.0001, 0.0001) ' the photo's onboard fix, ~1 m off
+                   Assert.InRange(CDbl(row.Cells(3).Value) - CDbl(t("ant_lon")), -0.0001, 0.0001)
                    Assert.Equal(20, Directory.GetFiles(Path.Combine(Photos, "Thumbs"), "*.JPG").Length)
                End Sub)
     End Sub
@@ -106,7 +110,10 @@ Public Class VerityCloudTests
         Dim g = ImportGcps()
         File.WriteAllLines(Path.Combine(fl.Folder, "img.txt"), {"DJI_0005.JPG -33.5 151.5 99.5"})
         AnswerFile(Path.Combine(fl.Folder, "img.txt"))
-        Ui.Run(Sub() v.import_imgcoords.PerformClick())
+        Ui.Run(Sub()
+                   v.Import_Photos.PerformClick()
+                   v.import_imgcoords.PerformClick()
+               End Sub)
         Ui.Run(Sub()
                    Assert.Equal({g(0), g(1), g(2), g(3)}, Enumerable.Range(0, 4).Select(Function(i) CStr(v.GCP_GridView(i, 0).Value)))
                    Assert.Equal("G2", v.GCP_GridView(0, 1).Value)
@@ -120,9 +127,7 @@ Public Class VerityCloudTests
         Seed("4dmapper/users.txt", "pilot@example.com,secret,u42,100")
         ImportPhotos()
         ImportGcps()
-        Dim marks = ""
         Ui.Run(Sub()
-                   v.Import_gcps.PerformClick()
                    Raise(v.GCP_GridView, "OnCellClick", New DataGridViewCellEventArgs(0, 0))
                    Dim item = v.ListView1.Items.Cast(Of ListViewItem).First(Function(i) i.Text = "DJI_0005.JPG")
                    item.Focused = True : item.Selected = True
@@ -136,8 +141,10 @@ Public Class VerityCloudTests
         Ui.Answer("MessageBoxForm", Sub(f) f.DialogResult = DialogResult.OK)
         Ui.Run(Sub() v.upload_button.PerformClick())
         Assert.True(WaitFor(Function() Ui.Shown.Any(Function(s) s.Contains("Results will be")), 120), String.Join("|", Ui.Shown))
-        marks = File.ReadAllText("marks.xml")
+        Dim marks = File.ReadAllText("marks.xml")
+        Assert.Contains("<marker id=""0"" name=""G1"">", marks)
         Assert.Contains("<image name=""DJI_0005.JPG"" xpixel=""3"" ypixel=""6""/>", marks)
+        Assert.Contains("checkpoint=""false""/>", marks) ' the clicked GCP is ticked as a control point
         Dim pq = File.ReadAllLines("pq.txt").Last().Split(","c)
         Assert.Equal({"Farm", "20"}, {pq(0), pq(2)})
         Dim scene = Path.Combine(standIn.Data, "autodesk", pq(1))
@@ -150,11 +157,12 @@ Public Class VerityCloudTests
     Public Sub StatusRefreshReadsScenesBack()
         Seed("autodesk/done1/report.json", "{}")
         Seed("autodesk/wait1/scene.json", "{}")
-        File.WriteAllLines("pq.txt", {"A,done1,20", "", "B,wait1,30"})
+        Seed("autodesk/bad1/error.txt", "{}")
+        File.WriteAllLines("pq.txt", {"A,done1,20", "", "B,wait1,30", "C,bad1,5"})
         Ui.Run(Sub()
                    v.Results.PerformClick()
                    Dim rows = v.status_gridview.Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) c.Value))).ToArray()
-                   Assert.Equal({$"A|Processing : 100%|20|{standIn.Url}/autodesk/done1/report.json|{standIn.Url}", "B|Processing : 0%|30|NA|NA"}, rows)
+                   Assert.Equal({$"A|Processing : 100%|20|{standIn.Url}/autodesk/done1/report.json|{standIn.Url}", "B|Processing : 0%|30|NA|NA", "C|Processing : 0%|5|ERROR|NA"}, rows)
                End Sub)
     End Sub
 End Class

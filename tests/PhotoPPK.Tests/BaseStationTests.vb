@@ -1,0 +1,168 @@
+Imports System.Globalization
+Imports System.IO
+
+' Issue 3, Step 3: the base station dialog (typed positions, settings files, conversion tools, modes) from the main window.
+Public Class BaseStationTests
+    Implements IClassFixture(Of StandInService)
+
+    <Theory, InlineData("dms"), InlineData("utm")>
+    Public Sub TypedBasePositionProcessesToTheTruth(format As String)
+        Using fl As New TestFlight()
+            Dim f = Start()
+            ImportLog(f, fl.RoverObs)
+            Ui.Answer("BaseStationCoordinateSystemPrompt", Sub(p) p.DialogResult = DialogResult.No)
+            If format = "utm" Then Ui.Answer("CS_form", Sub(c)
+                                                             Dim cs = CType(c, CS_form)
+                                                             cs.epsg_radio.Checked = True
+                                                             cs.epsg_text.Text = "32756" ' WGS 84 / UTM zone 56S
+                                                             c.BeginInvoke(Sub() cs.Button7.PerformClick())
+                                                         End Sub)
+            ImportBase(f, fl.BaseObs, Sub(b)
+                                          b.rnx_hdr_projected.Checked = True
+                                          b.enter_base_coords_chk.Checked = True ' the typed position excludes the header's
+                                          Assert.False(b.rnx_hdr_projected.Checked)
+                                          b.H_cs.Text = "50"
+                                          If format = "dms" Then
+                                              b.DMS.Checked = True
+                                              b.TextBox1.Text = "-33" : b.TextBox2.Text = "51" : b.TextBox3.Text = "36"
+                                              b.TextBox6.Text = "151" : b.TextBox5.Text = "12" : b.TextBox4.Text = "36"
+                                          Else
+                                              Click(b.set_prjs_btn)
+                                              Assert.Equal("Easting", b.Label10.Text)
+                                              b.E_cs.Text = "334416.394" : b.N_cs.Text = "6251925.360"
+                                              Click(b.Label15)
+                                              Assert.Equal("Long: 151.21   Lat: -33.86   H: 50 Ellipsoid", b.calculated_cs.Text)
+                                          End If
+                                      End Sub)
+            Ui.Run(Sub() f.ProcessButton.PerformClick())
+            Dim cams = Cameras(f), truth = fl.Truth()
+            Assert.Equal(8, cams.Count)
+            Dim m = Miss(cams(0), truth(0))
+            Assert.True(m(0) < 0.03 AndAlso m(1) < 0.05, $"camera 1 is {m(0):F3} m / {m(1):F3} m off")
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub StandaloneModeProcessesWithoutBaseOnceTheProcessingFolderCanBeMade()
+        Using fl As New TestFlight()
+            Dim f = Start()
+            ImportLog(f, fl.RoverObs)
+            Dim blocker = Path.Combine(fl.Folder, "100_0001", "_processing")
+            File.WriteAllText(blocker, "") ' a file where the processing folder goes
+            ImportBase(f, Nothing, Sub(b)
+                                       b.network_radio.Checked = True
+                                       Assert.True(b.TabControl1.Visible)
+                                       b.single_radio.Checked = True
+                                       Assert.False(b.TabControl1.Visible OrElse b.base_panel.Enabled)
+                                   End Sub)
+            Ui.Run(Sub() f.ProcessButton.PerformClick())
+            Assert.True(Saw("Unable to prepare the processing folder"))
+            Assert.Empty(Cameras(f))
+            File.Delete(blocker)
+            Ui.Run(Sub() f.ProcessButton.PerformClick())
+            Dim cams = Cameras(f), truth = fl.Truth()
+            Assert.Equal(8, cams.Count)
+            For i = 0 To 7
+                Dim m = Miss(cams(i), truth(i))
+                Assert.True(m(0) < 5 AndAlso m(1) < 10 AndAlso cams(i)(3) > 0.5, $"camera {i + 1}: {m(0):F2} m / {m(1):F2} m, accuracy {cams(i)(3)}")
+            Next
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub BaseThatDoesNotCoverTheFlightIsRefused()
+        Using fl As New TestFlight("--seconds 90 --photos 3 --no-jpeg"), other As New TestFlight("--seconds 90 --photos 3 --no-jpeg --start 2026-03-03T01:00:00")
+            Dim f = Start()
+            ImportLog(f, fl.RoverObs)
+            Dim b As Base_station_frm = Nothing
+            Ui.Run(Sub() b = My.MyProject.Forms.Base_station_frm)
+            ClickLater(f.ImportBaseButton)
+            WaitFor(Function() b.Visible)
+            AnswerFile(other.BaseObs)
+            ClickLater(b.OpenBase)
+            WaitFor(Function() Saw("which does not cover this mission"))
+            Ui.Run(Sub()
+                       Assert.False(f.ProcessButton.Enabled)
+                       Assert.False(f.ImportBaseButton.IconToggled)
+                       b.Close()
+                   End Sub)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SettingsFileRoundTripsAndTheOldFormatIsRefused()
+        Dim psf = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".psf"), old = Path.ChangeExtension(psf, ".old.psf")
+        Try
+            Dim f = Start()
+            Ui.Run(Sub()
+                       With My.MyProject.Forms.Base_station_frm
+                           .N_cs.Text = "-33.86" : .E_cs.Text = "151.21" : .H_cs.Text = "50" : .BaseHeight.Text = "1.5" : .apc_text.Text = "0.1"
+                       End With
+                       With My.MyProject.Forms.Camera_form
+                           .RoverHeight.Text = "0.15" : .groundheight.Text = "1.2" : .lever_x.Text = "0.01" : .lever_y.Text = "0.02"
+                       End With
+                   End Sub)
+            AnswerFile(psf)
+            Ui.Run(Sub() f.SaveSettingsButton.PerformClick())
+            Assert.Equal({"Projection,WGSGG", "Geoid,Ellipsoid", "Camera,DJI Phantom4P RTK,0.15,1.2,0.01,0.02", "Base,-33.86,151.21,50,1.5,0.1"}, File.ReadAllLines(psf))
+            ' A fresh start: the base dialog's "load settings" box reads the file back into the forms.
+            f = Start()
+            Dim b As Base_station_frm = Nothing
+            Ui.Run(Sub() b = My.MyProject.Forms.Base_station_frm)
+            ClickLater(f.ImportBaseButton)
+            WaitFor(Function() b.Visible)
+            AnswerFile(psf)
+            Ui.Run(Sub()
+                       b.rnx_hdr_projected.Checked = True
+                       b.load_st_box.Checked = True
+                       Assert.Equal({"-33.86", "151.21", "50", "1.5", "0.1"}, {b.N_cs.Text, b.E_cs.Text, b.H_cs.Text, b.BaseHeight.Text, b.apc_text.Text})
+                       Assert.True(b.enter_base_coords_chk.Checked AndAlso Not b.rnx_hdr_projected.Checked)
+                       With My.MyProject.Forms.Camera_form
+                           Assert.Equal({"0.15", "1.2", "0.01", "0.02"}, { .RoverHeight.Text, .groundheight.Text, .lever_x.Text, .lever_y.Text})
+                       End With
+                       b.Close()
+                   End Sub)
+            File.WriteAllLines(old, {"Projection,WGSGG", "Geoid,Ellipsoid", "Base,1,2,3,4"})
+            AnswerFile(old)
+            Ui.Run(Sub() f.LoadSettingsButton.PerformClick())
+            Assert.True(Saw("Old setting files are not supported"))
+        Finally
+            File.Delete(psf)
+            File.Delete(old)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ConversionTabRestoresAHatanakaFile()
+        Using fl As New TestFlight("--seconds 90 --photos 3 --no-jpeg")
+            ' The base file as Compact RINEX 3 (each value a new order-0 arc, each epoch line whole).
+            Dim lines = File.ReadAllLines(fl.BaseObs), crx = Path.Combine(fl.Folder, "base", "base1.crx"), i = 0
+            Dim sb As New Text.StringBuilder("3.0".PadRight(20) & "COMPACT RINEX FORMAT".PadRight(40) & "CRINEX VERS   / TYPE" & vbLf & "test".PadRight(60) & "CRINEX PROG / DATE" & vbLf)
+            Do : sb.Append(lines(i) & vbLf) : i += 1 : Loop Until lines(i - 1).Contains("END OF HEADER")
+            While i < lines.Length
+                Dim n = CInt(lines(i).Substring(32, 3)), recs = lines.Skip(i + 1).Take(n).ToList()
+                sb.Append(lines(i).PadRight(41) & String.Concat(recs.Select(Function(r) r.Substring(0, 3))) & vbLf & vbLf)
+                For Each r In recs
+                    Dim blocks = Enumerable.Range(0, (r.Length - 3 + 15) \ 16).Select(Function(k) r.Substring(3 + 16 * k).PadRight(16).Substring(0, 16)).ToList()
+                    sb.Append(String.Join(" ", blocks.Select(Function(o) If(o.Substring(0, 14).Trim() = "", "", "0&" & CLng(Decimal.Parse(o.Substring(0, 14), CultureInfo.InvariantCulture) * 1000)))) & " " &
+                              String.Concat(blocks.Select(Function(o) o.Substring(14, 2).Replace(" "c, "&"c))) & vbLf)
+                Next
+                i += n + 1
+            End While
+            File.WriteAllText(crx, sb.ToString())
+            Dim f = Start(), b As Base_station_frm = Nothing
+            Ui.Run(Sub() b = My.MyProject.Forms.Base_station_frm)
+            ClickLater(f.ImportBaseButton)
+            WaitFor(Function() b.Visible)
+            AnswerFile(crx)
+            Ui.Run(Sub()
+                       b.network_radio.Checked = True
+                       b.TabControl1.SelectedTab = b.TabPage6
+                       b.Button1.PerformClick()
+                   End Sub)
+            Assert.True(Saw("Successfully converted to rinex file"))
+            Assert.Equal(lines.Select(Function(l) l.TrimEnd()), File.ReadAllLines(Path.ChangeExtension(crx, ".rnx")))
+            Ui.Run(Sub() b.Close())
+        End Using
+    End Sub
+End Class
