@@ -479,7 +479,7 @@ Partial Public Class Base_station_frm
                     reader.Close()
                     response.Close()
                     Dim serializer As New JavaScriptSerializer()
-                    Dim files As Object = serializer.Deserialize(Of Object)(responseText)("files")
+                    Dim files As Object = serializer.DeserializeObject(responseText)("files")
                     For index = 0 To files.length - 1
                         Dim fileId As Object = files(index)("fileId")
                         fileIds.Add(fileId)

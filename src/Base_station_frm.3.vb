@@ -54,7 +54,7 @@ Partial Public Class Base_station_frm
             If response.StatusCode = HttpStatusCode.OK Then
 
                 Dim jss As JavaScriptSerializer = New JavaScriptSerializer()
-                Dim FinalJson = jss.Deserialize(Of Object)(content)
+                Dim FinalJson = jss.DeserializeObject(content)
 
                 ' The response must be a JSON array whose items all have id, lat, lng and height;
                 ' a missing key throws and the function returns -1.

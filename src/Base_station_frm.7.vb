@@ -84,7 +84,7 @@ Partial Public Class Base_station_frm
 				End If
 
 				'Extract the main zip file
-				psi.Arguments = "e """ & Form1.cors_dir & "_AlldayRTK\cors.zip"" -o""" & Form1.cors_dir & "_AlldayRTK\"""
+				psi.Arguments = "e """ & Form1.cors_dir & "_AlldayRTK\cors.zip"" -o""" & Form1.cors_dir & "_AlldayRTK"""
 				Dim Prc = Process.Start(psi)
 				' Wait for extraction to finish, otherwise the file listing below could run on a
 				' partly extracted folder.

@@ -1366,6 +1366,7 @@ Public Class PPKOptimiser
                 p.Start()
                 p.BeginOutputReadLine()
                 p.BeginErrorReadLine()
+                p.StandardInput.Close() ' rnx2rtkp reads an empty file name (no base in standalone mode) from stdin
 
                 ' Poll for either cancellation request or target achieved and
                 ' pre-empt the run: once the target is reached any further

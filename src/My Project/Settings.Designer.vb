@@ -13,7 +13,7 @@ Namespace My
 
         ' Addresses of outside services: the default is the address in the code; a PhotoPPK.exe.config or a test points them elsewhere.
         '<settings>
-        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://api.4dmapper.com")>
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://api.4dmapper.com")>
         Public Property FourDMapperApi() As String
             Get
                 Return CStr(Me("FourDMapperApi"))
@@ -22,7 +22,7 @@ Namespace My
                 Me("FourDMapperApi") = value
             End Set
         End Property
-        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://app.4dmapper.com")>
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://app.4dmapper.com")>
         Public Property FourDMapperApp() As String
             Get
                 Return CStr(Me("FourDMapperApp"))
@@ -31,7 +31,7 @@ Namespace My
                 Me("FourDMapperApp") = value
             End Set
         End Property
-        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://cdnsec-a.4dmapper.com")>
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://cdnsec-a.4dmapper.com")>
         Public Property FourDMapperCdn() As String
             Get
                 Return CStr(Me("FourDMapperCdn"))
@@ -40,7 +40,7 @@ Namespace My
                 Me("FourDMapperCdn") = value
             End Set
         End Property
-        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://developer.api.autodesk.com")>
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://developer.api.autodesk.com")>
         Public Property AutodeskApi() As String
             Get
                 Return CStr(Me("AutodeskApi"))
@@ -49,7 +49,7 @@ Namespace My
                 Me("AutodeskApi") = value
             End Set
         End Property
-        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://portal.example")>
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://portal.example")>
         Public Property LicenceServer() As String
             Get
                 Return CStr(Me("LicenceServer"))
@@ -58,7 +58,7 @@ Namespace My
                 Me("LicenceServer") = value
             End Set
         End Property
-        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://portal.example")>
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://portal.example")>
         Public Property UpdateServer() As String
             Get
                 Return CStr(Me("UpdateServer"))
@@ -67,7 +67,7 @@ Namespace My
                 Me("UpdateServer") = value
             End Set
         End Property
-        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("time.vendor.example")>
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("time.vendor.example")>
         Public Property NtpServer() As String
             Get
                 Return CStr(Me("NtpServer"))
@@ -76,7 +76,7 @@ Namespace My
                 Me("NtpServer") = value
             End Set
         End Property
-        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://portal.example")>
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://portal.example")>
         Public Property PortalServer() As String
             Get
                 Return CStr(Me("PortalServer"))
@@ -85,7 +85,7 @@ Namespace My
                 Me("PortalServer") = value
             End Set
         End Property
-        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://app.ppkportal.example/app")>
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://app.ppkportal.example/app")>
         Public Property PortalAppUrl() As String
             Get
                 Return CStr(Me("PortalAppUrl"))
@@ -94,7 +94,7 @@ Namespace My
                 Me("PortalAppUrl") = value
             End Set
         End Property
-        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://rinex-api.alldayrtk.com.au")>
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://rinex-api.alldayrtk.com.au")>
         Public Property AllDayRtkApi() As String
             Get
                 Return CStr(Me("AllDayRtkApi"))
@@ -103,7 +103,7 @@ Namespace My
                 Me("AllDayRtkApi") = value
             End Set
         End Property
-        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("ftp://ftp.vrs-service.example/VRS/")>
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("ftp://ftp.vrs-service.example/VRS/")>
         Public Property VrsFtpUrl() As String
             Get
                 Return CStr(Me("VrsFtpUrl"))
@@ -112,7 +112,7 @@ Namespace My
                 Me("VrsFtpUrl") = value
             End Set
         End Property
-        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://downloads.example/geoids/")>
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://downloads.example/geoids/")>
         Public Property GeoidUrl() As String
             Get
                 Return CStr(Me("GeoidUrl"))
@@ -121,7 +121,7 @@ Namespace My
                 Me("GeoidUrl") = value
             End Set
         End Property
-        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://downloads.example/brdc/{yyyy}/{ddd}/BRDC00IGS_R_{yyyy}{ddd}0000_01D_MN.rnx.gz")>
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://downloads.example/brdc/{yyyy}/{ddd}/BRDC00IGS_R_{yyyy}{ddd}0000_01D_MN.rnx.gz")>
         Public Property EphemerisUrl() As String
             Get
                 Return CStr(Me("EphemerisUrl"))

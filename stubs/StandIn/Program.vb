@@ -4,7 +4,7 @@
 ' Everything it serves or keeps is in <dataDir>:
 '   any other GET /x: the file <dataDir>/x (CORS archive, ephemeris, geoids); x.gz is made from x, x.zip from folder x
 '   smartnet/users.txt (user,password[,unpaid]), smartnet/sites.txt (id,name,lat,lon,height), smartnet/<id>/ its RINEX files
-'   allday/tokens.txt, allday/sites.txt (id,lat,lng,height), allday/<id>/<Hourly|Daily>/ files zipped per request
+'   allday/tokens.txt, allday/sites.txt (id,lat,lng,height), allday/<id>/<Hourly|Daily>/ RINEX 3 obs files, zipped per request as Compact RINEX (Hatanaka) .yyD
 '   portal/clients.txt (clientId,secret,accountId,credit), portal/base/ base obs + nav for jobs, portal/datasets/ uploads, results
 '   ftp/VRS/USER_<id>/ the Japan VRS FTP folder (served by: python3 -m pyftpdlib -w -d <dataDir>/ftp -u <user> -P <password>):
 '   for each uploaded request <t>.state, <t>/status.csv "rupload" gets qc.zip, "rrun" gets result.zip of vrs/ (vrs.obs, vrs.nav)
@@ -113,7 +113,7 @@ Module Program
             ElseIf p = "/List.Sites" Then
                 Reply(r, 200, Lines("allday/sites.txt").Select(Function(f) New With {.id = f(0), .lat = Num(f(1)), .lng = Num(f(2)), .height = Num(f(3))}))
             ElseIf Directory.Exists(dir) AndAlso Directory.GetFiles(dir).Any() Then
-                Reply(r, 200, ZipOf(Directory.GetFiles(dir)))
+                Reply(r, 200, ZipOf(Directory.GetFiles(dir).Select(AddressOf Crx)))
             Else
                 Reply(r, 404, "No data")
             End If
@@ -197,6 +197,27 @@ Module Program
                 End If
         End Select
     End Sub
+
+    ' A RINEX 3 obs file as Compact RINEX 3 (each epoch and value written in full, arcs restarted) in <dataDir>/crx/<name>.yyD.
+    Function Crx(obs As String) As String
+        Dim lines = File.ReadAllLines(obs), h = Array.FindIndex(lines, Function(l) l.Contains("END OF HEADER")), i = h + 1
+        Dim nt = CInt(lines.First(Function(l) l.Contains("SYS / # / OBS TYPES")).Substring(3, 3))
+        Dim o As New List(Of String) From {"3.0".PadRight(60) & "CRINEX VERS   / TYPE", "StandIn".PadRight(60) & "CRINEX PROG / DATE"}
+        o.AddRange(lines.Take(h + 1))
+        While i < lines.Length
+            Dim sats = lines.Skip(i + 1).Take(CInt(lines(i).Substring(32, 3))).ToList()
+            o.Add(lines(i).Substring(0, 35).PadRight(41) & String.Concat(sats.Select(Function(x) x.Substring(0, 3))))
+            o.Add("")
+            For Each x In sats
+                o.Add(String.Join(" ", Enumerable.Range(0, nt).Select(Function(k) Mid(x, 4 + 16 * k, 14).Trim()).Select(Function(v) If(v = "", "", "3&" & Math.Round(Num(v) * 1000)))) &
+                      " " & String.Concat(Enumerable.Range(0, nt).Select(Function(k) Mid(x, 18 + 16 * k, 2).PadRight(2))).Replace(" ", "&"))
+            Next
+            i += sats.Count + 1
+        End While
+        Crx = Path.Combine(data, "crx", Path.ChangeExtension(Path.GetFileName(obs), obs.Substring(obs.Length - 3, 2) & "D"))
+        Directory.CreateDirectory(Path.GetDirectoryName(Crx))
+        File.WriteAllLines(Crx, o)
+    End Function
 
     ' Japan VRS processing side: answers the requests uploaded to the FTP folder (see top).
     Sub Vrs()

@@ -4,6 +4,11 @@ Imports System.IO
 ' Issue 3, Step 3: the base station dialog (typed positions, settings files, conversion tools, modes) from the main window.
 Public Class BaseStationTests
     Implements IClassFixture(Of StandInService)
+    Private ReadOnly svc As StandInService
+
+    Public Sub New(svc As StandInService)
+        Me.svc = svc
+    End Sub
 
     <Theory, InlineData("dms"), InlineData("utm")>
     Public Sub TypedBasePositionProcessesToTheTruth(format As String)
@@ -17,7 +22,16 @@ Public Class BaseStationTests
                                                              cs.epsg_text.Text = "32756" ' WGS 84 / UTM zone 56S
                                                              c.BeginInvoke(Sub() cs.Button7.PerformClick())
                                                          End Sub)
-            ImportBase(f, fl.BaseObs, Sub(b)
+            Dim baseObs = fl.BaseObs
+            If format = "dms" Then ' the base logged in two files, opened together (a wildcard path)
+                Dim lines = File.ReadAllLines(baseObs), h = Array.FindIndex(lines, Function(l) l.Contains("END OF HEADER")) + 1
+                Dim cut = Array.FindIndex(lines, Function(l) l.StartsWith("> 2026 03 02 01 01  0.0"))
+                File.WriteAllLines(Path.Combine(fl.Folder, "base", "base_1.obs"), lines.Take(cut))
+                File.WriteAllLines(Path.Combine(fl.Folder, "base", "base_2.obs"), lines.Take(h).Concat(lines.Skip(cut)))
+                File.Delete(baseObs)
+                baseObs = Path.Combine(fl.Folder, "base", "base_1.obs") & "|" & Path.Combine(fl.Folder, "base", "base_2.obs")
+            End If
+            ImportBase(f, baseObs, Sub(b)
                                           b.rnx_hdr_projected.Checked = True
                                           b.enter_base_coords_chk.Checked = True ' the typed position excludes the header's
                                           Assert.False(b.rnx_hdr_projected.Checked)
@@ -31,9 +45,12 @@ Public Class BaseStationTests
                                               Assert.Equal("Easting", b.Label10.Text)
                                               b.E_cs.Text = "334416.394" : b.N_cs.Text = "6251925.360"
                                               Click(b.Label15)
-                                              Assert.Equal("Long: 151.21   Lat: -33.86   H: 50 Ellipsoid", b.calculated_cs.Text)
+                                              Dim v = Text.RegularExpressions.Regex.Matches(b.calculated_cs.Text, "-?[\d.]+").Cast(Of Text.RegularExpressions.Match).Select(Function(x) CDbl(x.Value)).ToArray()
+                                              Assert.Equal({151.21, -33.86, 50.0}, v.Select(Function(x) Math.Round(x, 7)))
+                                              Assert.EndsWith(" Ellipsoid", b.calculated_cs.Text)
                                           End If
                                       End Sub)
+            If format = "dms" Then Ui.Run(Sub() Assert.Equal(Path.Combine(fl.Folder, "base", "base_*.obs"), f.base_rinex))
             Ui.Run(Sub() f.ProcessButton.PerformClick())
             Dim cams = Cameras(f), truth = fl.Truth()
             Assert.Equal(8, cams.Count)
@@ -49,6 +66,10 @@ Public Class BaseStationTests
             ImportLog(f, fl.RoverObs)
             Dim blocker = Path.Combine(fl.Folder, "100_0001", "_processing")
             File.WriteAllText(blocker, "") ' a file where the processing folder goes
+            ' No navigation file is at hand without a base: the day's broadcast ephemeris comes from the archive (the stand-in).
+            Dim brdc = Path.Combine(svc.Data, "brdc", "2026", "061", "BRDC00IGS_R_20260610000_01D_MN.rnx")
+            Directory.CreateDirectory(Path.GetDirectoryName(brdc))
+            File.Copy(Path.ChangeExtension(fl.BaseObs, ".nav"), brdc, True)
             ImportBase(f, Nothing, Sub(b)
                                        b.network_radio.Checked = True
                                        Assert.True(b.TabControl1.Visible)

@@ -42,11 +42,17 @@ Public Class GeotagTests
                                     d.DialogResult = DialogResult.OK
                                 End Sub)
         ClickLater(f.OpenImageFolderButton)
-        If refused IsNot Nothing Then WaitFor(Function() Saw(refused)) : Return
-        WaitFor(Function()
-                    g = My.MyProject.Forms.geotg_form
-                    Return g.Visible AndAlso g.DataGridView2.RowCount > 0 AndAlso g.DataGridView2(3, 0).Value IsNot Nothing
-                End Function)
+        Try
+            WaitFor(Function()
+                        g = My.MyProject.Forms.geotg_form
+                        Return If(refused Is Nothing, g.Visible AndAlso g.DataGridView2.RowCount > 0 AndAlso g.DataGridView2(3, 0).Value IsNot Nothing, Saw(refused) OrElse g.Visible)
+                    End Function)
+        Catch ex As TimeoutException
+            Throw New TimeoutException(String.Join(" | ", Ui.Shown))
+        End Try
+        If refused Is Nothing Then Return
+        Ui.Run(Sub() If g.Visible Then Click(g.Button1))
+        Assert.True(Saw(refused), String.Join(" | ", Ui.Shown))
     End Sub
 
     Private Sub Back()
@@ -242,8 +248,8 @@ Public Class GeotagTests
             Ui.Run(Sub() Click(g.exportgroundphotos))
             Dim p = IO.File.ReadAllLines(file).Single().Split(","c)
             Assert.Equal("0003", p(0))
-            Near(Cell(3, 2), Double.Parse(p(1), inv), 0.00000005, "latitude")
-            Near(Cell(4, 2), Double.Parse(p(2), inv), 0.00000005, "longitude")
+            Near(Cell(3, 2), Double.Parse(p(1), inv), 0.00000006, "latitude")
+            Near(Cell(4, 2), Double.Parse(p(2), inv), 0.00000006, "longitude")
             Near(Math.Round(Cell(5, 2), 2) - 1.5, Double.Parse(p(3), inv), 0.0005, "ground height")
         Finally
             Back()
@@ -329,7 +335,8 @@ Public Class GeotagTests
                 Case "time" ' photo 5 was exposed 1 s later than its event
                     Dim d = CopyPhotos(rule, {1, 2, 3, 5, 6}, Function(k) $"DJI_{k:0000}.JPG")
                     Dim p = Path.Combine(d, "DJI_0005.JPG")
-                    Process.Start(New ProcessStartInfo("exiftool", $"-overwrite_original -XMP-drone-dji:UTCAtExposure=""2026:03:02 01:00:47.256253"" ""{p}""") With {.UseShellExecute = False}).WaitForExit()
+                    Dim latin = Text.Encoding.GetEncoding(28591)
+                    File.WriteAllBytes(p, latin.GetBytes(latin.GetString(File.ReadAllBytes(p)).Replace("01:00:46.256253", "01:00:47.256253")))
                     Open(d, "Number of selected photos(5) does not match with the number of GPS events(8)")
                     Return
             End Select

@@ -1,4 +1,3 @@
-Imports System.Globalization
 Imports System.IO
 Imports System.IO.Compression
 Imports System.Net
@@ -8,21 +7,18 @@ Imports System.Reflection
 ' Issue 7: online bases (public CORS, SmartNet, AllDayRTK, Japan VRS), MakeItAccurate cloud processing, ephemeris and
 ' geoid downloads, from the program's start (Form1, Step 1 log import, Step 3 dialog) against the stand-in service.
 Public Class OnlineTests
-    Implements IClassFixture(Of StandInService), IClassFixture(Of OnlineTests.Flight), IDisposable
-    Private ReadOnly svc As StandInService, fl As TestFlight
+    Implements IClassFixture(Of StandInService), IDisposable
+    Private ReadOnly svc As StandInService, fl As New TestFlight()
     Private f As Form1, b As Base_station_frm
 
-    Public Class Flight : Inherits TestFlight
-    End Class
-
-    Public Sub New(svc As StandInService, fl As Flight)
+    Public Sub New(svc As StandInService)
         Me.svc = svc
-        Me.fl = fl
     End Sub
 
     ' A failed test leaves no dialog open.
     Public Sub Dispose() Implements IDisposable.Dispose
         Ui.Run(Sub() If b IsNot Nothing AndAlso b.Visible Then b.Close())
+        fl.Dispose()
     End Sub
 
     Private ReadOnly Property Nav As String
@@ -71,7 +67,6 @@ Public Class OnlineTests
                     shown = String.Join(" | ", Ui.Shown.Skip(n))
                     Return shown.Contains(untilBox)
                 End Function, seconds, Function() shown)
-        Console.WriteLine("DBG " & shown)
         Return shown
     End Function
 
@@ -95,7 +90,7 @@ Public Class OnlineTests
     Private Sub AssertBase(expected As String)
         Ui.Run(Sub()
                    Assert.False(b.Visible)
-                   Assert.Equal(expected, f.base_rinex)
+                   Assert.Contains(expected, f.base_rinex_files)
                    Assert.True(f.ProcessButton.Enabled)
                    Assert.Equal(-33.86, CDbl(b.N_cs.Text), 2)
                End Sub)
@@ -163,6 +158,7 @@ Public Class OnlineTests
         Finally
             xpos.Kill()
             File.Delete("Xpos.pfx")
+            File.Delete("rem.lst")
         End Try
     End Sub
 
@@ -171,8 +167,9 @@ Public Class OnlineTests
         File.WriteAllText(Put("allday/tokens.txt"), "token-1")
         ' The listing shows the 11 nearest of the network's stations.
         File.WriteAllLines(Put("allday/sites.txt"), Enumerable.Range(0, 12).Select(Function(i) $"ST{i:00},{-33.86 - i * 0.1},{151.21 + i * 0.05},{50 + i}"))
-        WriteCrx(fl.BaseObs, Put("allday/ST00/Hourly/ST000610.26D"))
+        Put("allday/ST00/Hourly/ST000610.26o", fl.BaseObs)
         Start()
+        Ui.Answer("BaseStationCoordinateSystemPrompt", Sub(p) p.DialogResult = DialogResult.No)
         Ui.Run(Sub()
                    b.TabControl1.SelectedTab = b.TabPage2
                    b.allday_api.Text = "token-0"
@@ -191,29 +188,9 @@ Public Class OnlineTests
         AssertBase(Path.Combine(fl.Folder, "100_0001", "_AlldayRTK", "ST000610.26O"))
     End Sub
 
-    ' base.obs as Compact RINEX 3 (Hatanaka), every epoch and value written in full (arcs restarted), as AllDayRTK serves.
-    Private Shared Sub WriteCrx(obs As String, crx As String)
-        Dim lines = File.ReadAllLines(obs), h = Array.FindIndex(lines, Function(l) l.Contains("END OF HEADER"))
-        Dim nt = CInt(lines.First(Function(l) l.Contains("SYS / # / OBS TYPES")).Substring(3, 3))
-        Dim o As New List(Of String) From {"3.0".PadRight(60) & "CRINEX VERS   / TYPE", "test".PadRight(60) & "CRINEX PROG / DATE"}
-        o.AddRange(lines.Take(h + 1))
-        Dim i = h + 1
-        While i < lines.Length
-            Dim sats = lines.Skip(i + 1).Take(CInt(lines(i).Substring(32, 3))).ToList()
-            o.Add(lines(i).Substring(0, 35).PadRight(41) & String.Concat(sats.Select(Function(s) s.Substring(0, 3))))
-            o.Add("")
-            For Each s In sats
-                Dim v = Enumerable.Range(0, nt).Select(Function(k) Mid(s, 4 + 16 * k, 14).Trim()).Select(Function(x) If(x = "", "", "3&" & Math.Round(Double.Parse(x, CultureInfo.InvariantCulture) * 1000)))
-                o.Add(String.Join(" ", v) & " " & String.Concat(Enumerable.Range(0, nt).Select(Function(k) Mid(s, 18 + 16 * k, 2).PadRight(2))).Replace(" ", "&"))
-            Next
-            i += sats.Count + 1
-        End While
-        File.WriteAllLines(crx, o)
-    End Sub
-
     <Fact>
     Public Sub JapanVrsFtpRoundTripLeavesTheResult()
-        Directory.CreateDirectory(Put("ftp/VRS/USER_t1/x"))
+        File.WriteAllText(Put("ftp/VRS/USER_t1/old.state"), "")
         Put("vrs/vrs.obs", fl.BaseObs)
         Put("vrs/vrs.nav", Nav)
         Dim l As New TcpListener(IPAddress.Loopback, 0)
@@ -223,7 +200,15 @@ Public Class OnlineTests
         Dim ftp = Process.Start(New ProcessStartInfo("/usr/bin/python3", $"-m pyftpdlib -i 127.0.0.1 -p {port} -w -d ""{svc.Data}/ftp"" -u <FTP_USER> -P <FTP_PASSWORD>") With {.UseShellExecute = False, .RedirectStandardError = True})
         Dim work = Path.Combine(fl.Folder, "vrs-test")
         Try
-            Threading.Thread.Sleep(1000)
+            WaitFor(Function()
+                        Try
+                            Using New TcpClient("127.0.0.1", port)
+                            End Using
+                            Return True
+                        Catch ex As SocketException
+                            Return False
+                        End Try
+                    End Function)
             My.Settings.VrsFtpUrl = $"ftp://127.0.0.1:{port}/VRS/"
             Directory.CreateDirectory(work)
             File.WriteAllText(Path.Combine(work, "status.csv"), "1,rupload" & vbLf)
@@ -232,8 +217,8 @@ Public Class OnlineTests
             Dim c As New FTPClass()
             c.login()
             c.chdir("USER_t1")
-            Assert.Equal({"x"}, c.getFileList("*"))
-            c.deleteRemoteFile("x")
+            Assert.Equal({"old.state"}, c.getFileList("*.*"))
+            c.deleteRemoteFile("old.state")
             Assert.Throws(Of IOException)(Function() c.getFileList("*.*"))
             c.mkdir("20260302010000")
             c.chdir("20260302010000")
@@ -330,6 +315,7 @@ Public Class OnlineTests
         Finally
             If Directory.Exists("Geoids/EGM2008") Then Directory.Delete("Geoids/EGM2008", True)
             File.Delete("Geoids/EGM2008.zip")
+            If Not Directory.EnumerateFileSystemEntries("Geoids").Any() Then Directory.Delete("Geoids")
         End Try
     End Sub
 End Class

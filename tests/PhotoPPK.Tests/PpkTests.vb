@@ -34,9 +34,15 @@ Public Module Ppk
     ' Answers Mono's file dialogs (CommonDialog's DialogForm) with these paths, typed in the name box and confirmed.
     Public Sub AnswerFile(ParamArray paths As String())
         Ui.Answer("DialogForm", Sub(d)
-                                    Dim fd = Priv(d, "owner")
-                                    CType(Priv(fd, "fileNameComboBox"), ComboBox).Text = String.Join(" ", paths.Select(Function(p) If(paths.Length = 1, p, """" & p & """")))
-                                    d.BeginInvoke(Sub() CType(Priv(fd, "openSaveButton"), Button).PerformClick())
+                                    Dim fd = Priv(d, "owner"), box = CType(Priv(fd, "fileNameComboBox"), ComboBox), ok = CType(Priv(fd, "openSaveButton"), Button)
+                                    If paths.Length > 1 Then ' Mono's name box takes one file: the selection is handed over as chosen
+                                        GetType(FileDialog).GetField("fileNames", Any).SetValue(fd, paths)
+                                        GetType(FileDialog).GetField("disable_form_closed_event", Any).SetValue(fd, True)
+                                        d.DialogResult = DialogResult.OK
+                                        Return
+                                    End If
+                                    box.Text = paths(0)
+                                    d.BeginInvoke(Sub() ok.PerformClick())
                                 End Sub)
     End Sub
 
@@ -69,7 +75,7 @@ Public Module Ppk
         Ui.Run(Sub() f.ImportLogButton.PerformClick())
     End Sub
 
-    ' Step 3: the base dialog opened from Form1, the base file opened there (rinex mode; no file: standalone mode), set() run, OK clicked.
+    ' Step 3: the base dialog opened from Form1, the base file opened there (rinex mode; several: a|b; none: standalone mode), set() run, OK clicked.
     Public Function ImportBase(f As Form1, baseObs As String, Optional [set] As Action(Of Base_station_frm) = Nothing) As Base_station_frm
         Dim b As Base_station_frm = Nothing
         Ui.Run(Sub() b = My.MyProject.Forms.Base_station_frm)
@@ -77,7 +83,7 @@ Public Module Ppk
         WaitFor(Function() b.Visible)
         Ui.Run(Sub() If baseObs Is Nothing Then b.single_radio.Checked = True Else b.rinex_radio.Checked = True)
         If baseObs IsNot Nothing Then
-            AnswerFile(baseObs)
+            AnswerFile(baseObs.Split("|"c))
             ClickLater(b.OpenBase)
             WaitFor(Function() b.BaseLog.Text <> "" AndAlso Not b.PictureBox1.Visible AndAlso b.Cursor <> Cursors.WaitCursor)
         End If
@@ -204,5 +210,92 @@ Public Class PpkTests
             Assert.True(Saw("No timestamps detected. Did you complete Step 2?"))
             Assert.False(Directory.Exists(Path.Combine(fl.Folder, "100_0001", "_processing")))
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub PreferencesAreSavedBesideTheProgramAndReadAtStart()
+        Dim file = Path.Combine(Application.StartupPath, "preferences.json")
+        Dim kept = If(IO.File.Exists(file), IO.File.ReadAllText(file), Nothing)
+        Try
+            Dim f = Start(), l1 = ""
+            Ui.Answer("PreferencesForm", Sub(p)
+                                             CType(Priv(p, "elevationMask"), NumericUpDown).Value = 25
+                                             CType(Priv(p, "glonass"), CheckBox).Checked = False
+                                             Dim snr = CType(Priv(p, "snrMask"), SnrMaskControl)
+                                             snr.SetSnrValue(10, 30)
+                                             l1 = snr.GetSnrValuesAsString()
+                                             p.BeginInvoke(Sub() CType(p.AcceptButton, Button).PerformClick())
+                                         End Sub)
+            Ui.Run(Sub() f.PreferencesButton.PerformClick())
+            Dim saved = PreferencesForm.LoadFromFile(file)
+            Assert.True(saved.ElevationMask = 25 AndAlso Not saved.GlonassEnabled AndAlso saved.GpsEnabled)
+            Assert.NotEqual(New PreferencesData().SnrMaskL1, l1)
+            Assert.Equal(l1, saved.SnrMaskL1)
+            f = Start()
+            Ui.Run(Sub() Assert.True(f.preferences.ElevationMask = 25 AndAlso f.preferences.SnrMaskL1 = l1 AndAlso Not f.preferences.GlonassEnabled))
+        Finally
+            If kept Is Nothing Then IO.File.Delete(file) Else IO.File.WriteAllText(file, kept)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub WildcardPatternTakesExactlyTheSelectedFiles()
+        Dim dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName
+        Try
+            Dim p = Function(names As String) names.Split(","c).Select(Function(n) Path.Combine(dir, n)).ToArray()
+            For Each n In p("a_1.obs,a_2.obs,a_3.obs,a.nav") : File.WriteAllText(n, "") : Next
+            Assert.Equal("a_*.obs", BaseStationSelectionHelper.FindWildcardPattern(p("a_1.obs,a_2.obs,a_3.obs")))
+            Assert.Equal("", BaseStationSelectionHelper.FindWildcardPattern(p("a_1.obs,a_3.obs"))) ' a_2.obs would be taken too
+            Assert.Equal("", BaseStationSelectionHelper.FindWildcardPattern(p("a_1.obs").Concat({Path.Combine(Path.GetTempPath(), "a_2.obs")}).ToArray()))
+        Finally
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub RoverWindowIntervalAndTheNavigationFilesOfTheSession()
+        Using fl As New TestFlight("--seconds 90 --photos 3 --no-jpeg --rate 0.5")
+            File.WriteAllText(Path.Combine(fl.Folder, "base", "other.nav"), File.ReadAllText(Path.ChangeExtension(fl.BaseObs, ".nav")))
+            Dim f = Start()
+            Ui.Run(Sub()
+                       f.ProcessRinexFile(fl.RoverObs)
+                       Assert.Equal({New Date(2026, 3, 2, 1, 0, 0), New Date(2026, 3, 2, 1, 1, 30)}, {f.t_start, f.t_end})
+                       Assert.Equal(2, f.obsInterval)
+                       Assert.True(f.ObsIntervalWarningLabel.Visible AndAlso f.MissionDurationWarningLabel.Visible)
+                   End Sub)
+            Dim r As New Rinex(), navs = r.GetNavigationFilePaths({fl.BaseObs}, {fl.RoverObs})
+            Assert.Equal({Path.ChangeExtension(fl.BaseObs, ".nav"), Path.Combine(fl.Folder, "100_0001", "100_0001_PPKNAV.nav")}, navs)
+            Dim t0 = New Date(2026, 3, 2, 1, 0, 0)
+            Assert.True(r.NavigationFileCoversWindow(navs(0), t0, t0.AddMinutes(2)))
+            Assert.False(r.NavigationFileCoversWindow(navs(0), t0, t0.AddHours(6)))
+            Assert.True(r.NavigationFileOverlapsWindow(navs(0), t0.AddHours(-3), t0))
+            Assert.False(r.NavigationFileOverlapsWindow(navs(0), t0.AddDays(1), t0.AddDays(1).AddHours(1)))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub BaselineDistanceRangeInKilometresOrMiles()
+        Dim f = Start()
+        Ui.Run(Sub()
+                   f.marks_offset.Clear()
+                   f.marks_offset.Add(New Object() {0, 0, 0, 0.0, 0.1, 0, ""})
+                   f.marks_offset.Add(New Object() {0, 0, 0, 0.2, 0.0, 0, ""})
+                   f.marks_offset.Add(New Object() {0, 0, 0, 0.0, 0.0, 0, ""}) ' no position: left out
+                   Dim km = f.GetDistanceRange(0, 0)
+                   Assert.Equal({11.1195, 22.239}, {Math.Round(km.Item1, 4), Math.Round(km.Item2, 3)})
+                   f.isUS = True
+                   Assert.Equal(13.819, Math.Round(f.GetDistanceRange(0, 0).Item2, 3))
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub GpsTimeConversions()
+        Dim gps = 2408 * 604800.0 + 90037.37 ' 2026-03-02 01:00:37.37 GPS = 01:00:19.37 UTC
+        Assert.Equal((2026, 90037.37), GpsTimeHelper.ConvertGpsEpochToGpsWeekTime(gps))
+        Assert.Equal(New Date(2026, 3, 2, 1, 0, 37, 370), GpsTimeHelper.GPSEpochToLocalTime(gps).ToUniversalTime())
+        Assert.Equal(New Date(2026, 3, 2, 1, 0, 19, 370), Helper.GpsToUtc(2408, 90037.37))
+        Assert.Equal(gps, New JsonImageLogFileReader().ConvertUtcMicrosecondsToGpsSeconds(1772413219370000), 3)
+        Dim e As New EventData With {.GpsTimeInSeconds = gps}
+        Assert.Equal({2408, 90037.37}, {e.GetGpsWeek(), Math.Round(e.GetGpsSecondsOfWeek(), 2)})
     End Sub
 End Class
