@@ -258,9 +258,9 @@ Public Class CameraCoordinatesHelper
                     End If
 
                     If t1 > t0 Then
-                        ' Longitude and latitude rates are in degrees per second, and height in
-                        ' metres per second.
-                        vel = {(lonD2 - lonD1) / (t1 - t0), (latD2 - latD1) / (t1 - t0), (r2 - r1) / (t1 - t0)}
+                        ' Latitude and longitude rates are in degrees per second, and height in
+                        ' metres per second (the order ShiftForExposureOffset reads).
+                        vel = {(latD2 - latD1) / (t1 - t0), (lonD2 - lonD1) / (t1 - t0), (r2 - r1) / (t1 - t0)}
                     End If
 
                     Dim add_sec As Int32 = 1

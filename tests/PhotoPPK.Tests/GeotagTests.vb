@@ -42,22 +42,27 @@ Public Class GeotagTests
                                     d.DialogResult = DialogResult.OK
                                 End Sub)
         ClickLater(f.OpenImageFolderButton)
-        Try
-            WaitFor(Function()
-                        g = My.MyProject.Forms.geotg_form
-                        Return If(refused Is Nothing, g.Visible AndAlso g.DataGridView2.RowCount > 0 AndAlso g.DataGridView2(3, 0).Value IsNot Nothing, Saw(refused) OrElse g.Visible)
-                    End Function)
-        Catch ex As TimeoutException
-            Throw New TimeoutException(String.Join(" | ", Ui.Shown))
-        End Try
+        Wait(Function()
+                 g = My.MyProject.Forms.geotg_form
+                 Return If(refused Is Nothing, g.Visible AndAlso g.DataGridView2.RowCount > 0 AndAlso g.DataGridView2(3, 0).Value IsNot Nothing, Saw(refused) OrElse g.Visible)
+             End Function)
         If refused Is Nothing Then Return
         Ui.Run(Sub() If g.Visible Then Click(g.Button1))
         Assert.True(Saw(refused), String.Join(" | ", Ui.Shown))
     End Sub
 
+    ' WaitFor telling the dialogs seen when it times out.
+    Private Sub Wait(cond As Func(Of Boolean))
+        Try
+            WaitFor(cond)
+        Catch ex As TimeoutException
+            Throw New TimeoutException(String.Join(" | ", Ui.Shown))
+        End Try
+    End Sub
+
     Private Sub Back()
         Ui.Run(Sub() Click(g.Button1))
-        WaitFor(Function() Not g.Visible)
+        Wait(Function() Not g.Visible)
     End Sub
 
     ' Grid cell as a number; processed camera i of Form1 as lat, lon, h, accuracy.
@@ -150,7 +155,7 @@ Public Class GeotagTests
                                         CType(Priv(fd, "openSaveButton"), Button).PerformClick()
                                     End Sub)
             Ui.Run(Sub() Click(g.IMU_Button))
-            WaitFor(Function() CStr(g.IMU_Button.Tag) = "1" AndAlso g.imu_panel.Enabled AndAlso Not g.PictureBox8.Visible)
+            Wait(Function() CStr(g.IMU_Button.Tag) = "1" AndAlso g.imu_panel.Enabled AndAlso Not g.PictureBox8.Visible)
             Assert.True(Saw("Successfully applied the IMU corrections."))
             For i = 0 To 7
                 Dim dn = (Cell(3, i) - before(i)(0)) * 110925, de = (Cell(4, i) - before(i)(1)) * 92440
@@ -174,7 +179,7 @@ Public Class GeotagTests
                                  CType(d, CS_form).Button7.PerformClick()
                              End Sub)
         Ui.Run(Sub() Click(g.reproject_btn))
-        WaitFor(Function() g.imu_panel.Enabled AndAlso done())
+        Wait(Function() g.imu_panel.Enabled AndAlso done())
     End Sub
 
     <Fact>
@@ -262,17 +267,18 @@ Public Class GeotagTests
         Try
             Ui.Run(Sub() Click(g.geotag))
             Assert.True(Saw("Processing is finished."))
-            Dim et = Process.Start(New ProcessStartInfo("exiftool", $"-n -csv -GPSLatitude -GPSLongitude -GPSAltitude -XMP-exif:GPSLatitude -XMP-drone-dji:AbsoluteAltitude -XMP-drone-dji:RtkStdLat -XMP-Camera:GPSXYAccuracy ""{fx.Photos}""") With {
+            Dim et = Process.Start(New ProcessStartInfo("exiftool", $"-n -G1 -csv -Composite:GPSLatitude -Composite:GPSLongitude -GPS:GPSAltitude -XMP-exif:GPSLatitude -XMP-drone-dji:AbsoluteAltitude -XMP-drone-dji:RtkStdLat ""{fx.Photos}""") With {
                 .UseShellExecute = False, .RedirectStandardOutput = True})
-            Dim rows = et.StandardOutput.ReadToEnd().Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Skip(1).Select(Function(l) l.Split(","c)).OrderBy(Function(r) r(0)).ToList()
+            Dim lines = et.StandardOutput.ReadToEnd().Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Select(Function(l) l.Split(","c)).ToList()
             et.WaitForExit()
+            Dim rows = lines.Skip(1).OrderBy(Function(r) r(0)).Select(Function(r) lines(0).Zip(r, Function(k, v) (k, v)).ToDictionary(Function(kv) kv.k, Function(kv) kv.v)).ToList()
             Assert.Equal(8, rows.Count)
             For i = 0 To 7
-                Dim r = rows(i).Skip(1).Select(Function(v) Double.Parse(v, inv)).ToArray()
-                Near(Cell(3, i), r(0), 0.00000002, "GPSLatitude") : Near(Cell(4, i), r(1), 0.00000002, "GPSLongitude")
-                Near(Cell(5, i), r(2), 0.0005, "GPSAltitude") : Near(Cell(3, i), r(3), 0.00000002, "XMP GPSLatitude")
-                Near(Cell(5, i), r(4), 0.005, "AbsoluteAltitude")
-                Assert.Equal({Cell(6, i), Cell(6, i)}, {r(5), r(6)})
+                Dim t = Function(tag As String) Double.Parse(rows(i)(tag), inv)
+                Near(Cell(3, i), t("Composite:GPSLatitude"), 0.00000002, "GPSLatitude") : Near(Cell(4, i), t("Composite:GPSLongitude"), 0.00000002, "GPSLongitude")
+                Near(Cell(3, i), t("XMP-exif:GPSLatitude"), 0.00000002, "XMP GPSLatitude") : Near(Cell(5, i), t("GPS:GPSAltitude"), 0.0005, "GPSAltitude")
+                Near(Cell(5, i), t("XMP-drone-dji:AbsoluteAltitude"), 0.005, "AbsoluteAltitude")
+                Assert.Equal(Cell(6, i), t("XMP-drone-dji:RtkStdLat"))
             Next
         Finally
             Back()

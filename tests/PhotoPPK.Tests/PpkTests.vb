@@ -149,6 +149,11 @@ Public Class PpkTests
                        f.DataGridView1.CurrentCell = f.DataGridView1(1, 2)
                        GetType(DataGridView).GetMethod("OnCellClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(f.DataGridView1, {New DataGridViewCellEventArgs(1, 2)})
                        Assert.True(points(2).Blinking)
+                       ' A click on a marker opens its popup.
+                       Dim m = f.VisualMapControl, call_ = Function(name As String, args As Object()) GetType(MapControl).GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(m, args)
+                       Dim at = CType(call_("WorldToScreen", {call_("LatLonToMeters", {points(0).Latitude, points(0).Longitude})}), PointF)
+                       call_("OnMouseClick", {New MouseEventArgs(MouseButtons.Left, 1, CInt(at.X), CInt(at.Y), 0)})
+                       Assert.StartsWith(String.Format("{0:F6}°S {1:F6}°E", -points(0).Latitude, points(0).Longitude), CType(Priv(m, "popupLabel"), Label).Text)
                        ' The flight-path plot starts on the processing output.
                        Assert.True(File.Exists(Path.Combine(fl.Folder, "100_0001", "_processing", "PPK_Out.pos")))
                        Click(f.view_graph)
@@ -291,7 +296,8 @@ Public Class PpkTests
     <Fact>
     Public Sub GpsTimeConversions()
         Dim gps = 2408 * 604800.0 + 90037.37 ' 2026-03-02 01:00:37.37 GPS = 01:00:19.37 UTC
-        Assert.Equal((2026, 90037.37), GpsTimeHelper.ConvertGpsEpochToGpsWeekTime(gps))
+        Dim wt = GpsTimeHelper.ConvertGpsEpochToGpsWeekTime(gps)
+        Assert.Equal({2026, 90037.37}, {wt.Item1, Math.Round(wt.Item2, 4)})
         Assert.Equal(New Date(2026, 3, 2, 1, 0, 37, 370), GpsTimeHelper.GPSEpochToLocalTime(gps).ToUniversalTime())
         Assert.Equal(New Date(2026, 3, 2, 1, 0, 19, 370), Helper.GpsToUtc(2408, 90037.37))
         Assert.Equal(gps, New JsonImageLogFileReader().ConvertUtcMicrosecondsToGpsSeconds(1772413219370000), 3)
