@@ -150,7 +150,7 @@ Public Class GeotagTests
             File.WriteAllLines(imu, Enumerable.Range(1, 8).Select(Function(i) $"{i} -33.8 151.2 130 0 0 {i * 40}"))
             Ui.Answer("DialogForm", Sub(d)
                                         Dim fd = CType(Priv(d, "owner"), FileDialog)
-                                        fd.FilterIndex = 3
+                                        CType(Priv(fd, "fileTypeComboBox"), ComboBox).SelectedIndex = 2 ' the "ID Lat Lng H Pitch Roll Yaw" text file
                                         CType(Priv(fd, "fileNameComboBox"), ComboBox).Text = imu
                                         CType(Priv(fd, "openSaveButton"), Button).PerformClick()
                                     End Sub)
