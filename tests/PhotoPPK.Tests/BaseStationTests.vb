@@ -1,7 +1,6 @@
-Imports System.Globalization
 Imports System.IO
 
-' Issue 3, Step 3: the base station dialog (typed positions, settings files, conversion tools, modes) from the main window.
+' Issue 3, Step 3: the base station dialog opened from the main window.
 Public Class BaseStationTests
     Implements IClassFixture(Of StandInService)
     Private ReadOnly svc As StandInService
@@ -17,11 +16,11 @@ Public Class BaseStationTests
             ImportLog(f, fl.RoverObs)
             Ui.Answer("BaseStationCoordinateSystemPrompt", Sub(p) p.DialogResult = DialogResult.No)
             If format = "utm" Then Ui.Answer("CS_form", Sub(c)
-                                                             Dim cs = CType(c, CS_form)
-                                                             cs.epsg_radio.Checked = True
-                                                             cs.epsg_text.Text = "32756" ' WGS 84 / UTM zone 56S
-                                                             c.BeginInvoke(Sub() cs.Button7.PerformClick())
-                                                         End Sub)
+                Dim cs = CType(c, CS_form)
+                cs.epsg_radio.Checked = True
+                cs.epsg_text.Text = "32756" ' WGS 84 / UTM zone 56S
+                c.BeginInvoke(Sub() cs.Button7.PerformClick())
+            End Sub)
             Dim baseObs = fl.BaseObs
             If format = "dms" Then ' the base logged in two files, opened together (a wildcard path)
                 Dim lines = File.ReadAllLines(baseObs), h = Array.FindIndex(lines, Function(l) l.Contains("END OF HEADER")) + 1
@@ -32,24 +31,24 @@ Public Class BaseStationTests
                 baseObs = Path.Combine(fl.Folder, "base", "base_1.obs") & "|" & Path.Combine(fl.Folder, "base", "base_2.obs")
             End If
             ImportBase(f, baseObs, Sub(b)
-                                          b.rnx_hdr_projected.Checked = True
-                                          b.enter_base_coords_chk.Checked = True ' the typed position excludes the header's
-                                          Assert.False(b.rnx_hdr_projected.Checked)
-                                          b.H_cs.Text = "50"
-                                          If format = "dms" Then
-                                              b.DMS.Checked = True
-                                              b.TextBox1.Text = "-33" : b.TextBox2.Text = "51" : b.TextBox3.Text = "36"
-                                              b.TextBox6.Text = "151" : b.TextBox5.Text = "12" : b.TextBox4.Text = "36"
-                                          Else
-                                              Click(b.set_prjs_btn)
-                                              Assert.Equal("Easting", b.Label10.Text)
-                                              b.E_cs.Text = "334416.394" : b.N_cs.Text = "6251925.360"
-                                              Click(b.Label15)
-                                              Dim v = Text.RegularExpressions.Regex.Matches(b.calculated_cs.Text, "-?[\d.]+").Cast(Of Text.RegularExpressions.Match).Select(Function(x) CDbl(x.Value)).ToArray()
-                                              Assert.Equal({151.21, -33.86, 50.0}, v.Select(Function(x) Math.Round(x, 7)))
-                                              Assert.EndsWith(" Ellipsoid", b.calculated_cs.Text)
-                                          End If
-                                      End Sub)
+                b.rnx_hdr_projected.Checked = True
+                b.enter_base_coords_chk.Checked = True ' the typed position excludes the header's
+                Assert.False(b.rnx_hdr_projected.Checked)
+                b.H_cs.Text = "50"
+                If format = "dms" Then
+                    b.DMS.Checked = True
+                    b.TextBox1.Text = "-33" : b.TextBox2.Text = "51" : b.TextBox3.Text = "36"
+                    b.TextBox6.Text = "151" : b.TextBox5.Text = "12" : b.TextBox4.Text = "36"
+                Else
+                    Click(b.set_prjs_btn)
+                    Assert.Equal("Easting", b.Label10.Text)
+                    b.E_cs.Text = "334416.394" : b.N_cs.Text = "6251925.360"
+                    Click(b.Label15)
+                    Dim v = b.calculated_cs.Text.Split({" "c, ":"c}, StringSplitOptions.RemoveEmptyEntries) ' Long: x   Lat: y   H: z Ellipsoid
+                    Assert.Equal({151.21, -33.86, 50}, {v(1), v(3), v(5)}.Select(Function(x) Math.Round(CDbl(x), 7)))
+                    Assert.Equal("Ellipsoid", v(6))
+                End If
+            End Sub)
             If format = "dms" Then Ui.Run(Sub() Assert.Equal(Path.Combine(fl.Folder, "base", "base_*.obs"), f.base_rinex))
             Ui.Run(Sub() f.ProcessButton.PerformClick())
             Dim cams = Cameras(f), truth = fl.Truth()
@@ -66,16 +65,16 @@ Public Class BaseStationTests
             ImportLog(f, fl.RoverObs)
             Dim blocker = Path.Combine(fl.Folder, "100_0001", "_processing")
             File.WriteAllText(blocker, "") ' a file where the processing folder goes
-            ' No navigation file is at hand without a base: the day's broadcast ephemeris comes from the archive (the stand-in).
+            ' Without a base no navigation file is at hand: the day's broadcast ephemeris comes from the archive (stand-in).
             Dim brdc = Path.Combine(svc.Data, "brdc", "2026", "061", "BRDC00IGS_R_20260610000_01D_MN.rnx")
             Directory.CreateDirectory(Path.GetDirectoryName(brdc))
             File.Copy(Path.ChangeExtension(fl.BaseObs, ".nav"), brdc, True)
             ImportBase(f, Nothing, Sub(b)
-                                       b.network_radio.Checked = True
-                                       Assert.True(b.TabControl1.Visible)
-                                       b.single_radio.Checked = True
-                                       Assert.False(b.TabControl1.Visible OrElse b.base_panel.Enabled)
-                                   End Sub)
+                b.network_radio.Checked = True
+                Assert.True(b.TabControl1.Visible)
+                b.single_radio.Checked = True
+                Assert.False(b.TabControl1.Visible OrElse b.base_panel.Enabled)
+            End Sub)
             Ui.Run(Sub() f.ProcessButton.PerformClick())
             Assert.True(Saw("Unable to prepare the processing folder"))
             Assert.Empty(Cameras(f))
@@ -95,18 +94,14 @@ Public Class BaseStationTests
         Using fl As New TestFlight("--seconds 90 --photos 3 --no-jpeg"), other As New TestFlight("--seconds 90 --photos 3 --no-jpeg --start 2026-03-03T01:00:00")
             Dim f = Start()
             ImportLog(f, fl.RoverObs)
-            Dim b As Base_station_frm = Nothing
-            Ui.Run(Sub() b = My.MyProject.Forms.Base_station_frm)
-            ClickLater(f.ImportBaseButton)
-            WaitFor(Function() b.Visible)
+            Dim b = BaseDialog(f)
             AnswerFile(other.BaseObs)
             ClickLater(b.OpenBase)
             WaitFor(Function() Saw("which does not cover this mission"))
             Ui.Run(Sub()
-                       Assert.False(f.ProcessButton.Enabled)
-                       Assert.False(f.ImportBaseButton.IconToggled)
-                       b.Close()
-                   End Sub)
+                Assert.False(f.ProcessButton.Enabled OrElse f.ImportBaseButton.IconToggled)
+                b.Close()
+            End Sub)
         End Using
     End Sub
 
@@ -116,33 +111,30 @@ Public Class BaseStationTests
         Try
             Dim f = Start()
             Ui.Run(Sub()
-                       With My.MyProject.Forms.Base_station_frm
-                           .N_cs.Text = "-33.86" : .E_cs.Text = "151.21" : .H_cs.Text = "50" : .BaseHeight.Text = "1.5" : .apc_text.Text = "0.1"
-                       End With
-                       With My.MyProject.Forms.Camera_form
-                           .RoverHeight.Text = "0.15" : .groundheight.Text = "1.2" : .lever_x.Text = "0.01" : .lever_y.Text = "0.02"
-                       End With
-                   End Sub)
+                With My.MyProject.Forms.Base_station_frm
+                    .N_cs.Text = "-33.86" : .E_cs.Text = "151.21" : .H_cs.Text = "50" : .BaseHeight.Text = "1.5" : .apc_text.Text = "0.1"
+                End With
+                With My.MyProject.Forms.Camera_form
+                    .RoverHeight.Text = "0.15" : .groundheight.Text = "1.2" : .lever_x.Text = "0.01" : .lever_y.Text = "0.02"
+                End With
+            End Sub)
             AnswerFile(psf)
             Ui.Run(Sub() f.SaveSettingsButton.PerformClick())
             Assert.Equal({"Projection,WGSGG", "Geoid,Ellipsoid", "Camera,DJI Phantom4P RTK,0.15,1.2,0.01,0.02", "Base,-33.86,151.21,50,1.5,0.1"}, File.ReadAllLines(psf))
             ' A fresh start: the base dialog's "load settings" box reads the file back into the forms.
             f = Start()
-            Dim b As Base_station_frm = Nothing
-            Ui.Run(Sub() b = My.MyProject.Forms.Base_station_frm)
-            ClickLater(f.ImportBaseButton)
-            WaitFor(Function() b.Visible)
+            Dim b = BaseDialog(f)
             AnswerFile(psf)
             Ui.Run(Sub()
-                       b.rnx_hdr_projected.Checked = True
-                       b.load_st_box.Checked = True
-                       Assert.Equal({"-33.86", "151.21", "50", "1.5", "0.1"}, {b.N_cs.Text, b.E_cs.Text, b.H_cs.Text, b.BaseHeight.Text, b.apc_text.Text})
-                       Assert.True(b.enter_base_coords_chk.Checked AndAlso Not b.rnx_hdr_projected.Checked)
-                       With My.MyProject.Forms.Camera_form
-                           Assert.Equal({"0.15", "1.2", "0.01", "0.02"}, { .RoverHeight.Text, .groundheight.Text, .lever_x.Text, .lever_y.Text})
-                       End With
-                       b.Close()
-                   End Sub)
+                b.rnx_hdr_projected.Checked = True
+                b.load_st_box.Checked = True
+                Assert.Equal({"-33.86", "151.21", "50", "1.5", "0.1"}, {b.N_cs.Text, b.E_cs.Text, b.H_cs.Text, b.BaseHeight.Text, b.apc_text.Text})
+                Assert.True(b.enter_base_coords_chk.Checked AndAlso Not b.rnx_hdr_projected.Checked)
+                With My.MyProject.Forms.Camera_form
+                    Assert.Equal({"0.15", "1.2", "0.01", "0.02"}, { .RoverHeight.Text, .groundheight.Text, .lever_x.Text, .lever_y.Text})
+                End With
+                b.Close()
+            End Sub)
             File.WriteAllLines(old, {"Projection,WGSGG", "Geoid,Ellipsoid", "Base,1,2,3,4"})
             AnswerFile(old)
             Ui.Run(Sub() f.LoadSettingsButton.PerformClick())
@@ -165,22 +157,19 @@ Public Class BaseStationTests
                 sb.Append(lines(i).PadRight(41) & String.Concat(recs.Select(Function(r) r.Substring(0, 3))) & vbLf & vbLf)
                 For Each r In recs
                     Dim blocks = Enumerable.Range(0, (r.Length - 3 + 15) \ 16).Select(Function(k) r.Substring(3 + 16 * k).PadRight(16).Substring(0, 16)).ToList()
-                    sb.Append(String.Join(" ", blocks.Select(Function(o) If(o.Substring(0, 14).Trim() = "", "", "0&" & CLng(Decimal.Parse(o.Substring(0, 14), CultureInfo.InvariantCulture) * 1000)))) & " " &
+                    sb.Append(String.Join(" ", blocks.Select(Function(o) If(o.Substring(0, 14).Trim() = "", "", "0&" & CLng(Decimal.Parse(o.Substring(0, 14), Globalization.CultureInfo.InvariantCulture) * 1000)))) & " " &
                               String.Concat(blocks.Select(Function(o) o.Substring(14, 2).Replace(" "c, "&"c))) & vbLf)
                 Next
                 i += n + 1
             End While
             File.WriteAllText(crx, sb.ToString())
-            Dim f = Start(), b As Base_station_frm = Nothing
-            Ui.Run(Sub() b = My.MyProject.Forms.Base_station_frm)
-            ClickLater(f.ImportBaseButton)
-            WaitFor(Function() b.Visible)
+            Dim b = BaseDialog(Start())
             AnswerFile(crx)
             Ui.Run(Sub()
-                       b.network_radio.Checked = True
-                       b.TabControl1.SelectedTab = b.TabPage6
-                       b.Button1.PerformClick()
-                   End Sub)
+                b.network_radio.Checked = True
+                b.TabControl1.SelectedTab = b.TabPage6
+                b.Button1.PerformClick()
+            End Sub)
             Assert.True(Saw("Successfully converted to rinex file"))
             Assert.Equal(lines.Select(Function(l) l.TrimEnd()), File.ReadAllLines(Path.ChangeExtension(crx, ".rnx")))
             Ui.Run(Sub() b.Close())

@@ -179,7 +179,12 @@ Public Class GeotagTests
                                  CType(d, CS_form).Button7.PerformClick()
                              End Sub)
         Ui.Run(Sub() Click(g.reproject_btn))
-        Wait(Function() g.imu_panel.Enabled AndAlso done())
+        Try
+            Wait(Function() g.imu_panel.Enabled AndAlso done())
+        Catch ex As Exception
+            Ui.Run(Sub() IO.File.AppendAllText("/tmp/photo2t/log.txt", $"{g.imu_panel.Enabled} {g.Enabled} {g.imu_panel.Parent?.Enabled} {f.Enabled} {g.DataGridView2(3, 7).Value} {g.DataGridView2(3, 0).Value} {Form1.Projection} {Form1.Custom_CS}" & vbLf))
+            Throw
+        End Try
     End Sub
 
     <Fact>

@@ -1,20 +1,14 @@
 Imports System.IO
 Imports System.Reflection
 
-' Issue 3: the PPK workflow from the main window (import log, timestamps, base, process, results, preferences)
-' on flights made by gnss-sim, click by click from the program's start.
+' Issue 3: the PPK workflow from the main window on flights made by gnss-sim, click by click from the program's start.
 Public Module Ppk
-    Private Const Any = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
+    Public Const Any = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
 
     Public Function Priv(o As Object, name As String) As Object
         Dim t = o.GetType()
-        Do
-            Dim fi = t.GetField(name, Any)
-            If fi IsNot Nothing Then Return fi.GetValue(o)
-            Dim pi = t.GetProperty(name, Any)
-            If pi IsNot Nothing Then Return pi.GetValue(o)
-            t = t.BaseType
-        Loop
+        While t.GetField(name, Any) Is Nothing : t = t.BaseType : End While
+        Return t.GetField(name, Any).GetValue(o)
     End Function
 
     ' The program started afresh: new default forms, Form1 shown (its Load runs).
@@ -22,31 +16,31 @@ Public Module Ppk
         Ui.Reset()
         Dim f As Form1 = Nothing
         Ui.Run(Sub()
-                   With My.MyProject.Forms
-                       .Form1 = Nothing : .Base_station_frm = Nothing : .CS_form = Nothing : .Camera_form = Nothing : .geotg_form = Nothing
-                       f = .Form1
-                   End With
-                   f.Show()
-               End Sub)
+            With My.MyProject.Forms
+                .Form1 = Nothing : .Base_station_frm = Nothing : .CS_form = Nothing : .Camera_form = Nothing : .geotg_form = Nothing
+                f = .Form1
+            End With
+            f.Show()
+        End Sub)
         Return f
     End Function
 
-    ' Answers Mono's file dialogs (CommonDialog's DialogForm) with these paths, typed in the name box and confirmed.
+    ' Answers Mono's file dialogs (CommonDialog's DialogForm): the path typed and confirmed.
     Public Sub AnswerFile(ParamArray paths As String())
         Ui.Answer("DialogForm", Sub(d)
-                                    Dim fd = Priv(d, "owner"), box = CType(Priv(fd, "fileNameComboBox"), ComboBox), ok = CType(Priv(fd, "openSaveButton"), Button)
-                                    If paths.Length > 1 Then ' Mono's name box takes one file: the selection is handed over as chosen
-                                        GetType(FileDialog).GetField("fileNames", Any).SetValue(fd, paths)
-                                        GetType(FileDialog).GetField("disable_form_closed_event", Any).SetValue(fd, True)
-                                        d.DialogResult = DialogResult.OK
-                                        Return
-                                    End If
-                                    box.Text = paths(0)
-                                    d.BeginInvoke(Sub() ok.PerformClick())
-                                End Sub)
+            Dim fd = Priv(d, "owner"), box = CType(Priv(fd, "fileNameComboBox"), ComboBox), ok = CType(Priv(fd, "openSaveButton"), Button)
+            If paths.Length > 1 Then ' Mono's name box takes one file: several are handed over as chosen
+                GetType(FileDialog).GetField("fileNames", Any).SetValue(fd, paths)
+                GetType(FileDialog).GetField("disable_form_closed_event", Any).SetValue(fd, True)
+                d.DialogResult = DialogResult.OK
+                Return
+            End If
+            box.Text = paths(0)
+            d.BeginInvoke(Sub() ok.PerformClick())
+        End Sub)
     End Sub
 
-    ' Raises c's Click after the current UI work returns, so a dialog it opens stays open while the test goes on.
+    ' Clicks c after the current UI work, so a dialog it opens stays open while the test goes on.
     Public Sub ClickLater(c As Control)
         Ui.Run(Sub() c.BeginInvoke(Sub() Click(c)))
     End Sub
@@ -69,38 +63,40 @@ Public Module Ppk
         Return Ui.Shown.Any(Function(s) s.Contains(text))
     End Function
 
-    ' Step 1 through ImportLogButton with the flight's rover log.
     Public Sub ImportLog(f As Form1, log As String)
         AnswerFile(log)
         Ui.Run(Sub() f.ImportLogButton.PerformClick())
     End Sub
 
-    ' Step 3: the base dialog opened from Form1, the base file opened there (rinex mode; several: a|b; none: standalone mode), set() run, OK clicked.
-    Public Function ImportBase(f As Form1, baseObs As String, Optional [set] As Action(Of Base_station_frm) = Nothing) As Base_station_frm
+    Public Function BaseDialog(f As Form1) As Base_station_frm
         Dim b As Base_station_frm = Nothing
         Ui.Run(Sub() b = My.MyProject.Forms.Base_station_frm)
         ClickLater(f.ImportBaseButton)
         WaitFor(Function() b.Visible)
+        Return b
+    End Function
+
+    ' Step 3: the base file opened in rinex mode (several: a|b; none: standalone mode), set() run, OK clicked.
+    Public Sub ImportBase(f As Form1, baseObs As String, Optional [set] As Action(Of Base_station_frm) = Nothing)
+        Dim b = BaseDialog(f)
         Ui.Run(Sub() If baseObs Is Nothing Then b.single_radio.Checked = True Else b.rinex_radio.Checked = True)
         If baseObs IsNot Nothing Then
             AnswerFile(baseObs.Split("|"c))
             ClickLater(b.OpenBase)
-            WaitFor(Function() b.BaseLog.Text <> "" AndAlso Not b.PictureBox1.Visible AndAlso b.Cursor <> Cursors.WaitCursor)
+            WaitFor(Function() f.ImportBaseButton.IconToggled)
         End If
         If [set] IsNot Nothing Then Ui.Run(Sub() [set](b))
         ClickLater(b.Ok_btn)
         WaitFor(Function() Not b.Visible)
-        Return b
-    End Function
+    End Sub
 
-    ' The grid's rows as lat, lon, h, accuracy.
-    Public Function Cameras(f As Form1) As List(Of Double())
+    Public Function Cameras(f As Form1) As List(Of Double()) ' lat, lon, h, accuracy
         Dim rows As List(Of Double()) = Nothing
         Ui.Run(Sub() rows = f.DataGridView1.Rows.Cast(Of DataGridViewRow).Select(Function(r) Enumerable.Range(1, 4).Select(Function(i) CDbl(r.Cells(i).Value)).ToArray()).ToList())
         Return rows
     End Function
 
-    ' Horizontal and vertical distance (m) of a grid camera from the generator's camera truth.
+    ' Horizontal and vertical miss (m) of a grid camera from the camera truth.
     Public Function Miss(cam As Double(), truth As Dictionary(Of String, String)) As Double()
         Dim lat = CDbl(truth("cam_lat")), lon = CDbl(truth("cam_lon"))
         Dim dn = (cam(0) - lat) * 111320, de = (cam(1) - lon) * 111320 * Math.Cos(lat * Math.PI / 180)
@@ -117,22 +113,17 @@ Public Class PpkTests
             Dim f = Start()
             ImportLog(f, fl.RoverObs)
             Ui.Run(Sub()
-                       Assert.Equal(New Date(2026, 3, 2, 1, 0, 0), f.t_start)
-                       Assert.Equal(New Date(2026, 3, 2, 1, 2, 0), f.t_end)
-                       Assert.Equal(1, f.obsInterval)
-                       Assert.Equal("8", f.events_label.Text)
-                       Assert.True(f.ImportLogButton.IconToggled AndAlso f.ImportTimestampButton.IconToggled AndAlso f.ImportBaseButton.Enabled)
-                       Assert.True(f.MissionDurationWarningLabel.Visible) ' 2 min < 15 min
-                   End Sub)
+                Assert.Equal({New Date(2026, 3, 2, 1, 0, 0), New Date(2026, 3, 2, 1, 2, 0)}, {f.t_start, f.t_end})
+                Assert.True(f.obsInterval = 1 AndAlso f.events_label.Text = "8" AndAlso f.ImportLogButton.IconToggled AndAlso f.ImportTimestampButton.IconToggled)
+                Assert.True(f.ImportBaseButton.Enabled AndAlso f.MissionDurationWarningLabel.Visible) ' 2 min < 15 min
+            End Sub)
             Ui.Answer("BaseStationCoordinateSystemPrompt", Sub(p) p.DialogResult = DialogResult.No) ' WGS84, not GDA2020
             ImportBase(f, fl.BaseObs, Sub(b) b.rnx_hdr_projected.Checked = True)
             Ui.Run(Sub()
-                       Dim b = My.MyProject.Forms.Base_station_frm
-                       Assert.Equal({"-33.86000000", "151.21000000", "50.000"}, {b.N_cs.Text, b.E_cs.Text, b.H_cs.Text})
-                       Assert.Equal("0.5 km", f.BaselineDistanceDescriptionLabel.Text)
-                       Assert.False(f.BaselineDistanceWarningLabel.Visible)
-                       Assert.True(f.ProcessButton.Enabled)
-                   End Sub)
+                Dim b = My.MyProject.Forms.Base_station_frm
+                Assert.Equal({"-33.86000000", "151.21000000", "50.000", "0.5 km"}, {b.N_cs.Text, b.E_cs.Text, b.H_cs.Text, f.BaselineDistanceDescriptionLabel.Text})
+                Assert.True(f.ProcessButton.Enabled AndAlso Not f.BaselineDistanceWarningLabel.Visible)
+            End Sub)
             Ui.Run(Sub() f.ProcessButton.PerformClick())
             Dim cams = Cameras(f), truth = fl.Truth()
             Assert.Equal(8, cams.Count)
@@ -141,43 +132,39 @@ Public Class PpkTests
                 Assert.True(m(0) < 0.03 AndAlso m(1) < 0.05, $"camera {i + 1} is {m(0):F3} m / {m(1):F3} m off")
             Next
             Ui.Run(Sub()
-                       Assert.Equal("8 (100%)", f.Fixed03StatLabel.Text)
-                       Dim points = CType(Priv(f.VisualMapControl, "Points"), IList).Cast(Of MapControl.MapPoint).ToList()
-                       Assert.Equal(8, points.Count)
-                       Assert.All(points, Sub(p) Assert.Equal(Color.Green.ToArgb(), p.MarkerColor.ToArgb()))
-                       ' A click on the third row blinks its marker.
-                       f.DataGridView1.CurrentCell = f.DataGridView1(1, 2)
-                       GetType(DataGridView).GetMethod("OnCellClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(f.DataGridView1, {New DataGridViewCellEventArgs(1, 2)})
-                       Assert.True(points(2).Blinking)
-                       ' A click on a marker opens its popup.
-                       Dim m = f.VisualMapControl, call_ = Function(name As String, args As Object()) GetType(MapControl).GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(m, args)
-                       Dim at = CType(call_("WorldToScreen", {call_("LatLonToMeters", {points(0).Latitude, points(0).Longitude})}), PointF)
-                       call_("OnMouseClick", {New MouseEventArgs(MouseButtons.Left, 1, CInt(at.X), CInt(at.Y), 0)})
-                       Assert.StartsWith(String.Format("{0:F6}°S {1:F6}°E", -points(0).Latitude, points(0).Longitude), CType(Priv(m, "popupLabel"), Label).Text)
-                       ' The flight-path plot starts on the processing output.
-                       Assert.True(File.Exists(Path.Combine(fl.Folder, "100_0001", "_processing", "PPK_Out.pos")))
-                       Click(f.view_graph)
-                       Dim plot = CType(Priv(f, "Plot_Process"), Process)
-                       Assert.False(plot.HasExited)
-                       plot.Kill()
-                   End Sub)
+                Assert.Equal("8 (100%)", f.Fixed03StatLabel.Text)
+                Dim points = CType(Priv(f.VisualMapControl, "Points"), IList).Cast(Of MapControl.MapPoint).ToList()
+                Assert.Equal(8, points.Count)
+                Assert.All(points, Sub(p) Assert.Equal(Color.Green.ToArgb(), p.MarkerColor.ToArgb()))
+                f.DataGridView1.CurrentCell = f.DataGridView1(1, 2)
+                GetType(DataGridView).GetMethod("OnCellClick", Any).Invoke(f.DataGridView1, {New DataGridViewCellEventArgs(1, 2)})
+                Assert.True(points(2).Blinking)
+                Dim m = f.VisualMapControl, call_ = Function(name As String, args As Object()) GetType(MapControl).GetMethod(name, Any).Invoke(m, args)
+                Dim at = CType(call_("WorldToScreen", {call_("LatLonToMeters", {points(0).Latitude, points(0).Longitude})}), PointF)
+                call_("OnMouseClick", {New MouseEventArgs(MouseButtons.Left, 1, CInt(at.X), CInt(at.Y), 0)})
+                Assert.StartsWith(String.Format("{0:F6}°S {1:F6}°E", -points(0).Latitude, points(0).Longitude), CType(Priv(m, "popupLabel"), Label).Text)
+                Assert.True(File.Exists(Path.Combine(fl.Folder, "100_0001", "_processing", "PPK_Out.pos")))
+                Click(f.view_graph)
+                Dim plot = CType(Priv(f, "_Plot_Process"), Process) ' the flight-path plot
+                Assert.False(plot.HasExited)
+                plot.Kill()
+            End Sub)
         End Using
     End Sub
 
     <Theory, InlineData(True), InlineData(False)>
     Public Sub ImportLogOffersSiblingFlightsOfTheMission(together As Boolean)
-        Using fl As New TestFlight(), other As New TestFlight("--seconds 90 --photos 3 --no-jpeg --start 2026-03-02T01:20:00")
+        Using fl As New TestFlight("--seconds 90 --photos 3 --no-jpeg"), other As New TestFlight("--seconds 90 --photos 3 --no-jpeg --start 2026-03-02T01:20:00")
             Directory.Move(Path.Combine(other.Folder, "100_0001"), Path.Combine(fl.Folder, "100_0002"))
             Dim f = Start()
             Ui.Answer("MultiFlightPrompt", Sub(p) p.DialogResult = If(together, DialogResult.OK, DialogResult.No))
             ImportLog(f, fl.RoverObs)
             Assert.True(Saw("MultiFlightPrompt"))
             Ui.Run(Sub()
-                       Assert.Equal(If(together, 2, 1), f.flightSet.Flights.Count)
-                       Assert.Equal(If(together, 11, 8), f.eventEpochs.Count)
-                       Assert.Equal(If(together, New Date(2026, 3, 2, 1, 21, 30), New Date(2026, 3, 2, 1, 2, 0)), f.t_end)
-                       Assert.Equal(fl.RoverObs, f.AircraftLog.Text)
-                   End Sub)
+                Assert.Equal({If(together, 2, 1), If(together, 6, 3)}, {f.flightSet.Flights.Count, f.eventEpochs.Count})
+                Assert.Equal(If(together, New Date(2026, 3, 2, 1, 21, 30), New Date(2026, 3, 2, 1, 1, 30)), f.t_end)
+                Assert.Equal(fl.RoverObs, f.AircraftLog.Text)
+            End Sub)
             ' A mission takes its timestamps from each flight's marker file: a manual Step 2 is refused.
             If together Then ClickLater(f.ImportTimestampButton) : WaitFor(Function() Saw("In a multi-flight mission"))
         End Using
@@ -197,16 +184,16 @@ Public Class PpkTests
             AnswerFile(file)
             Ui.Run(Sub() f.ImportTimestampButton.PerformClick())
             Ui.Run(Sub()
-                       Dim n = If(kind = "mrk", 3, If(kind = "json", 1, 0))
-                       Assert.Equal(n.ToString(), f.events_label.Text)
-                       Assert.Equal(n, f.eventEpochs.Count)
-                       Assert.Equal(n > 0, f.ImportTimestampButton.IconToggled)
-                       If n = 0 Then Return
-                       ' GPS seconds and N/E/V offsets (mm) of the first event; the JSON one is at 2026-03-02 01:00:19.37021 UTC.
-                       Dim e = If(kind = "json", {"2408", "90037.37021", "1", "2", "194"}, {t(0)("gps_week"), t(0)("gps_sow"), t(0)("off_n_mm"), t(0)("off_e_mm"), t(0)("off_v_mm")}).Select(Function(x) CDbl(x)).ToArray()
-                       Assert.Equal(e(0) * 604800 + e(1), f.eventEpochs(0), 2)
-                       Assert.Equal(e.Skip(2), CType(f.marks_offset(0), Object()).Take(3).Select(Function(v) Math.Round(CDbl(v))))
-                   End Sub)
+                Dim n = If(kind = "mrk", 3, If(kind = "json", 1, 0))
+                Assert.Equal(n.ToString(), f.events_label.Text)
+                Assert.Equal(n, f.eventEpochs.Count)
+                Assert.Equal(n > 0, f.ImportTimestampButton.IconToggled)
+                If n = 0 Then Return
+                ' GPS seconds and N/E/V offsets (mm) of the first event (the JSON one at 01:00:19.37021 UTC).
+                Dim e = If(kind = "json", {"2408", "90037.37021", "1", "2", "194"}, {t(0)("gps_week"), t(0)("gps_sow"), t(0)("off_n_mm"), t(0)("off_e_mm"), t(0)("off_v_mm")}).Select(Function(x) CDbl(x)).ToArray()
+                Assert.Equal(e(0) * 604800 + e(1), f.eventEpochs(0), 2)
+                Assert.Equal(e.Skip(2), CType(f.marks_offset(0), Object()).Take(3).Select(Function(v) Math.Round(CDbl(v))))
+            End Sub)
             If kind <> "empty" Then Return
             ImportLog(f, fl.RoverObs)
             ImportBase(f, Nothing)
@@ -224,13 +211,13 @@ Public Class PpkTests
         Try
             Dim f = Start(), l1 = ""
             Ui.Answer("PreferencesForm", Sub(p)
-                                             CType(Priv(p, "elevationMask"), NumericUpDown).Value = 25
-                                             CType(Priv(p, "glonass"), CheckBox).Checked = False
-                                             Dim snr = CType(Priv(p, "snrMask"), SnrMaskControl)
-                                             snr.SetSnrValue(10, 30)
-                                             l1 = snr.GetSnrValuesAsString()
-                                             p.BeginInvoke(Sub() CType(p.AcceptButton, Button).PerformClick())
-                                         End Sub)
+                CType(Priv(p, "elevationMask"), NumericUpDown).Value = 25
+                CType(Priv(p, "glonass"), CheckBox).Checked = False
+                Dim snr = CType(Priv(p, "snrMask"), SnrMaskControl)
+                snr.SetSnrValue(10, 30)
+                l1 = snr.GetSnrValuesAsString()
+                p.BeginInvoke(Sub() CType(p.AcceptButton, Button).PerformClick())
+            End Sub)
             Ui.Run(Sub() f.PreferencesButton.PerformClick())
             Dim saved = PreferencesForm.LoadFromFile(file)
             Assert.True(saved.ElevationMask = 25 AndAlso Not saved.GlonassEnabled AndAlso saved.GpsEnabled)
@@ -263,11 +250,11 @@ Public Class PpkTests
             File.WriteAllText(Path.Combine(fl.Folder, "base", "other.nav"), File.ReadAllText(Path.ChangeExtension(fl.BaseObs, ".nav")))
             Dim f = Start()
             Ui.Run(Sub()
-                       f.ProcessRinexFile(fl.RoverObs)
-                       Assert.Equal({New Date(2026, 3, 2, 1, 0, 0), New Date(2026, 3, 2, 1, 1, 30)}, {f.t_start, f.t_end})
-                       Assert.Equal(2, f.obsInterval)
-                       Assert.True(f.ObsIntervalWarningLabel.Visible AndAlso f.MissionDurationWarningLabel.Visible)
-                   End Sub)
+                f.ProcessRinexFile(fl.RoverObs)
+                Assert.Equal({New Date(2026, 3, 2, 1, 0, 0), New Date(2026, 3, 2, 1, 1, 30)}, {f.t_start, f.t_end})
+                Assert.Equal(2, f.obsInterval)
+                Assert.True(f.ObsIntervalWarningLabel.Visible AndAlso f.MissionDurationWarningLabel.Visible)
+            End Sub)
             Dim r As New Rinex(), navs = r.GetNavigationFilePaths({fl.BaseObs}, {fl.RoverObs})
             Assert.Equal({Path.ChangeExtension(fl.BaseObs, ".nav"), Path.Combine(fl.Folder, "100_0001", "100_0001_PPKNAV.nav")}, navs)
             Dim t0 = New Date(2026, 3, 2, 1, 0, 0)
@@ -282,26 +269,24 @@ Public Class PpkTests
     Public Sub BaselineDistanceRangeInKilometresOrMiles()
         Dim f = Start()
         Ui.Run(Sub()
-                   f.marks_offset.Clear()
-                   f.marks_offset.Add(New Object() {0, 0, 0, 0.0, 0.1, 0, ""})
-                   f.marks_offset.Add(New Object() {0, 0, 0, 0.2, 0.0, 0, ""})
-                   f.marks_offset.Add(New Object() {0, 0, 0, 0.0, 0.0, 0, ""}) ' no position: left out
-                   Dim km = f.GetDistanceRange(0, 0)
-                   Assert.Equal({11.1195, 22.239}, {Math.Round(km.Item1, 4), Math.Round(km.Item2, 3)})
-                   f.isUS = True
-                   Assert.Equal(13.819, Math.Round(f.GetDistanceRange(0, 0).Item2, 3))
-               End Sub)
+            f.marks_offset.Clear()
+            f.marks_offset.Add(New Object() {0, 0, 0, 0.0, 0.1, 0, ""})
+            f.marks_offset.Add(New Object() {0, 0, 0, 0.2, 0.0, 0, ""})
+            f.marks_offset.Add(New Object() {0, 0, 0, 0.0, 0.0, 0, ""}) ' no position: left out
+            Dim km = f.GetDistanceRange(0, 0)
+            Assert.Equal({11.1195, 22.239}, {Math.Round(km.Item1, 4), Math.Round(km.Item2, 3)})
+            f.isUS = True
+            Assert.Equal(13.819, Math.Round(f.GetDistanceRange(0, 0).Item2, 3))
+        End Sub)
     End Sub
 
     <Fact>
     Public Sub GpsTimeConversions()
-        Dim gps = 2408 * 604800.0 + 90037.37 ' 2026-03-02 01:00:37.37 GPS = 01:00:19.37 UTC
+        Dim gps = 2408 * 604800.0 + 90037.37, e As New EventData With {.GpsTimeInSeconds = gps} ' 2026-03-02 01:00:37.37 GPS, 01:00:19.37 UTC
         Dim wt = GpsTimeHelper.ConvertGpsEpochToGpsWeekTime(gps)
-        Assert.Equal({2026, 90037.37}, {wt.Item1, Math.Round(wt.Item2, 4)})
+        Assert.Equal({2026, 90037.37, 2408, 90037.37}, {wt.Item1, Math.Round(wt.Item2, 4), e.GetGpsWeek(), Math.Round(e.GetGpsSecondsOfWeek(), 4)})
         Assert.Equal(New Date(2026, 3, 2, 1, 0, 37, 370), GpsTimeHelper.GPSEpochToLocalTime(gps).ToUniversalTime())
         Assert.Equal(New Date(2026, 3, 2, 1, 0, 19, 370), Helper.GpsToUtc(2408, 90037.37))
         Assert.Equal(gps, New JsonImageLogFileReader().ConvertUtcMicrosecondsToGpsSeconds(1772413219370000), 3)
-        Dim e As New EventData With {.GpsTimeInSeconds = gps}
-        Assert.Equal({2408, 90037.37}, {e.GetGpsWeek(), Math.Round(e.GetGpsSecondsOfWeek(), 2)})
     End Sub
 End Class
