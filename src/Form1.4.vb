@@ -40,15 +40,16 @@ Partial Public Class Form1
     End Function
 
     ''' <summary>
-    ''' The GPS-time epoch matched to each photo row.
+    ''' The GPS-time epoch matched to each photo row, in seconds of the GPS week (the scale of
+    ''' the IMU logs that geotg_form matches against it).
     ''' </summary>
     Public Function RowAlignedEpochs() As ArrayList
         If photoEventIndex.Count = 0 Then
-            Return New ArrayList(eventEpochs.ToArray())
+            Return New ArrayList(eventEpochs.Select(Function(t) t Mod 604800).ToArray())
         End If
         Dim aligned As New ArrayList()
         For Each idx As Integer In photoEventIndex
-            aligned.Add(eventEpochs(idx))
+            aligned.Add(eventEpochs(idx) Mod 604800)
         Next
         Return aligned
     End Function

@@ -101,6 +101,11 @@ Partial Public Class geotg_form
         ' The apartment state must be set before Start; calling SetApartmentState on a thread that
         ' has already started throws.
         ft.SetApartmentState(ApartmentState.STA)
+        ' Mono runs Invoke on a control that has no window yet on the calling thread, which then owns
+        ' the window; the windows add_imu invokes on are made here, on the UI thread.
+        For Each c As Windows.Forms.Control In {imu_panel, PictureBox8, imu_pnl, export}
+            c.Handle.ToString()
+        Next
         ft.Start()
     End Sub
 

@@ -42,7 +42,13 @@ Public Module Ppk
 
     ' Clicks c after the current UI work, so a dialog it opens stays open while the test goes on.
     Public Sub ClickLater(c As Control)
-        Ui.Run(Sub() c.BeginInvoke(Sub() Click(c)))
+        Ui.Run(Sub() c.BeginInvoke(Sub()
+                                        Try
+                                            Click(c)
+                                        Catch ex As Exception
+                                            Ui.Shown.Add("exception: " & If(ex.InnerException, ex).Message) ' else lost in BeginInvoke
+                                        End Try
+                                    End Sub))
     End Sub
 
     Public Sub Click(c As Control)

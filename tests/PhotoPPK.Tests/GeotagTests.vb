@@ -47,7 +47,7 @@ Public Class GeotagTests
                  Return If(refused Is Nothing, g.Visible AndAlso g.DataGridView2.RowCount > 0 AndAlso g.DataGridView2(3, 0).Value IsNot Nothing, Saw(refused) OrElse g.Visible)
              End Function)
         If refused Is Nothing Then Return
-        Ui.Run(Sub() If g.Visible Then Click(g.Button1))
+        If g.Visible Then Back()
         Assert.True(Saw(refused), String.Join(" | ", Ui.Shown))
     End Sub
 
@@ -60,9 +60,10 @@ Public Class GeotagTests
         End Try
     End Sub
 
+    ' Waits until ShowDialog has returned too: Mono ends the modal loop only on a later message.
     Private Sub Back()
         Ui.Run(Sub() Click(g.Button1))
-        Wait(Function() Not g.Visible)
+        Wait(Function() Not g.Visible AndAlso Not g.Modal)
     End Sub
 
     ' Grid cell as a number; processed camera i of Form1 as lat, lon, h, accuracy.
@@ -109,7 +110,7 @@ Public Class GeotagTests
                 Near(CDbl(truth(i)("yaw")), Cell(8, i), 0.001, "EXIF yaw")
             Next
             Ui.Run(Sub()
-                       Assert.Equal(f.eventEpochs.Cast(Of Object), geotg_form.tsg.Cast(Of Object))
+                       Assert.Equal(f.eventEpochs.Select(Function(t) CObj(t Mod 604800)), geotg_form.tsg.Cast(Of Object))
                        Assert.Equal("Coordinate System : WGS84 Latitude/Longitude", g.geotag_label.Text)
                        Assert.True(g.geotag.Enabled AndAlso g.export.Enabled)
                    End Sub)
@@ -133,8 +134,10 @@ Public Class GeotagTests
         End Try
     End Sub
 
-    <Fact>
-    Public Sub ImuTextFileMovesEachCameraByTheLeverArmOnceDjiAnglesAreNotApplied()
+    ' IMU files by their type in the open dialog: 0 DJI CSV log, 2 "ID Lat Lng H Pitch Roll Yaw" text, 3 VectorNav CSV;
+    ' the logs are matched to the photos by time (GPS seconds of week), the text file by line.
+    <Theory, InlineData(2), InlineData(0), InlineData(3)>
+    Public Sub ImuFileMovesEachCameraByTheLeverArmOnceDjiAnglesAreNotApplied(type As Integer)
         ' A non-DJI camera (as a settings file sets it) shows the IMU panel.
         Ui.Run(Sub() My.MyProject.Forms.Camera_form.cameratype.SelectedIndex = 1)
         Open()
@@ -151,17 +154,25 @@ Public Class GeotagTests
                        f.dj = False
                        Form1.x_lev = 0.3 : Form1.y_lev = 0.4 : Form1.rh = 0.2 ' a 0.5 m lever arm, antenna 0.2 m above the camera
                    End Sub)
-            Dim imu = Path.Combine(fx.Flight.Folder, "imu.txt")
-            File.WriteAllLines(imu, Enumerable.Range(1, 8).Select(Function(i) $"{i} -33.8 151.2 130 0 0 {i * 40}"))
+            Dim imu = Path.Combine(fx.Flight.Folder, $"imu{type}.txt"), t0 = fx.Flight.Truth()(0)
+            Dim sow0 = Math.Floor(Double.Parse(t0("gps_sow"), inv)), utc0 = Date.Parse(t0("utc"), inv)
+            Dim seconds = Enumerable.Range(-5, 60).Select(Function(k) sow0 + k) ' the events span 32 s
+            Select Case type
+                Case 2 : File.WriteAllLines(imu, Enumerable.Range(1, 8).Select(Function(i) $"{i} -33.8 151.2 130 0 0 {i * 40}"))
+                Case 0 : File.WriteAllLines(imu, {"GPS:dateTimeStamp,IMU_ATTI(0):roll,IMU_ATTI(0):pitch,IMU_ATTI(0):yaw"}.Concat(
+                    seconds.Select(Function(t) $"{utc0.AddSeconds(t - sow0):yyyy-MM-ddTHH:mm:ss}Z,0,0,{t Mod 360}")))
+                Case 3 : File.WriteAllLines(imu, {String.Join(",", Enumerable.Range(0, 66).Select(Function(c) $"c{c}"))}.Concat(
+                    seconds.Select(Function(t) $"0,{t Mod 360},0,0" & String.Concat(Enumerable.Repeat(",0", 59)) & $",{t.ToString(inv)},0,2408")))
+            End Select
             Ui.Answer("DialogForm", Sub(d)
                                         Dim fd = CType(Priv(d, "owner"), FileDialog)
-                                        CType(Priv(fd, "fileTypeComboBox"), ComboBox).SelectedIndex = 2 ' the "ID Lat Lng H Pitch Roll Yaw" text file
+                                        CType(Priv(fd, "fileTypeComboBox"), ComboBox).SelectedIndex = type
                                         CType(Priv(fd, "fileNameComboBox"), ComboBox).Text = imu
                                         CType(Priv(fd, "openSaveButton"), Button).PerformClick()
                                     End Sub)
             Ui.Run(Sub() Click(g.IMU_Button))
-            Wait(Function() CStr(g.IMU_Button.Tag) = "1" AndAlso g.imu_panel.Enabled AndAlso Not g.PictureBox8.Visible)
-            Assert.True(Saw("Successfully applied the IMU corrections."))
+            Wait(Function() CStr(g.IMU_Button.Tag) = "1" AndAlso g.imu_panel.Visible AndAlso Not g.PictureBox8.Visible) ' shown again once reprojected
+            Assert.True(Saw("applied the IMU corrections."))
             For i = 0 To 7
                 Dim dn = (Cell(3, i) - before(i)(0)) * 110925, de = (Cell(4, i) - before(i)(1)) * 92440
                 Near(0.5, Math.Sqrt(dn * dn + de * de), 0.01, $"shift of camera {i + 1}")
