@@ -399,3 +399,45 @@ Public Class GeotagTests
         Assert.Equal(expected, geotg_form.EvalRational(text))
     End Sub
 End Class
+
+' Step 5 on a two-flight mission whose flights both name their photos DJI_0001..3 (its own process, as each class).
+Public Class MultiFlightGeotagTests
+    Implements IClassFixture(Of StandInService)
+
+    <Fact>
+    Public Sub PhotoNamesRepeatedAcrossFlightsAreRenamedWithTheirFlightPrefix()
+        Using fl As New TestFlight("--seconds 90 --photos 3 --base-margin 400"), other As New TestFlight("--seconds 90 --photos 3 --start 2026-03-02T01:03:00")
+            Directory.Move(Path.Combine(other.Folder, "100_0001"), Path.Combine(fl.Folder, "100_0002"))
+            Dim f = Start(), g As geotg_form = Nothing
+            Ui.Answer("MultiFlightPrompt", Sub(p) p.DialogResult = DialogResult.OK)
+            ImportLog(f, fl.RoverObs)
+            Ui.Answer("BaseStationCoordinateSystemPrompt", Sub(p) p.DialogResult = DialogResult.No)
+            ImportBase(f, fl.BaseObs, Sub(b) b.rnx_hdr_projected.Checked = True)
+            Ui.Run(Sub() f.ProcessButton.PerformClick())
+            Dim cams = Cameras(f)
+            Ui.Reset()
+            Ui.Answer("MessageBoxForm", Sub(m) m.DialogResult = DialogResult.OK) ' "Photo Name Conflict": rename
+            Ui.Answer("DialogForm", Sub(d)
+                                        CType(Priv(d, "owner"), FolderBrowserDialog).SelectedPath = fl.Folder
+                                        d.DialogResult = DialogResult.OK
+                                    End Sub)
+            ClickLater(f.OpenImageFolderButton)
+            WaitFor(Function()
+                        g = My.MyProject.Forms.geotg_form
+                        Return g.Visible AndAlso g.DataGridView2.RowCount = 6 AndAlso g.DataGridView2(3, 5).Value IsNot Nothing
+                    End Function)
+            Assert.True(Saw("6 photos across 2 flight folders share 3 filenames"), String.Join(" | ", Ui.Shown))
+            Ui.Run(Sub()
+                       Dim names = g.DataGridView2.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(0).Value)).ToList()
+                       Assert.Equal(6, names.Distinct().Count())
+                       Assert.All(names, Sub(n) Assert.EndsWith("DJI_000" & (names.IndexOf(n) Mod 3 + 1) & ".JPG", n))
+                       Assert.Equal(6, Directory.GetFiles(fl.Folder, "*_DJI_000?.JPG", SearchOption.AllDirectories).Length)
+                       For i = 0 To 5
+                           Assert.Equal(cams(i)(0), CDbl(g.DataGridView2(3, i).Value), 8)
+                       Next
+                       Click(g.Button1)
+                   End Sub)
+            Assert.True(File.Exists(Path.Combine(fl.Folder, "photo_renames.csv")))
+        End Using
+    End Sub
+End Class
