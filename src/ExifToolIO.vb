@@ -530,9 +530,16 @@ Public Class ExifToolIO
         Dim FileNames As New List(Of String)
         Dim ProcessList As New List(Of System.Diagnostics.Process)
         For Each p As Process In Process.GetProcesses
+            ' Mono reads the name from the live process, which may have exited since the list was taken.
+            Dim name As String
+            Try
+                name = p.ProcessName
+            Catch ex As InvalidOperationException
+                Continue For
+            End Try
             ' Accepts only names made of eight digits followed by ExifToolProcessNameBase, the
             ' shape Initialize gives temp executables.
-            If p.ProcessName.Length = (NTimeChars + ExifToolProcessNameBase.Length) AndAlso IsAllDigits(p.ProcessName.Substring(0, NTimeChars)) AndAlso p.ProcessName.EndsWith(ExifToolProcessNameBase) Then
+            If name.Length = (NTimeChars + ExifToolProcessNameBase.Length) AndAlso IsAllDigits(name.Substring(0, NTimeChars)) AndAlso name.EndsWith(ExifToolProcessNameBase) Then
                 ' The path is taken before killing, because it can't be read once the process
                 ' exits.
                 FileNames.Add(p.MainModule.FileName)

@@ -189,13 +189,13 @@ Public Class GeotagTests
         End Try
     End Sub
 
-    ' CS_form opened by reproject_btn: the chosen system is applied and the grid reprojected.
-    Private Sub Reproject(choose As Action(Of CS_form), done As Func(Of Boolean))
+    ' CS_form opened by reproject_btn (or a label): the chosen system is applied and the grid reprojected.
+    Private Sub Reproject(choose As Action(Of CS_form), done As Func(Of Boolean), Optional via As Control = Nothing)
         Ui.Answer("CS_form", Sub(d)
                                  choose(CType(d, CS_form))
                                  CType(d, CS_form).Button7.PerformClick()
                              End Sub)
-        Ui.Run(Sub() Click(g.reproject_btn))
+        Ui.Run(Sub() Click(If(via, g.reproject_btn)))
         Wait(Function() g.imu_panel.Enabled AndAlso done())
     End Sub
 
@@ -217,7 +217,7 @@ Public Class GeotagTests
                    End Sub)
             Assert.True(Saw("Geotagging only enabled for geographic coordinates."))
         Finally
-            Reproject(Sub(c) c.geographic_radio.Checked = True, Function() CDbl(g.DataGridView2(3, 7).Value) < 0)
+            Reproject(Sub(c) c.geographic_radio.Checked = True, Function() CDbl(g.DataGridView2(3, 7).Value) < 0, g.geotag_lbl2) ' the height reference label
             Near(lat, Cell(3, 0), 0.000000005, "latitude back in WGS84")
             Back()
         End Try
