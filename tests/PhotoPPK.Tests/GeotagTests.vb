@@ -253,6 +253,35 @@ Public Class GeotagTests
         End Try
     End Sub
 
+    ' Each photo with a band image (name_time_number_MS_band) exposed 0.05 s later: the band image is exported right after
+    ' its photo, moved along the flight by the exposure offset (6 m/s here).
+    <Fact>
+    Public Sub MultispectralBandImagesFollowTheirPhotoShiftedByTheirExposureOffset()
+        Dim latin = Text.Encoding.GetEncoding(28591), truth = fx.Flight.Truth(), file = Path.Combine(fx.Flight.Folder, "ms.txt")
+        Dim d = CopyPhotos("ms", Enumerable.Range(1, 8), Function(k) $"DJI_20260302010000_{k:0000}_D.JPG")
+        For k = 1 To 8
+            Dim utc = Date.Parse(truth(k - 1)("utc"), inv), jpg = Path.Combine(d, $"DJI_20260302010000_{k:0000}_D.JPG")
+            IO.File.WriteAllBytes(Path.ChangeExtension(jpg.Replace("_D.", "_MS_G."), ".TIF"), latin.GetBytes(latin.GetString(IO.File.ReadAllBytes(jpg)).Replace(
+                utc.ToString("HH:mm:ss.ffffff", inv), utc.AddMilliseconds(50).ToString("HH:mm:ss.ffffff", inv))))
+        Next
+        Open(d)
+        Try
+            Ui.Answer("separtor_form", Sub(s)
+                                           CType(Priv(s, "fmt"), ComboBox).SelectedItem = "TXT"
+                                           CType(Priv(s, "sep"), ComboBox).SelectedItem = "Semicolon"
+                                           s.DialogResult = DialogResult.OK
+                                       End Sub)
+            AnswerFile(file)
+            Ui.Run(Sub() Click(g.export))
+            Dim lines = IO.File.ReadAllLines(file).Select(Function(l) l.Split(";"c)).ToList()
+            Assert.Equal(Enumerable.Range(1, 8).SelectMany(Function(k) {$"DJI_20260302010000_{k:0000}_D.JPG", $"DJI_20260302010000_{k:0000}_MS_G.TIF"}), lines.Select(Function(p) p(0)))
+            Dim dn = (Double.Parse(lines(1)(1), inv) - Double.Parse(lines(0)(1), inv)) * 110925, de = (Double.Parse(lines(1)(2), inv) - Double.Parse(lines(0)(2), inv)) * 92440
+            Near(0.3, Math.Sqrt(dn * dn + de * de), 0.02, "shift of the first band image")
+        Finally
+            Back()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub GroundTargetsAreExportedAtTheGroundBelowTheCamera()
         Open()
@@ -265,7 +294,11 @@ Public Class GeotagTests
                                                 CType(d, CameraGroundHeight).CameraToGroundHeightTextBox.Text = "1.5"
                                                 d.DialogResult = DialogResult.OK
                                             End Sub)
-            Ui.Answer("separtor_form", Sub(d) d.DialogResult = DialogResult.OK)
+            Ui.Answer("separtor_form", Sub(d)
+                                           CType(Priv(d, "fmt"), ComboBox).SelectedItem = "CSV" ' the dialog keeps an earlier choice
+                                           CType(Priv(d, "sep"), ComboBox).SelectedItem = "Comma"
+                                           d.DialogResult = DialogResult.OK
+                                       End Sub)
             AnswerFile(file)
             Ui.Run(Sub() Click(g.exportgroundphotos))
             Dim p = IO.File.ReadAllLines(file).Single().Split(","c)
