@@ -223,19 +223,24 @@ Public Class GeotagTests
         End Try
     End Sub
 
+    ' The grid exported as a semicolon-separated TXT file; its lines.
+    Private Function ExportTxt(file As String) As String()
+        Ui.Answer("separtor_form", Sub(d)
+                                       CType(Priv(d, "fmt"), ComboBox).SelectedItem = "TXT"
+                                       CType(Priv(d, "sep"), ComboBox).SelectedItem = "Semicolon"
+                                       d.DialogResult = DialogResult.OK
+                                   End Sub)
+        AnswerFile(file)
+        Ui.Run(Sub() Click(g.export))
+        Return IO.File.ReadAllLines(file)
+    End Function
+
     <Fact>
     Public Sub ExportWritesTheProcessedCoordinatesAndTheInfoReport()
         Open()
         Dim file = Path.Combine(fx.Flight.Folder, "cams.txt")
         Try
-            Ui.Answer("separtor_form", Sub(d)
-                                           CType(Priv(d, "fmt"), ComboBox).SelectedItem = "TXT"
-                                           CType(Priv(d, "sep"), ComboBox).SelectedItem = "Semicolon"
-                                           d.DialogResult = DialogResult.OK
-                                       End Sub)
-            AnswerFile(file)
-            Ui.Run(Sub() Click(g.export))
-            Dim lines = IO.File.ReadAllLines(file), cams = Cameras(f)
+            Dim lines = ExportTxt(file), cams = Cameras(f)
             Assert.Equal(8, lines.Length)
             For i = 0 To 7
                 Dim p = lines(i).Split(";"c)
@@ -266,14 +271,7 @@ Public Class GeotagTests
         Next
         Open(d)
         Try
-            Ui.Answer("separtor_form", Sub(s)
-                                           CType(Priv(s, "fmt"), ComboBox).SelectedItem = "TXT"
-                                           CType(Priv(s, "sep"), ComboBox).SelectedItem = "Semicolon"
-                                           s.DialogResult = DialogResult.OK
-                                       End Sub)
-            AnswerFile(file)
-            Ui.Run(Sub() Click(g.export))
-            Dim lines = IO.File.ReadAllLines(file).Select(Function(l) l.Split(";"c)).ToList()
+            Dim lines = ExportTxt(file).Select(Function(l) l.Split(";"c)).ToList()
             Assert.Equal(Enumerable.Range(1, 8).SelectMany(Function(k) {$"DJI_20260302010000_{k:0000}_D.JPG", $"DJI_20260302010000_{k:0000}_MS_G.TIF"}), lines.Select(Function(p) p(0)))
             Dim dn = (Double.Parse(lines(1)(1), inv) - Double.Parse(lines(0)(1), inv)) * 110925, de = (Double.Parse(lines(1)(2), inv) - Double.Parse(lines(0)(2), inv)) * 92440
             Near(0.3, Math.Sqrt(dn * dn + de * de), 0.02, "shift of the first band image")
