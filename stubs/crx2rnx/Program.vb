@@ -1,5 +1,6 @@
 ' Stand-in for RNXCMP's CRX2RNX (Hatanaka decompression; served by no package registry here), copied to bin/crx2rnx.exe.
-' "crx2rnx [-f] [-s] file" restores Compact RINEX 1.0/3.0 to RINEX 2/3 beside it: name.crx -> name.rnx, name.yyd -> name.yyo.
+' "crx2rnx [-f] [-s] file" restores Compact RINEX 1.0/3.0 to RINEX 2/3 beside it: name.crx -> name.rnx, name.yyd -> name.yyo;
+' with no file it is the filter that RTKLIB runs for a .yyd or .crx input: crx2rnx < in.yyd > out.yyo.
 ' It always overwrites. Exit code 0 on success, 1 on error.
 Imports System.IO
 Imports System.Text
@@ -33,20 +34,23 @@ Module Program
     Private ReadOnly ntypeGnss As New Dictionary(Of Char, Integer)
 
     Function Main(args As String()) As Integer
-        Dim input = args.FirstOrDefault(Function(a) Not a.StartsWith("-"))
-        Dim ext = If(input Is Nothing, "", Path.GetExtension(input))
-        If ext.Length <> 4 OrElse Not (ext.ToLower() = ".crx" OrElse Char.ToLower(ext(3)) = "d"c) Then
-            Console.Error.WriteLine("Usage: crx2rnx [-f] file.crx|file.yyd")
-            Return 1
+        Dim input = args.FirstOrDefault(Function(a) Not a.StartsWith("-")), output As String = Nothing
+        If input IsNot Nothing Then
+            Dim ext = Path.GetExtension(input)
+            If ext.Length <> 4 OrElse Not (ext.ToLower() = ".crx" OrElse Char.ToLower(ext(3)) = "d"c) Then
+                Console.Error.WriteLine("Usage: crx2rnx [-f] file.crx|file.yyd, or crx2rnx < in > out")
+                Return 1
+            End If
+            output = input.Substring(0, input.Length - 3) & If(ext.ToLower() = ".crx", If(ext = ".CRX", "RNX", "rnx"), ext.Substring(1, 2) & If(ext(3) = "D"c, "O", "o"))
         End If
-        Dim output = input.Substring(0, input.Length - 3) & If(ext.ToLower() = ".crx", If(ext = ".CRX", "RNX", "rnx"), ext.Substring(1, 2) & If(ext(3) = "D"c, "O", "o"))
         Try
-            Using reader As New StreamReader(input), writer As New StreamWriter(output)
+            Using reader = If(input Is Nothing, New StreamReader(Console.OpenStandardInput()), New StreamReader(input)),
+                  writer = If(output Is Nothing, New StreamWriter(Console.OpenStandardOutput()), New StreamWriter(output))
                 Restore(reader, writer)
             End Using
             Return 0
         Catch ex As Exception
-            Console.Error.WriteLine($"ERROR : {input}: {ex.Message}")
+            Console.Error.WriteLine($"ERROR : {If(input, "standard input")}: {ex.Message}")
             Return 1
         End Try
     End Function
