@@ -39,6 +39,7 @@ Partial Public Class Form1
             ' As in coords_to_projected, only GDA2020 and Local_CS carry the height through the
             ' transformation; the others keep the given height.
             Dim hEll As Double = If(Projection = "GDA2020" OrElse Projection = "Local_CS", r(2), hm)
+            If geoid_name <> "Ellipsoid" AndAlso geoid_name <> "楕円体高" AndAlso Not geoid_name.Contains("GSIGEO2011") AndAlso Geoids.FindGeoid(geoid_name) Is Nothing Then define_geoid() ' the base's model, as update_prjs does for the photos
             If geoid_name <> "Ellipsoid" AndAlso geoid_name <> "楕円体高" AndAlso Not geoid_name.Contains("GSIGEO2011") Then
                 Dim n As Double = interpolate_geoid(r(1), r(0))
                 Dim geoid = Geoids.FindGeoid(geoid_name)
