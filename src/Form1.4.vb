@@ -287,7 +287,7 @@ Partial Public Class Form1
             isdji_missing = False
             Me.make = make
             Me.model = model
-            dj = True
+            dj = Camera_form.cameratype.SelectedItem.ToString.Contains("DJI")
             img_dist.Clear()
             ' All run state is stored only after matching has succeeded. Every earlier Return
             ' leaves the previous folder's state, including photoEventIndex, in place for the
