@@ -257,7 +257,6 @@ Partial Class Base_station_frm
         '
         'Label15
         '
-        Me.Label15.Enabled = False
         Me.Label15.Font = New System.Drawing.Font("Microsoft Sans Serif", 7.0!)
         Me.Label15.ForeColor = System.Drawing.Color.FromArgb(CType(CType(64, Byte), Integer), CType(CType(64, Byte), Integer), CType(CType(64, Byte), Integer))
         Me.Label15.Location = New System.Drawing.Point(12, 289)
@@ -436,7 +435,6 @@ Partial Class Base_station_frm
         Me.single_radio.TabIndex = 144
         Me.single_radio.Text = "Standalone processing +-3m error     "
         Me.single_radio.UseVisualStyleBackColor = True
-        Me.single_radio.Visible = False
         '
         'rinex_radio
         '

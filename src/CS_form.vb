@@ -143,6 +143,8 @@ Public Class CS_form
                     .Label14.Text = If(xyz, "Z", "Height")
                     .dd.Enabled = Not Form1.Custom_CS
                     .DMS.Enabled = Not Form1.Custom_CS
+                    .Label15.Visible = Form1.Custom_CS OrElse xyz ' the check of typed coordinates in WGS84, as for the header's
+                    .calculated_cs.Visible = .Label15.Visible
                 Else
                     geotg_form.update_prjs()
                 End If

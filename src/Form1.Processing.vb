@@ -81,6 +81,8 @@ Partial Public Class Form1
                 End Using
             End If
         End Using
+        ' A RINEX log whose times can't be read is refused before the session changes.
+        If logs.Any(Function(l) Path.GetExtension(l).ToLower() = ".obs" AndAlso Not ProcessRinexFile(l)) Then Return
         ShowProcessingSpinner("Reading the log file, please wait...")
         Application.DoEvents()
         flightSet.Clear()
@@ -108,6 +110,7 @@ Partial Public Class Form1
         HideProcessingSpinner()
         ImportLogButton.IconToggled = True
         ImportBaseButton.Enabled = True
+        Base_station_frm.OpenBase.Enabled = True
     End Sub
 
     ''' <summary>

@@ -14,14 +14,13 @@ Partial Public Class Form1
 
     ''' <summary>
     ''' Reads the rover observation file's window (epoch times, GPS time as rnx2rtkp takes them),
-    ''' interval and leap seconds, and shows the mission time and its warnings.
+    ''' interval and leap seconds, and shows the mission time and its warnings. False, with nothing changed, when the times can't be read.
     ''' </summary>
-    Public Sub ProcessRinexFile(path As String)
+    Public Function ProcessRinexFile(path As String) As Boolean
         Dim info = New Rinex().Read(path).RinexInfo
         If info Is Nothing OrElse info.FirstEpoch = DateTime.MinValue Then
-            time_label_gps.Text = ""
             MessageBox.Show("The observation times could not be read from the drone log file.", "Drone log")
-            Return
+            Return False
         End If
         t_start = info.FirstEpoch
         t_end = info.LastEpoch
@@ -36,5 +35,6 @@ Partial Public Class Form1
         MissionDurationWarningLabel.Visible = (t_end - t_start).TotalSeconds < 900
         ObsIntervalWarningLabel.Text = $"Warning: Observation interval of {obsInterval} sec > 1 sec recommendation"
         ObsIntervalWarningLabel.Visible = obsInterval > 1
-    End Sub
+        Return True
+    End Function
 End Class

@@ -729,7 +729,7 @@ Partial Public Class VerityCloud
         user_auth()
         If token = "" Then Exit Sub
         account_form_desktop.prjname_label.Text = prjname.Text
-        account_form_desktop.imgs_no_label.Text = (ImageGridView.RowCount - 1).ToString
+        account_form_desktop.imgs_no_label.Text = ImageGridView.RowCount.ToString
         account_form_desktop.ShowDialog()
 
     End Sub

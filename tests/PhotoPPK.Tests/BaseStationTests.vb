@@ -15,12 +15,19 @@ Public Class BaseStationTests
             Dim f = Start()
             ImportLog(f, fl.RoverObs)
             Ui.Answer("BaseStationCoordinateSystemPrompt", Sub(p) p.DialogResult = DialogResult.No)
-            If format = "utm" Then Ui.Answer("CS_form", Sub(c)
-                Dim cs = CType(c, CS_form)
-                cs.epsg_radio.Checked = True
-                cs.epsg_text.Text = "32756" ' WGS 84 / UTM zone 56S
-                c.BeginInvoke(Sub() cs.Button7.PerformClick())
-            End Sub)
+            ' UTM with heights above a geoid model that the program fetches (N = 18.98 m at the base in the grid served).
+            If format = "utm" Then
+                CoordinateTests.WriteGrid(Path.Combine(svc.Data, "geoids", "EGM2008"), "EGM2008")
+                Ui.Answer("CS_form", Sub(c)
+                    Dim cs = CType(c, CS_form)
+                    Click(cs.epsg_radio)
+                    cs.epsg_text.Text = "32756" ' WGS 84 / UTM zone 56S
+                    c.BeginInvoke(Sub()
+                        CoordinateTests.PickGeoid(cs, "EGM2008")
+                        Click(cs.Button7)
+                    End Sub)
+                End Sub)
+            End If
             Dim baseObs = fl.BaseObs
             If format = "dms" Then ' the base logged in two files, opened together (a wildcard path)
                 Dim lines = File.ReadAllLines(baseObs), h = Array.FindIndex(lines, Function(l) l.Contains("END OF HEADER")) + 1
@@ -31,12 +38,12 @@ Public Class BaseStationTests
                 baseObs = Path.Combine(fl.Folder, "base", "base_1.obs") & "|" & Path.Combine(fl.Folder, "base", "base_2.obs")
             End If
             ImportBase(f, baseObs, Sub(b)
-                b.rnx_hdr_projected.Checked = True
-                b.enter_base_coords_chk.Checked = True ' the typed position excludes the header's
+                Click(b.rnx_hdr_projected)
+                Click(b.enter_base_coords_chk) ' the typed position excludes the header's
                 Assert.False(b.rnx_hdr_projected.Checked)
-                b.H_cs.Text = "50"
+                b.H_cs.Text = If(format = "utm", "31.02", "50")
                 If format = "dms" Then
-                    b.DMS.Checked = True
+                    Click(b.DMS)
                     b.TextBox1.Text = "-33" : b.TextBox2.Text = "51" : b.TextBox3.Text = "36"
                     b.TextBox6.Text = "151" : b.TextBox5.Text = "12" : b.TextBox4.Text = "36"
                 Else
@@ -50,12 +57,11 @@ Public Class BaseStationTests
                 End If
             End Sub)
             If format = "dms" Then Ui.Run(Sub() Assert.Equal(Path.Combine(fl.Folder, "base", "base_*.obs"), f.base_rinex))
-            Ui.Run(Sub() f.ProcessButton.PerformClick())
-            Dim cams = Cameras(f), truth = fl.Truth()
-            Assert.Equal(8, cams.Count)
-            Dim m = Miss(cams(0), truth(0))
-            Assert.True(m(0) < 0.03 AndAlso m(1) < 0.05, $"camera 1 is {m(0):F3} m / {m(1):F3} m off")
+            Ui.Run(Sub() Assert.Equal("0.5 km", f.BaselineDistanceDescriptionLabel.Text))
+            Ui.Run(Sub() Click(f.ProcessButton))
+            CamerasNearTruth(f, fl)
         End Using
+        If Directory.Exists("Geoids") Then Directory.Delete("Geoids", True)
     End Sub
 
     <Fact>
@@ -70,16 +76,16 @@ Public Class BaseStationTests
             Directory.CreateDirectory(Path.GetDirectoryName(brdc))
             File.Copy(Path.ChangeExtension(fl.BaseObs, ".nav"), brdc, True)
             ImportBase(f, Nothing, Sub(b)
-                b.network_radio.Checked = True
+                Click(b.network_radio)
                 Assert.True(b.TabControl1.Visible)
-                b.single_radio.Checked = True
+                Click(b.single_radio)
                 Assert.False(b.TabControl1.Visible OrElse b.base_panel.Enabled)
             End Sub)
-            Ui.Run(Sub() f.ProcessButton.PerformClick())
+            Ui.Run(Sub() Click(f.ProcessButton))
             Assert.True(Saw("Unable to prepare the processing folder"))
             Assert.Empty(Cameras(f))
             File.Delete(blocker)
-            Ui.Run(Sub() f.ProcessButton.PerformClick())
+            Ui.Run(Sub() Click(f.ProcessButton))
             Dim cams = Cameras(f), truth = fl.Truth()
             Assert.Equal(8, cams.Count)
             For i = 0 To 7
@@ -108,41 +114,41 @@ Public Class BaseStationTests
     <Fact>
     Public Sub SettingsFileRoundTripsAndTheOldFormatIsRefused()
         Dim psf = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".psf"), old = Path.ChangeExtension(psf, ".old.psf")
-        Try
+        Using fl As New TestFlight("--seconds 90 --photos 3 --no-jpeg")
             Dim f = Start()
+            ImportLog(f, fl.RoverObs)
+            Dim b = BaseDialog(f)
             Ui.Run(Sub()
-                With My.MyProject.Forms.Base_station_frm
-                    .N_cs.Text = "-33.86" : .E_cs.Text = "151.21" : .H_cs.Text = "50" : .BaseHeight.Text = "1.5" : .apc_text.Text = "0.1"
-                End With
-                With My.MyProject.Forms.Camera_form
-                    .RoverHeight.Text = "0.15" : .groundheight.Text = "1.2" : .lever_x.Text = "0.01" : .lever_y.Text = "0.02"
-                End With
+                b.N_cs.Text = "-33.86" : b.E_cs.Text = "151.21" : b.H_cs.Text = "50" : b.BaseHeight.Text = "1.5" : b.apc_text.Text = "0.1"
+                b.Close()
             End Sub)
             AnswerFile(psf)
-            Ui.Run(Sub() f.SaveSettingsButton.PerformClick())
-            Assert.Equal({"Projection,WGSGG", "Geoid,Ellipsoid", "Camera,DJI Phantom4P RTK,0.15,1.2,0.01,0.02", "Base,-33.86,151.21,50,1.5,0.1"}, File.ReadAllLines(psf))
+            Ui.Run(Sub() Click(f.SaveSettingsButton))
+            Assert.Equal({"Projection,WGSGG", "Geoid,Ellipsoid", "Camera,DJI Phantom4P RTK,0.1,1,0,0", "Base,-33.86,151.21,50,1.5,0.1"}, File.ReadAllLines(psf))
+            ' The camera's heights and lever arm come only from a settings file: the saved one, with other values.
+            File.WriteAllLines(psf, File.ReadAllLines(psf).Select(Function(l) If(l.StartsWith("Camera"), "Camera,Other,0.15,1.2,0.01,0.02", l)))
             ' A fresh start: the base dialog's "load settings" box reads the file back into the forms.
             f = Start()
-            Dim b = BaseDialog(f)
+            ImportLog(f, fl.RoverObs)
+            b = BaseDialog(f)
             AnswerFile(psf)
             Ui.Run(Sub()
-                b.rnx_hdr_projected.Checked = True
-                b.load_st_box.Checked = True
+                Click(b.rnx_hdr_projected)
+                Click(b.load_st_box)
                 Assert.Equal({"-33.86", "151.21", "50", "1.5", "0.1"}, {b.N_cs.Text, b.E_cs.Text, b.H_cs.Text, b.BaseHeight.Text, b.apc_text.Text})
                 Assert.True(b.enter_base_coords_chk.Checked AndAlso Not b.rnx_hdr_projected.Checked)
                 With My.MyProject.Forms.Camera_form
-                    Assert.Equal({"0.15", "1.2", "0.01", "0.02"}, { .RoverHeight.Text, .groundheight.Text, .lever_x.Text, .lever_y.Text})
+                    Assert.Equal({"Other", "0.15", "1.2", "0.01", "0.02"}, { .cameratype.Text, .RoverHeight.Text, .groundheight.Text, .lever_x.Text, .lever_y.Text})
                 End With
                 b.Close()
             End Sub)
             File.WriteAllLines(old, {"Projection,WGSGG", "Geoid,Ellipsoid", "Base,1,2,3,4"})
             AnswerFile(old)
-            Ui.Run(Sub() f.LoadSettingsButton.PerformClick())
+            Ui.Run(Sub() Click(f.LoadSettingsButton))
             Assert.True(Saw("Old setting files are not supported"))
-        Finally
-            File.Delete(psf)
-            File.Delete(old)
-        End Try
+        End Using
+        File.Delete(psf)
+        File.Delete(old)
     End Sub
 
     <Fact>
@@ -163,12 +169,14 @@ Public Class BaseStationTests
                 i += n + 1
             End While
             File.WriteAllText(crx, sb.ToString())
-            Dim b = BaseDialog(Start())
+            Dim f = Start()
+            ImportLog(f, fl.RoverObs)
+            Dim b = BaseDialog(f)
             AnswerFile(crx)
             Ui.Run(Sub()
-                b.network_radio.Checked = True
+                Click(b.network_radio)
                 b.TabControl1.SelectedTab = b.TabPage6
-                b.Button1.PerformClick()
+                Click(b.Button1)
             End Sub)
             Assert.True(Saw("Successfully converted to rinex file"))
             Assert.Equal(lines.Select(Function(l) l.TrimEnd()), File.ReadAllLines(Path.ChangeExtension(crx, ".rnx")))

@@ -12,6 +12,7 @@ Public Class CoordinateTests
     Const Lon = 151.2093, Lat = -33.8688
 
     Private Shared started As Boolean
+    Private Shared flight As TestFlight
 
     Public Sub New(fixture As StandInService)
         standIn = fixture
@@ -19,19 +20,29 @@ Public Class CoordinateTests
         started = True
     End Sub
 
-    ' The program's start: a fresh Form1 (its Load fills the pickers and resets the coordinate system).
+    ' The program's start: a fresh Form1 (its Load fills the pickers and resets the coordinate system), a flight's log
+    ' imported (Step 1) so that the base dialog opens.
     Private Shared Sub Start()
+        If flight Is Nothing Then
+            flight = New TestFlight("--seconds 90 --photos 3 --no-jpeg")
+            AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() flight.Dispose()
+        End If
+        Dim f As Form1 = Nothing
         Ui.Run(Sub()
                    With My.MyProject.Forms
                        .Form1 = Nothing : .CS_form = Nothing : .geoid_form = Nothing : .Projections_form = Nothing : .Base_station_frm = Nothing : .geotg_form = Nothing
-                       .Form1.Show()
+                       f = .Form1
+                       f.Show()
                    End With
                End Sub)
+        ImportLog(f, flight.RoverObs)
     End Sub
 
-    ' Back to WGS84 with ellipsoidal heights, no base datum, for the tests that follow.
+    ' The base dialog closed, back to WGS84 with ellipsoidal heights, no base datum, for the tests that follow.
     Public Sub Dispose() Implements IDisposable.Dispose
         Ui.Reset()
+        Ui.Run(Sub() If Fs.Base_station_frm.Visible Then Fs.Base_station_frm.Close())
+        WaitFor(Function() Not Fs.Base_station_frm.Modal)
         Ui.Run(Sub()
                    Fs.CS_form.ResetCoordinateSystem()
                    Fs.CS_form.datum_list.SelectedIndex = 0
@@ -48,8 +59,9 @@ Public Class CoordinateTests
     ' A user's click (or double-click on a tree node) on a control.
     Private Shared Sub Click(c As Control, Optional node As TreeNode = Nothing)
         If node Is Nothing Then
-            GetType(Control).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {EventArgs.Empty})
+            Ppk.Click(c)
         Else
+            Clickable(c)
             GetType(TreeView).GetMethod("OnNodeMouseDoubleClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {New TreeNodeMouseClickEventArgs(node, MouseButtons.Left, 2, 0, 0)})
         End If
     End Sub
@@ -67,7 +79,8 @@ Public Class CoordinateTests
                                                                        End Try
                                                                        f.Close()
                                                                    End Sub)))
-        Ui.Run(Sub() Click(opener()))
+        Dim c = opener()
+        Ui.Run(Sub() Click(c))
         If err IsNot Nothing Then Throw New Exception(err.ToString())
     End Sub
 
@@ -81,10 +94,16 @@ Public Class CoordinateTests
         Click(cs.pick_projection)
     End Sub
 
+    ' A button of the base dialog, opened by Step 3 unless it is open.
     Private Shared Function BaseButton(name As String) As Func(Of Control)
         Return Function()
-                   Fs.Base_station_frm.Show()
-                   Return Fs.Base_station_frm.Controls.Find(name, True)(0)
+                   Dim b As Base_station_frm = Nothing, f As Form1 = Nothing
+                   Ui.Run(Sub()
+                              b = Fs.Base_station_frm ' the UI thread's default forms
+                              f = Fs.Form1
+                          End Sub)
+                   If Not b.Visible Then ClickLater(f.ImportBaseButton) : WaitFor(Function() b.Visible)
+                   Return b.Controls.Find(name, True)(0)
                End Function
     End Function
 
@@ -108,18 +127,18 @@ Public Class CoordinateTests
         Next
     End Sub
 
-    ' In CS_form: the height reference tree, double-click on the model name.
-    Private Shared Sub PickGeoid(cs As CS_form, name As String)
+    ' In CS_form: the height reference tree, double-click on the model name (or the ellipsoid's node).
+    Friend Shared Sub PickGeoid(cs As CS_form, name As String)
         Ui.Answer("geoid_form", Sub(f)
                                     Dim t = DirectCast(f, geoid_form).geoid_list
-                                    Click(t, t.Nodes.Cast(Of TreeNode).SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)).First(Function(n) n.Text = name))
+                                    Click(t, t.Nodes.Cast(Of TreeNode).SelectMany(Function(n) n.Nodes.Cast(Of TreeNode).Prepend(n)).First(Function(n) n.Text = name))
                                 End Sub)
         Click(cs.pick_geoid)
     End Sub
 
     ' A geoid grid in the program's layout (lon,lat,N column by column from the north-west corner), 150..152.5 E,
     ' -33..-35 S every 0.5 degree, N = 20 + 2(lon - 150) + 4(lat + 33), no data (-9999) at 152.5 E.
-    Private Shared Sub WriteGrid(folder As String, name As String)
+    Friend Shared Sub WriteGrid(folder As String, name As String)
         Directory.CreateDirectory(folder)
         File.WriteAllLines(Path.Combine(folder, name & "_1.dat"),
             From i In Enumerable.Range(0, 6) From j In Enumerable.Range(0, 5) Let lo = 150 + i * 0.5, la = -33 - j * 0.5
@@ -165,7 +184,7 @@ Public Class CoordinateTests
     <Fact>
     Public Sub EpsgCode()
         SetCs(BaseButton("set_prjs_btn"), Sub(cs)
-                                              cs.epsg_radio.Checked = True
+                                              Click(cs.epsg_radio)
                                               cs.epsg_text.Text = "28356"
                                           End Sub)
         Near({334368.634, 6250948.345, 50}, ToProjected(Lon, Lat, 50), 0.001)
@@ -175,7 +194,7 @@ Public Class CoordinateTests
     <Fact>
     Public Sub Proj4WithTowgs84AndBack()
         SetCs(BaseButton("set_prjs_btn"), Sub(cs)
-                                              cs.Proj4_radio.Checked = True
+                                              Click(cs.Proj4_radio)
                                               cs.proj4_string_txt.Text = "+proj=tmerc +lat_0=0 +lon_0=9 +k=1 +x_0=3500000 +y_0=0 +ellps=bessel +towgs84=598.1,73.7,418.2,0.202,0.045,-2.455,6.7 +units=m +no_defs"
                                           End Sub)
         Dim r = ToProjected(9.1, 48.8, 300)
@@ -187,7 +206,7 @@ Public Class CoordinateTests
     <Fact>
     Public Sub BaseGeographicTypedAsEcefConvertsToWgs84()
         SetCs(BaseButton("base_station_cs_change_button"), Sub(cs)
-                                                               cs.geographic_radio.Checked = True
+                                                               Click(cs.geographic_radio)
                                                                cs.datum_list.SelectedIndex = 1
                                                            End Sub)
         Near({Lon, Lat, 50}, ToProjected(Lon, Lat, 50), 0)
@@ -214,37 +233,12 @@ Public Class CoordinateTests
         Try
             Start()
             SetCs(BaseButton("set_prjs_btn"), Sub(cs)
-                                                  cs.local_radio.Checked = True
+                                                  Click(cs.local_radio)
                                                   cs.local_cslist.SelectedItem = "Perth Local"
                                               End Sub)
             Near({50157.558, 264045.514, 20}, ToProjected(115.86, -31.95, 20), 0.001)
         Finally
             Directory.Delete(dir, True)
-        End Try
-    End Sub
-
-    ' Results (geotg_form): height reference chosen in the geoid tree; the model is not on disk and is fetched from the stand-in.
-    <Fact>
-    Public Sub ResultHeightsFromDownloadedGeoidModel()
-        WriteGrid(Path.Combine(standIn.Data, "geoids", "EGM2008"), "EGM2008")
-        Try
-            Ui.Run(Sub()
-                       geotg_form.geo_coords = New ArrayList From {Lon, Lat, 50.0}
-                       Fs.geotg_form.DataGridView2.Rows.Add("DJI_0001.JPG", Nothing, Nothing, Lat, Lon, 50.0)
-                       Fs.geotg_form.Show()
-                   End Sub)
-            SetCs(Function() Fs.geotg_form.reproject_btn, Sub(cs) PickGeoid(cs, "EGM2008"))
-            Dim row As Object() = Nothing
-            For i = 1 To 100
-                Threading.Thread.Sleep(100)
-                Ui.Run(Sub() If Fs.geotg_form.imu_panel.Enabled Then row = Fs.geotg_form.DataGridView2.Rows(0).Cells.Cast(Of DataGridViewCell).Select(Function(c) c.Value).ToArray())
-                If row IsNot Nothing Then Exit For
-            Next
-            ' N = 20 + 2 * 1.2093 - 4 * 0.8688 = 18.9434 (bilinear on a plane is exact)
-            Assert.Equal({Lat, Lon, 31.057}, {CDbl(row(3)), CDbl(row(4)), CDbl(row(5))})
-        Finally
-            Ui.Run(Sub() My.MyProject.Forms.geotg_form = Nothing)
-            If Directory.Exists("Geoids") Then Directory.Delete("Geoids", True)
         End Try
     End Sub
 

@@ -14,8 +14,8 @@ Public Class ProcessedFlight
         Main = Start()
         ImportLog(Main, Flight.RoverObs)
         Ui.Answer("BaseStationCoordinateSystemPrompt", Sub(p) p.DialogResult = DialogResult.No)
-        ImportBase(Main, Flight.BaseObs, Sub(b) b.rnx_hdr_projected.Checked = True)
-        Ui.Run(Sub() Main.ProcessButton.PerformClick())
+        ImportBase(Main, Flight.BaseObs, Sub(b) Click(b.rnx_hdr_projected))
+        Ui.Run(Sub() Click(Main.ProcessButton))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -24,18 +24,18 @@ Public Class ProcessedFlight
     End Sub
 End Class
 
-Public Class GeotagTests
-    Implements IClassFixture(Of ProcessedFlight)
-    Private ReadOnly fx As ProcessedFlight, f As Form1, inv As CultureInfo = CultureInfo.InvariantCulture
-    Private g As geotg_form
+' The geotag screen's steps shared by the classes of tests on a processed flight.
+Public MustInherit Class GeotagScreen
+    Protected ReadOnly fx As ProcessedFlight, f As Form1, inv As CultureInfo = CultureInfo.InvariantCulture
+    Protected g As geotg_form
 
-    Public Sub New(fixture As ProcessedFlight)
+    Protected Sub New(fixture As ProcessedFlight)
         fx = fixture
         f = fixture.Main
     End Sub
 
     ' Step 5 on this folder (the reuse question is answered No); waits for the geotag screen unless a refusal is expected.
-    Private Sub Open(Optional folder As String = Nothing, Optional refused As String = Nothing)
+    Protected Sub Open(Optional folder As String = Nothing, Optional refused As String = Nothing)
         Ui.Reset()
         Ui.Answer("DialogForm", Sub(d)
                                     CType(Priv(d, "owner"), FolderBrowserDialog).SelectedPath = If(folder, fx.Photos)
@@ -52,7 +52,7 @@ Public Class GeotagTests
     End Sub
 
     ' WaitFor telling the dialogs seen when it times out.
-    Private Sub Wait(cond As Func(Of Boolean))
+    Protected Sub Wait(cond As Func(Of Boolean))
         Try
             WaitFor(cond)
         Catch ex As TimeoutException
@@ -61,26 +61,26 @@ Public Class GeotagTests
     End Sub
 
     ' Waits until ShowDialog has returned too: Mono ends the modal loop only on a later message.
-    Private Sub Back()
+    Protected Sub Back()
         Ui.Run(Sub() Click(g.Button1))
         Wait(Function() Not g.Visible AndAlso Not g.Modal)
     End Sub
 
     ' Grid cell as a number; processed camera i of Form1 as lat, lon, h, accuracy.
-    Private Function Cell(c As Integer, r As Integer) As Double
+    Protected Function Cell(c As Integer, r As Integer) As Double
         Dim v As Double
         Ui.Run(Sub() v = Convert.ToDouble(g.DataGridView2(c, r).Value, inv))
         Return v
     End Function
 
-    Private Function Names() As String()
+    Protected Function Names() As String()
         Dim n As String() = Nothing
         Ui.Run(Sub() n = g.DataGridView2.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(0).Value)).ToArray())
         Return n
     End Function
 
     ' A copy of the photos (by number, keeping their capture times) under new names, in a new folder.
-    Private Function CopyPhotos(name As String, numbers As IEnumerable(Of Integer), rename As Func(Of Integer, String)) As String
+    Protected Function CopyPhotos(name As String, numbers As IEnumerable(Of Integer), rename As Func(Of Integer, String)) As String
         Dim d = Path.Combine(fx.Flight.Folder, name)
         Directory.CreateDirectory(d)
         For Each k In numbers
@@ -91,8 +91,40 @@ Public Class GeotagTests
         Return d
     End Function
 
-    Private Sub Near(expected As Double, actual As Double, tol As Double, what As String)
+    Protected Sub Near(expected As Double, actual As Double, tol As Double, what As String)
         Assert.True(Math.Abs(expected - actual) <= tol, $"{what}: expected {expected}, got {actual}")
+    End Sub
+
+    ' CS_form opened by reproject_btn (or a label): the chosen system is applied and the grid reprojected.
+    Protected Sub Reproject(choose As Action(Of CS_form), done As Func(Of Boolean), Optional via As Control = Nothing)
+        Ui.Answer("CS_form", Sub(d)
+                                 choose(CType(d, CS_form))
+                                 Click(CType(d, CS_form).Button7)
+                             End Sub)
+        Ui.Run(Sub() Click(If(via, g.reproject_btn)))
+        Wait(Function() g.imu_panel.Enabled AndAlso done())
+    End Sub
+
+    ' The grid exported as a semicolon-separated TXT file; its lines.
+    Protected Function ExportTxt(file As String) As String()
+        Ui.Answer("separtor_form", Sub(d)
+                                       CType(Priv(d, "fmt"), ComboBox).SelectedItem = "TXT"
+                                       CType(Priv(d, "sep"), ComboBox).SelectedItem = "Semicolon"
+                                       d.DialogResult = DialogResult.OK
+                                   End Sub)
+        AnswerFile(file)
+        Ui.Run(Sub() Click(g.export))
+        Return IO.File.ReadAllLines(file)
+    End Function
+
+End Class
+
+Public Class GeotagTests
+    Inherits GeotagScreen
+    Implements IClassFixture(Of ProcessedFlight)
+
+    Public Sub New(fixture As ProcessedFlight)
+        MyBase.New(fixture)
     End Sub
 
     <Fact>
@@ -134,69 +166,28 @@ Public Class GeotagTests
         End Try
     End Sub
 
-    ' IMU files by their type in the open dialog: 0 DJI CSV log, 2 "ID Lat Lng H Pitch Roll Yaw" text, 3 VectorNav CSV;
-    ' the logs are matched to the photos by time (GPS seconds of week), the text file by line.
-    <Theory, InlineData(2), InlineData(0), InlineData(3)>
-    Public Sub ImuFileMovesEachCameraByTheLeverArmOnceDjiAnglesAreNotApplied(type As Integer)
-        ' A non-DJI camera (as a settings file sets it) shows the IMU panel.
-        Ui.Run(Sub() My.MyProject.Forms.Camera_form.cameratype.SelectedIndex = 1)
+    ' The height reference chosen in the geoid tree: the model is not on disk and is fetched from the stand-in.
+    <Fact>
+    Public Sub HeightsAboveAGeoidModelThatIsDownloaded()
+        CoordinateTests.WriteGrid(Path.Combine(fx.Service.Data, "geoids", "EGM2008"), "EGM2008")
         Open()
-        Dim saved As ArrayList = Nothing, before = Enumerable.Range(0, 8).Select(Function(i) {Cell(3, i), Cell(4, i), Cell(5, i)}).ToList()
+        Dim lat = Cell(3, 0), lon = Cell(4, 0), h = Cell(5, 0)
+        Dim pick = Sub(model As String, done As Func(Of Boolean))
+                       Ui.Answer("CS_form", Sub(d) d.BeginInvoke(Sub()
+                                                                     CoordinateTests.PickGeoid(CType(d, CS_form), model)
+                                                                     Click(CType(d, CS_form).Button7)
+                                                                 End Sub))
+                       Ui.Run(Sub() Click(g.reproject_btn))
+                       Wait(Function() g.imu_panel.Enabled AndAlso done())
+                   End Sub
         Try
-            Ui.Run(Sub()
-                       Assert.True(g.imu_panel.Visible)
-                       Click(g.IMU_Button)
-                   End Sub)
-            ' Reading the photos' own angles (dj) refuses it; reprocessing with that camera and reusing the folder clears dj.
-            Assert.True(Saw("IMU corrections already applied."))
-            Ui.Run(Sub()
-                       saved = CType(f.coords_geo.Clone(), ArrayList)
-                       f.dj = False
-                       Form1.x_lev = 0.3 : Form1.y_lev = 0.4 : Form1.rh = 0.2 ' a 0.5 m lever arm, antenna 0.2 m above the camera
-                   End Sub)
-            Dim imu = Path.Combine(fx.Flight.Folder, $"imu{type}.txt"), t0 = fx.Flight.Truth()(0)
-            Dim sow0 = Math.Floor(Double.Parse(t0("gps_sow"), inv)), utc0 = Date.Parse(t0("utc"), inv)
-            Dim seconds = Enumerable.Range(-5, 60).Select(Function(k) sow0 + k) ' the events span 32 s
-            Select Case type
-                Case 2 : File.WriteAllLines(imu, Enumerable.Range(1, 8).Select(Function(i) $"{i} -33.8 151.2 130 0 0 {i * 40}"))
-                Case 0 : File.WriteAllLines(imu, {"GPS:dateTimeStamp,IMU_ATTI(0):roll,IMU_ATTI(0):pitch,IMU_ATTI(0):yaw"}.Concat(
-                    seconds.Select(Function(t) $"{utc0.AddSeconds(t - sow0):yyyy-MM-ddTHH:mm:ss}Z,0,0,{t Mod 360}")))
-                Case 3 : File.WriteAllLines(imu, {String.Join(",", Enumerable.Range(0, 66).Select(Function(c) $"c{c}"))}.Concat(
-                    seconds.Select(Function(t) $"0,{t Mod 360},0,0" & String.Concat(Enumerable.Repeat(",0", 59)) & $",{t.ToString(inv)},0,2408")))
-            End Select
-            Ui.Answer("DialogForm", Sub(d)
-                                        Dim fd = CType(Priv(d, "owner"), FileDialog)
-                                        CType(Priv(fd, "fileTypeComboBox"), ComboBox).SelectedIndex = type
-                                        CType(Priv(fd, "fileNameComboBox"), ComboBox).Text = imu
-                                        CType(Priv(fd, "openSaveButton"), Button).PerformClick()
-                                    End Sub)
-            Ui.Run(Sub() Click(g.IMU_Button))
-            Wait(Function() CStr(g.IMU_Button.Tag) = "1" AndAlso g.imu_panel.Visible AndAlso Not g.PictureBox8.Visible) ' shown again once reprojected
-            Assert.True(Saw("applied the IMU corrections."))
-            For i = 0 To 7
-                Dim dn = (Cell(3, i) - before(i)(0)) * 110925, de = (Cell(4, i) - before(i)(1)) * 92440
-                Near(0.5, Math.Sqrt(dn * dn + de * de), 0.01, $"shift of camera {i + 1}")
-                Near(before(i)(2), Cell(5, i), 0.0015, $"height of camera {i + 1}")
-            Next
+            pick("EGM2008", Function() CDbl(g.DataGridView2(5, 0).Value) < h - 1)
+            Near(h - (20 + 2 * (lon - 150) + 4 * (lat + 33)), Cell(5, 0), 0.001, "height above EGM2008") ' bilinear on a plane is exact
         Finally
-            Ui.Run(Sub()
-                       If saved IsNot Nothing Then f.coords_geo = saved
-                       Form1.x_lev = 0 : Form1.y_lev = 0 : Form1.rh = 0
-                       g.IMU_Button.Tag = "0"
-                       My.MyProject.Forms.Camera_form.cameratype.SelectedIndex = 0
-                   End Sub)
+            pick("No Geoid Model - Use Ellipsoid", Function() CDbl(g.DataGridView2(5, 0).Value) = h)
             Back()
+            If Directory.Exists("Geoids") Then Directory.Delete("Geoids", True)
         End Try
-    End Sub
-
-    ' CS_form opened by reproject_btn (or a label): the chosen system is applied and the grid reprojected.
-    Private Sub Reproject(choose As Action(Of CS_form), done As Func(Of Boolean), Optional via As Control = Nothing)
-        Ui.Answer("CS_form", Sub(d)
-                                 choose(CType(d, CS_form))
-                                 CType(d, CS_form).Button7.PerformClick()
-                             End Sub)
-        Ui.Run(Sub() Click(If(via, g.reproject_btn)))
-        Wait(Function() g.imu_panel.Enabled AndAlso done())
     End Sub
 
     <Fact>
@@ -205,7 +196,7 @@ Public Class GeotagTests
         Dim lat = Cell(3, 0)
         Try
             Reproject(Sub(c)
-                          c.epsg_radio.Checked = True
+                          Click(c.epsg_radio)
                           c.epsg_text.Text = "32756"
                       End Sub, Function() CDbl(g.DataGridView2(3, 7).Value) > 1000000)
             ' UTM 56S of the cameras' true positions (cs2cs EPSG:4326 EPSG:32756): events 1 and 8.
@@ -217,23 +208,11 @@ Public Class GeotagTests
                    End Sub)
             Assert.True(Saw("Geotagging only enabled for geographic coordinates."))
         Finally
-            Reproject(Sub(c) c.geographic_radio.Checked = True, Function() CDbl(g.DataGridView2(3, 7).Value) < 0, g.geotag_lbl2) ' the height reference label
+            Reproject(Sub(c) Click(c.geographic_radio), Function() CDbl(g.DataGridView2(3, 7).Value) < 0, g.geotag_lbl2) ' the height reference label
             Near(lat, Cell(3, 0), 0.000000005, "latitude back in WGS84")
             Back()
         End Try
     End Sub
-
-    ' The grid exported as a semicolon-separated TXT file; its lines.
-    Private Function ExportTxt(file As String) As String()
-        Ui.Answer("separtor_form", Sub(d)
-                                       CType(Priv(d, "fmt"), ComboBox).SelectedItem = "TXT"
-                                       CType(Priv(d, "sep"), ComboBox).SelectedItem = "Semicolon"
-                                       d.DialogResult = DialogResult.OK
-                                   End Sub)
-        AnswerFile(file)
-        Ui.Run(Sub() Click(g.export))
-        Return IO.File.ReadAllLines(file)
-    End Function
 
     <Fact>
     Public Sub ExportWritesTheProcessedCoordinatesAndTheInfoReport()
@@ -355,11 +334,11 @@ Public Class GeotagTests
     Public Sub InfoIconsShowTheirHelpAndBackReturnsToProcessing()
         Open()
         Ui.Run(Sub()
-                   For Each pb In {g.imu_info, g.reproj_info, g.csv_info, g.chkpoints_info, g.geotag_info, g.mapper_info}
+                   For Each pb In {g.reproj_info, g.csv_info, g.chkpoints_info, g.geotag_info, g.mapper_info} ' imu_info: ImuTests
                        Click(pb)
                    Next
                End Sub)
-        For Each t In {"External IMU data", "Change the coordinate system", "comma separated CSV", "collect check points", "photo's header EXIF", "to a KML file"}
+        For Each t In {"Change the coordinate system", "comma separated CSV", "collect check points", "photo's header EXIF", "to a KML file"}
             Assert.True(Saw(t), t)
         Next
         Back()
@@ -431,6 +410,121 @@ Public Class GeotagTests
     End Sub
 End Class
 
+' Issue 15: the IMU / lever-arm correction on the geotag screen (its own process, as it reprocesses the flight): the camera
+' and its lever arm loaded from a settings file, photos without DJI's tags, the IMU file chosen through the button.
+Public Class ImuTests
+    Inherits GeotagScreen
+    Implements IClassFixture(Of ProcessedFlight)
+
+    Public Sub New(fixture As ProcessedFlight)
+        MyBase.New(fixture)
+    End Sub
+
+    ' Load Settings with this camera (type, antenna-to-camera height, camera-to-ground height, lever arm x, y).
+    Private Sub LoadCamera(camera As String)
+        Dim psf = Path.Combine(fx.Flight.Folder, "camera.psf")
+        File.WriteAllLines(psf, {"Projection,WGSGG", "Geoid,Ellipsoid", "Camera," & camera, "Base,-33.86,151.21,50,0,0"})
+        AnswerFile(psf)
+        Ui.Run(Sub() Click(f.LoadSettingsButton))
+    End Sub
+
+    ' The camera loaded, then Step 4 again.
+    Private Sub Reprocess(camera As String)
+        LoadCamera(camera)
+        Ui.Answer("MessageBoxForm", Sub(m) m.DialogResult = DialogResult.OK) ' re-process the data
+        Ui.Run(Sub() Click(f.ProcessButton))
+    End Sub
+
+    ' A copy of the photos retagged as Freefly's (make and model, no DJI tags), their capture times kept.
+    Private Function FreeflyPhotos() As String
+        Dim d = CopyPhotos("freefly", Enumerable.Range(1, 8), Function(k) $"FF_{k:0000}.JPG")
+        Process.Start(New ProcessStartInfo("exiftool", $"-q -P -overwrite_original -Make=Freefly -Model=Astro -XMP-tiff:Make=Freefly -XMP-tiff:Model=Astro -XMP-drone-dji:all= ""{d}""") With {.UseShellExecute = False}).WaitForExit()
+        Return d
+    End Function
+
+    ' The IMU file chosen through the button, by its type in the open dialog: 0 DJI CSV log, 2 text, 3 VectorNav CSV.
+    Private Sub ImportImu(file As String, type As Integer)
+        Ui.Answer("DialogForm", Sub(d)
+                                    Dim fd = CType(Priv(d, "owner"), FileDialog)
+                                    CType(Priv(fd, "fileTypeComboBox"), ComboBox).SelectedIndex = type
+                                    CType(Priv(fd, "fileNameComboBox"), ComboBox).Text = file
+                                    Click(CType(Priv(fd, "openSaveButton"), Button))
+                                End Sub)
+        Ui.Run(Sub() Click(g.IMU_Button))
+    End Sub
+
+    Private Function Positions() As List(Of Double())
+        Return Enumerable.Range(0, 8).Select(Function(i) {Cell(3, i), Cell(4, i), Cell(5, i)}).ToList()
+    End Function
+
+    ' A text file's yaw of 90 moves the camera by the lever arm (x 0.3 m, y 0.4 m) to the north 0.3 m and the west 0.4 m.
+    <Fact>
+    Public Sub TextFileMovesEachCameraByTheLeverArmRotatedByItsYaw()
+        ' DJI photos have their own angles applied in Step 5: reopened for another camera, the IMU file is refused.
+        Reprocess("DJI Phantom4P RTK,0.1,1,0,0")
+        Open()
+        Back()
+        LoadCamera("Other,0.2,1,0.3,0.4")
+        Ui.Answer("MessageBoxForm", Sub(m) m.DialogResult = DialogResult.Yes) ' keep using the current image folder
+        ClickLater(f.OpenImageFolderButton)
+        Wait(Function() g.Visible AndAlso g.imu_panel.Visible)
+        Ui.Run(Sub() Click(g.IMU_Button))
+        Assert.True(Saw("IMU corrections already applied."))
+        Back()
+        Open(FreeflyPhotos())
+        Try
+            Ui.Run(Sub() Click(g.imu_info))
+            Assert.True(Saw("External IMU data"))
+            Dim before = Positions(), truth = fx.Flight.Truth(), imu = Path.Combine(fx.Flight.Folder, "imu.txt")
+            Dim lines = Enumerable.Range(0, 8).Select(Function(i) $"{i + 1} {truth(i)("cam_lat")} {truth(i)("cam_lon")} {truth(i)("cam_h")} 0 0 {If(i Mod 2 = 0, 90, 270)}").ToList()
+            File.WriteAllLines(imu, lines.Take(7))
+            ImportImu(imu, 2)
+            Wait(Function() Saw("Number of IMU records does not match with the number of photos.") AndAlso g.imu_panel.Visible)
+            File.WriteAllLines(imu, lines)
+            ImportImu(imu, 2)
+            Wait(Function() CStr(g.IMU_Button.Tag) = "1" AndAlso g.imu_panel.Visible AndAlso Not g.PictureBox8.Visible) ' shown again once reprojected
+            Dim exported = ExportTxt(Path.Combine(fx.Flight.Folder, "imu_cams.txt")).Select(Function(l) l.Split(";"c).Skip(1).Take(3).Select(Function(v) Double.Parse(v, inv)).ToArray()).ToList()
+            For i = 0 To 7
+                Dim sign = If(i Mod 2 = 0, 1, -1)
+                Near(0.3 * sign, (exported(i)(0) - before(i)(0)) * 110920, 0.01, $"north shift of camera {i + 1}")
+                Near(-0.4 * sign, (exported(i)(1) - before(i)(1)) * 92530, 0.01, $"east shift of camera {i + 1}")
+                Near(before(i)(2), exported(i)(2), 0.01, $"height of camera {i + 1}")
+            Next
+        Finally
+            Back()
+        End Try
+    End Sub
+
+    ' The logs are matched to the photos by time (GPS seconds of week); their yaw turns the 0.5 m lever arm.
+    <Theory, InlineData(0), InlineData(3)>
+    Public Sub LogMovesEachCameraByTheLeverArm(type As Integer)
+        Reprocess("Other,0.2,1,0.3,0.4")
+        Open(FreeflyPhotos())
+        Try
+            Dim before = Positions(), imu = Path.Combine(fx.Flight.Folder, $"imu{type}.txt"), t0 = fx.Flight.Truth()(0)
+            Dim sow0 = Math.Floor(Double.Parse(t0("gps_sow"), inv)), utc0 = Date.Parse(t0("utc"), inv)
+            Dim seconds = Enumerable.Range(-5, 60).Select(Function(k) sow0 + k) ' the events span 32 s
+            If type = 0 Then
+                File.WriteAllLines(imu, {"GPS:dateTimeStamp,IMU_ATTI(0):roll,IMU_ATTI(0):pitch,IMU_ATTI(0):yaw"}.Concat(
+                    seconds.Select(Function(t) $"{utc0.AddSeconds(t - sow0):yyyy-MM-ddTHH:mm:ss}Z,0,0,{t Mod 360}")))
+            Else
+                File.WriteAllLines(imu, {String.Join(",", Enumerable.Range(0, 66).Select(Function(c) $"c{c}"))}.Concat(
+                    seconds.Select(Function(t) $"0,{t Mod 360},0,0" & String.Concat(Enumerable.Repeat(",0", 59)) & $",{t.ToString(inv)},0,2408")))
+            End If
+            ImportImu(imu, type)
+            Wait(Function() CStr(g.IMU_Button.Tag) = "1" AndAlso g.imu_panel.Visible AndAlso Not g.PictureBox8.Visible)
+            Assert.True(Saw("applied the IMU corrections."))
+            For i = 0 To 7
+                Dim dn = (Cell(3, i) - before(i)(0)) * 110920, de = (Cell(4, i) - before(i)(1)) * 92530
+                Near(0.5, Math.Sqrt(dn * dn + de * de), 0.01, $"shift of camera {i + 1}")
+                Near(before(i)(2), Cell(5, i), 0.0015, $"height of camera {i + 1}")
+            Next
+        Finally
+            Back()
+        End Try
+    End Sub
+End Class
+
 ' Step 5 on a two-flight mission whose flights both name their photos DJI_0001..3 (its own process, as each class).
 Public Class MultiFlightGeotagTests
     Implements IClassFixture(Of StandInService)
@@ -443,8 +537,8 @@ Public Class MultiFlightGeotagTests
             Ui.Answer("MultiFlightPrompt", Sub(p) p.DialogResult = DialogResult.OK)
             ImportLog(f, fl.RoverObs)
             Ui.Answer("BaseStationCoordinateSystemPrompt", Sub(p) p.DialogResult = DialogResult.No)
-            ImportBase(f, fl.BaseObs, Sub(b) b.rnx_hdr_projected.Checked = True)
-            Ui.Run(Sub() f.ProcessButton.PerformClick())
+            ImportBase(f, fl.BaseObs, Sub(b) Click(b.rnx_hdr_projected))
+            Ui.Run(Sub() Click(f.ProcessButton))
             Dim cams = Cameras(f)
             Ui.Reset()
             Ui.Answer("MessageBoxForm", Sub(m) m.DialogResult = DialogResult.OK) ' "Photo Name Conflict": rename

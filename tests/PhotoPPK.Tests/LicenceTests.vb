@@ -77,7 +77,8 @@ Public Class LicenceTests
 
     ' Raises c's Click after the current UI work returns (the click may open a modal dialog).
     Private Shared Sub Click(c As Control)
-        c.BeginInvoke(Sub() GetType(Control).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {EventArgs.Empty}))
+        Clickable(c)
+        c.BeginInvoke(Sub() Ppk.Click(c))
     End Sub
 
     Private Shared Sub WaitFor(cond As Func(Of Boolean), Optional seconds As Integer = 30)
@@ -95,9 +96,9 @@ Public Class LicenceTests
         Dim errors As New List(Of String)
         Ui.Answer("Activation", Sub(a)
                                     Find(Of TextBox)(a).Text = "ABCD-EFGH-IJKL-MNOP"
-                                    Find(Of Button)(a, "Activate").PerformClick()
+                                    Ppk.Click(Find(Of Button)(a, "Activate"))
                                     errors.Add(a.Controls(0).Controls.OfType(Of Label)().Last().Text)
-                                    Find(Of Button)(a, "Cancel").PerformClick()
+                                    Ppk.Click(Find(Of Button)(a, "Cancel"))
                                 End Sub)
         Return errors
     End Function
@@ -116,11 +117,11 @@ Public Class LicenceTests
                                                   Dim extend = Find(Of Button)(d, "Extend Trial")
                                                   If extend IsNot Nothing Then
                                                       Find(Of TextBox)(d).Text = "AB12-CD34"
-                                                      extend.PerformClick()
+                                                      Ppk.Click(extend)
                                                       errors.Add(d.Controls(0).Controls.OfType(Of Label)().Last().Text)
                                                   End If
-                                                  Find(Of Button)(d, "Activate...").PerformClick()
-                                                  Find(Of Button)(d, "Exit").PerformClick()
+                                                  Ppk.Click(Find(Of Button)(d, "Activate..."))
+                                                  Ppk.Click(Find(Of Button)(d, "Exit"))
                                               End Sub))
         Start()
         Assert.Equal({dialog, "Activation"}, Ui.Shown.Select(Function(s) s.Split(":"c)(0)))

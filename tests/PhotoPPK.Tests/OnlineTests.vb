@@ -38,20 +38,20 @@ Public Class OnlineTests
                                     Dim fd = d.GetType().GetField("owner", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(d)
                                     Dim field = Function(n As String) GetType(FileDialog).GetField(n, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(fd)
                                     CType(field("fileNameComboBox"), ComboBox).Text = fl.RoverObs
-                                    CType(field("openSaveButton"), Button).PerformClick()
+                                    Ppk.Click(CType(field("openSaveButton"), Button))
                                 End Sub)
         Ui.Run(Sub()
                    My.MyProject.Forms.Base_station_frm = Nothing
                    My.MyProject.Forms.Form1 = Nothing
                    f = My.MyProject.Forms.Form1
                    f.Show()
-                   f.ImportLogButton.PerformClick()
+                   Ppk.Click(f.ImportLogButton)
                    b = My.MyProject.Forms.Base_station_frm
                End Sub)
         If noBase Then Return
         Click(f.ImportBaseButton, Nothing)
         WaitFor(Function() b.Visible)
-        Ui.Run(Sub() b.network_radio.Checked = True)
+        Ui.Run(Sub() Ppk.Click(b.network_radio))
     End Sub
 
     ' Clicks c on the UI thread after this returns; with untilBox, waits for a message box containing it and returns the
@@ -60,7 +60,8 @@ Public Class OnlineTests
         Dim n = 0, shown = ""
         Ui.Run(Sub()
                    n = Ui.Shown.Count
-                   c.BeginInvoke(Sub() GetType(Control).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {EventArgs.Empty}))
+                   Clickable(c)
+                   c.BeginInvoke(Sub() Ppk.Click(c))
                End Sub)
         If untilBox Is Nothing Then Return ""
         WaitFor(Function()
@@ -177,7 +178,7 @@ Public Class OnlineTests
         Assert.Contains("Invalid API token.", Click(b.show_allday_lst, "Invalid"))
         Ui.Run(Sub()
                    b.allday_api.Text = "token-1"
-                   b.show_allday_lst.PerformClick()
+                   Ppk.Click(b.show_allday_lst)
                    Assert.Equal(11, b.Allday_gridview.Rows.Cast(Of DataGridViewRow).Count(Function(r) Not r.IsNewRow))
                    Assert.Equal("ST00", b.Allday_gridview(0, 0).Value)
                    Assert.Equal("token-1", File.ReadAllText("api.lst"))
@@ -186,6 +187,9 @@ Public Class OnlineTests
         Click(b.download_allday, "Successfully downloaded")
         WaitFor(Function() Not b.Visible)
         AssertBase(Path.Combine(fl.Folder, "100_0001", "_AlldayRTK", "ST000610.26O"))
+        ' Step 4 on the whole download folder: rnx2rtkp restores the Compact RINEX itself (crx2rnx on its PATH).
+        Ui.Run(Sub() Ppk.Click(f.ProcessButton))
+        CamerasNearTruth(f, fl)
     End Sub
 
     <Fact>

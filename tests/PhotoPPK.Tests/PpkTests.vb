@@ -36,12 +36,13 @@ Public Module Ppk
                 Return
             End If
             box.Text = paths(0)
-            d.BeginInvoke(Sub() ok.PerformClick())
+            d.BeginInvoke(Sub() Click(ok))
         End Sub)
     End Sub
 
     ' Clicks c after the current UI work, so a dialog it opens stays open while the test goes on.
     Public Sub ClickLater(c As Control)
+        Ui.Run(Sub() Clickable(c))
         Ui.Run(Sub() c.BeginInvoke(Sub()
                                         Try
                                             Click(c)
@@ -51,8 +52,18 @@ Public Module Ppk
                                     End Sub))
     End Sub
 
+    ' A user's click: only on a control that is enabled and shown, with all its parents.
     Public Sub Click(c As Control)
+        Clickable(c)
         GetType(Control).GetMethod("OnClick", Any).Invoke(c, {EventArgs.Empty})
+    End Sub
+
+    Public Sub Clickable(c As Control)
+        Dim p = c
+        While p IsNot Nothing
+            Assert.True(p.Enabled AndAlso p.Visible, $"{c.Name} can't be clicked: {p.Name} is {If(p.Enabled, "hidden", "disabled")}")
+            p = p.Parent
+        End While
     End Sub
 
     Public Sub WaitFor(cond As Func(Of Boolean), Optional seconds As Integer = 120)
@@ -71,7 +82,7 @@ Public Module Ppk
 
     Public Sub ImportLog(f As Form1, log As String)
         AnswerFile(log)
-        Ui.Run(Sub() f.ImportLogButton.PerformClick())
+        Ui.Run(Sub() Click(f.ImportLogButton))
     End Sub
 
     Public Function BaseDialog(f As Form1) As Base_station_frm
@@ -82,17 +93,17 @@ Public Module Ppk
         Return b
     End Function
 
-    ' Step 3: the base file opened in rinex mode (several: a|b; none: standalone mode), set() run, OK clicked.
+    ' Step 3: the base file opened in rinex mode (several: a|b; none: standalone mode), set() run, OK clicked (or the window closed).
     Public Sub ImportBase(f As Form1, baseObs As String, Optional [set] As Action(Of Base_station_frm) = Nothing)
         Dim b = BaseDialog(f)
-        Ui.Run(Sub() If baseObs Is Nothing Then b.single_radio.Checked = True Else b.rinex_radio.Checked = True)
+        Ui.Run(Sub() If baseObs Is Nothing Then Click(b.single_radio) Else Click(b.rinex_radio))
         If baseObs IsNot Nothing Then
             AnswerFile(baseObs.Split("|"c))
             ClickLater(b.OpenBase)
             WaitFor(Function() f.ImportBaseButton.IconToggled)
         End If
         If [set] IsNot Nothing Then Ui.Run(Sub() [set](b))
-        ClickLater(b.Ok_btn)
+        If baseObs Is Nothing Then Ui.Run(Sub() b.Close()) Else ClickLater(b.Ok_btn) ' standalone: OK is in the disabled base panel, the window is closed
         WaitFor(Function() Not b.Visible)
     End Sub
 
@@ -101,6 +112,16 @@ Public Module Ppk
         Ui.Run(Sub() rows = f.DataGridView1.Rows.Cast(Of DataGridViewRow).Select(Function(r) Enumerable.Range(1, 4).Select(Function(i) CDbl(r.Cells(i).Value)).ToArray()).ToList())
         Return rows
     End Function
+
+    ' Step 4's 8 cameras within 3 cm horizontally and 5 cm vertically of the flight's truth.
+    Public Sub CamerasNearTruth(f As Form1, fl As TestFlight)
+        Dim cams = Cameras(f), truth = fl.Truth()
+        Assert.Equal(8, cams.Count)
+        For i = 0 To 7
+            Dim m = Miss(cams(i), truth(i))
+            Assert.True(m(0) < 0.03 AndAlso m(1) < 0.05, $"camera {i + 1} is {m(0):F3} m / {m(1):F3} m off")
+        Next
+    End Sub
 
     ' Horizontal and vertical miss (m) of a grid camera from the camera truth.
     Public Function Miss(cam As Double(), truth As Dictionary(Of String, String)) As Double()
@@ -124,25 +145,21 @@ Public Class PpkTests
                 Assert.True(f.ImportBaseButton.Enabled AndAlso f.MissionDurationWarningLabel.Visible) ' 2 min < 15 min
             End Sub)
             Ui.Answer("BaseStationCoordinateSystemPrompt", Sub(p) p.DialogResult = DialogResult.No) ' WGS84, not GDA2020
-            ImportBase(f, fl.BaseObs, Sub(b) b.rnx_hdr_projected.Checked = True)
+            ImportBase(f, fl.BaseObs, Sub(b) Click(b.rnx_hdr_projected))
             Ui.Run(Sub()
                 Dim b = My.MyProject.Forms.Base_station_frm
                 Assert.Equal({"-33.86000000", "151.21000000", "50.000", "0.5 km"}, {b.N_cs.Text, b.E_cs.Text, b.H_cs.Text, f.BaselineDistanceDescriptionLabel.Text})
                 Assert.True(f.ProcessButton.Enabled AndAlso Not f.BaselineDistanceWarningLabel.Visible)
             End Sub)
-            Ui.Run(Sub() f.ProcessButton.PerformClick())
-            Dim cams = Cameras(f), truth = fl.Truth()
-            Assert.Equal(8, cams.Count)
-            For i = 0 To 7
-                Dim m = Miss(cams(i), truth(i))
-                Assert.True(m(0) < 0.03 AndAlso m(1) < 0.05, $"camera {i + 1} is {m(0):F3} m / {m(1):F3} m off")
-            Next
+            Ui.Run(Sub() Click(f.ProcessButton))
+            CamerasNearTruth(f, fl)
             Ui.Run(Sub()
                 Assert.Equal("8 (100%)", f.Fixed03StatLabel.Text)
                 Dim points = CType(Priv(f.VisualMapControl, "Points"), IList).Cast(Of MapControl.MapPoint).ToList()
                 Assert.Equal(8, points.Count)
                 Assert.All(points, Sub(p) Assert.Equal(Color.Green.ToArgb(), p.MarkerColor.ToArgb()))
                 f.DataGridView1.CurrentCell = f.DataGridView1(1, 2)
+                Clickable(f.DataGridView1)
                 GetType(DataGridView).GetMethod("OnCellClick", Any).Invoke(f.DataGridView1, {New DataGridViewCellEventArgs(1, 2)})
                 Assert.True(points(2).Blinking)
                 Dim m = f.VisualMapControl, call_ = Function(name As String, args As Object()) GetType(MapControl).GetMethod(name, Any).Invoke(m, args)
@@ -150,6 +167,10 @@ Public Class PpkTests
                 call_("OnMouseClick", {New MouseEventArgs(MouseButtons.Left, 1, CInt(at.X), CInt(at.Y), 0)})
                 Assert.StartsWith(String.Format("{0:F6}°S {1:F6}°E", -points(0).Latitude, points(0).Longitude), CType(Priv(m, "popupLabel"), Label).Text)
                 Assert.True(File.Exists(Path.Combine(fl.Folder, "100_0001", "_processing", "PPK_Out.pos")))
+                ' The SNR masks of the preferences reach rnx2rtkp: the rover's mask is on in the run's configuration.
+                Dim conf = File.ReadAllText(Directory.GetFiles(Path.Combine(fl.Folder, "100_0001", "_processing"), "temp_config_*.conf").First())
+                Assert.Matches("pos1-snrmask_r *=on", conf)
+                Assert.Matches("pos1-snrmask_L1 *=" & f.preferences.SnrMaskL1, conf)
                 Click(f.view_graph)
                 Dim plot = CType(Priv(f, "_Plot_Process"), Process) ' the flight-path plot
                 Assert.False(plot.HasExited)
@@ -176,6 +197,20 @@ Public Class PpkTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub DroneLogWhoseTimesCannotBeReadIsRefused()
+        Dim junk = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".obs")
+        File.WriteAllText(junk, "not a RINEX file")
+        Try
+            Dim f = Start()
+            ImportLog(f, junk)
+            Assert.True(Saw("The observation times could not be read from the drone log file."))
+            Ui.Run(Sub() Assert.True(f.AircraftLog.Text = "" AndAlso Not f.ImportBaseButton.Enabled AndAlso Not f.ImportLogButton.IconToggled))
+        Finally
+            File.Delete(junk)
+        End Try
+    End Sub
+
     <Theory, InlineData("mrk"), InlineData("json"), InlineData("empty")>
     Public Sub TimestampFileGivesTheEventsAndOneWithoutEventsIsRefused(kind As String)
         Using fl As New TestFlight("--seconds 90 --photos 3 --no-jpeg")
@@ -188,7 +223,7 @@ Public Class PpkTests
             End If
             Dim f = Start()
             AnswerFile(file)
-            Ui.Run(Sub() f.ImportTimestampButton.PerformClick())
+            Ui.Run(Sub() Click(f.ImportTimestampButton))
             Ui.Run(Sub()
                 Dim n = If(kind = "mrk", 3, If(kind = "json", 1, 0))
                 Assert.Equal(n.ToString(), f.events_label.Text)
@@ -204,7 +239,7 @@ Public Class PpkTests
             ImportLog(f, fl.RoverObs)
             ImportBase(f, Nothing)
             Ui.Answer("MessageBoxForm", Sub(m) m.DialogResult = DialogResult.Cancel)
-            Ui.Run(Sub() f.ProcessButton.PerformClick())
+            Ui.Run(Sub() Click(f.ProcessButton))
             Assert.True(Saw("No timestamps detected. Did you complete Step 2?"))
             Assert.False(Directory.Exists(Path.Combine(fl.Folder, "100_0001", "_processing")))
         End Using
@@ -218,13 +253,13 @@ Public Class PpkTests
             Dim f = Start(), l1 = ""
             Ui.Answer("PreferencesForm", Sub(p)
                 CType(Priv(p, "elevationMask"), NumericUpDown).Value = 25
-                CType(Priv(p, "glonass"), CheckBox).Checked = False
+                Click(CType(Priv(p, "glonass"), CheckBox))
                 Dim snr = CType(Priv(p, "snrMask"), SnrMaskControl)
                 snr.SetSnrValue(10, 30)
                 l1 = snr.GetSnrValuesAsString()
-                p.BeginInvoke(Sub() CType(p.AcceptButton, Button).PerformClick())
+                p.BeginInvoke(Sub() Click(CType(p.AcceptButton, Button)))
             End Sub)
-            Ui.Run(Sub() f.PreferencesButton.PerformClick())
+            Ui.Run(Sub() Click(f.PreferencesButton))
             Dim saved = PreferencesForm.LoadFromFile(file)
             Assert.True(saved.ElevationMask = 25 AndAlso Not saved.GlonassEnabled AndAlso saved.GpsEnabled)
             Assert.NotEqual(New PreferencesData().SnrMaskL1, l1)

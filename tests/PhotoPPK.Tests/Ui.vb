@@ -66,7 +66,11 @@ Public Module Ui
             handled.Add(f)
             AddHandler f.FormClosed, Sub() handled.Remove(f) ' the same dialog shown again is answered again
             Shown.Add(name & ": " & MessageText(f))
-            If reply Is Nothing Then f.Close() Else reply(f)
+            Try
+                If reply Is Nothing Then f.Close() Else reply(f)
+            Catch ex As Exception
+                Shown.Add("exception: " & If(ex.InnerException, ex).Message) ' a reply that fails (a click where a user can't click) is seen
+            End Try
         Next
     End Sub
 

@@ -16,7 +16,7 @@ Public Class VerityCloudTests
         Ui.Run(Sub()
                    My.MyProject.Forms.Form1 = Nothing : My.MyProject.Forms.VerityCloud = Nothing
                    My.MyProject.Forms.Form1.Show()
-                   My.MyProject.Forms.Form1.photogrammetry_btn.PerformClick()
+                   Click(My.MyProject.Forms.Form1.photogrammetry_btn)
                    v = My.MyProject.Forms.VerityCloud
                End Sub)
     End Sub
@@ -35,6 +35,7 @@ Public Class VerityCloudTests
 
     ' Runs a protected On<Event> of a control, as the user's click on it would.
     Shared Sub Raise(c As Control, name As String, e As EventArgs)
+        Clickable(c)
         c.GetType().GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {e})
     End Sub
 
@@ -49,7 +50,7 @@ Public Class VerityCloudTests
                                     End If
                                     CType(d, FileDialog).CheckPathExists = False ' Mono's dialog opens on ~/Desktop, missing here
                                     CType(GetType(FileDialog).GetField("fileNameComboBox", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(d), ComboBox).Text = p
-                                    CType(GetType(FileDialog).GetField("openSaveButton", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(d), Button).PerformClick()
+                                    Click(CType(GetType(FileDialog).GetField("openSaveButton", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(d), Button))
                                 End Sub)
     End Sub
 
@@ -72,8 +73,8 @@ Public Class VerityCloudTests
     Private Sub ImportPhotos()
         AnswerFile(Photos)
         Ui.Run(Sub()
-                   v.Import_Photos.PerformClick()
-                   v.import_folder.PerformClick()
+                   Click(v.Import_Photos)
+                   Click(v.import_folder)
                End Sub)
         Assert.True(WaitFor(Function() v.ListView1.Items.Count = 20), "thumbnails")
     End Sub
@@ -83,10 +84,10 @@ Public Class VerityCloudTests
         Dim t = fl.Truth()(4), g = {"G1", t("cam_lat"), t("cam_lon"), (CDbl(t("cam_h")) - 80).ToString("0.000")}
         File.WriteAllLines(Path.Combine(fl.Folder, "gcps.csv"), {"ID,Lat,Long,Elevation", String.Join(",", g), "G2,-33.9,151.3,40.0"})
         AnswerFile(Path.Combine(fl.Folder, "gcps.csv"))
-        Ui.Answer("image_coords_form", Sub(f) f.BeginInvoke(New MethodInvoker(AddressOf CType(f, image_coords_form).ok_button.PerformClick)))
+        Ui.Answer("image_coords_form", Sub(f) f.BeginInvoke(New MethodInvoker(Sub() Click(CType(f, image_coords_form).ok_button))))
         Ui.Run(Sub()
-                   v.Import_gcps.PerformClick()
-                   v.import_gcp_file.PerformClick()
+                   Click(v.Import_gcps)
+                   Click(v.import_gcp_file)
                End Sub)
         Return g
     End Function
@@ -111,8 +112,8 @@ Public Class VerityCloudTests
         File.WriteAllLines(Path.Combine(fl.Folder, "img.txt"), {"DJI_0005.JPG -33.5 151.5 99.5"})
         AnswerFile(Path.Combine(fl.Folder, "img.txt"))
         Ui.Run(Sub()
-                   v.Import_Photos.PerformClick()
-                   v.import_imgcoords.PerformClick()
+                   Click(v.Import_Photos)
+                   Click(v.import_imgcoords)
                End Sub)
         Ui.Run(Sub()
                    Assert.Equal({g(0), g(1), g(2), g(3)}, Enumerable.Range(0, 4).Select(Function(i) CStr(v.GCP_GridView(i, 0).Value)))
@@ -133,14 +134,19 @@ Public Class VerityCloudTests
                    item.Focused = True : item.Selected = True
                    Dim ic = v.ImageControl2
                    Raise(ic, "OnMouseDoubleClick", New MouseEventArgs(MouseButtons.Left, 2, CInt(ic.ZoomFactor * 3), CInt(ic.ZoomFactor * 6), 0))
-                   v.Upload.PerformClick()
+                   Click(v.Upload)
                    v.username.Text = "pilot@example.com" : v.pass.Text = "secret" : v.prjname.Text = "Farm"
                End Sub)
         VerityCloud.geotagged = False
-        Ui.Answer("account_form_desktop", Sub(f) f.DialogResult = DialogResult.OK)
+        Dim images = ""
+        Ui.Answer("account_form_desktop", Sub(f)
+                                              images = CType(f, account_form_desktop).imgs_no_label.Text
+                                              f.DialogResult = DialogResult.OK
+                                          End Sub)
         Ui.Answer("MessageBoxForm", Sub(f) f.DialogResult = DialogResult.OK)
-        Ui.Run(Sub() v.upload_button.PerformClick())
+        Ui.Run(Sub() Click(v.upload_button))
         Assert.True(WaitFor(Function() Ui.Shown.Any(Function(s) s.Contains("Results will be")), 120), String.Join("|", Ui.Shown))
+        Assert.Equal("20", images)
         Dim marks = File.ReadAllText("marks.xml")
         Assert.Contains("<marker id=""0"" name=""G1"">", marks)
         Assert.Contains("<image name=""DJI_0005.JPG"" xpixel=""3"" ypixel=""6""/>", marks)
@@ -160,7 +166,7 @@ Public Class VerityCloudTests
         Seed("autodesk/bad1/error.txt", "{}")
         File.WriteAllLines("pq.txt", {"A,done1,20", "", "B,wait1,30", "C,bad1,5"})
         Ui.Run(Sub()
-                   v.Results.PerformClick()
+                   Click(v.Results)
                    Dim rows = v.status_gridview.Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) c.Value))).ToArray()
                    Assert.Equal({$"A|Processing : 100%|20|{standIn.Url}/autodesk/done1/report.json|{standIn.Url}", "B|Processing : 0%|30|NA|NA", "C|Processing : 0%|5|ERROR|NA"}, rows)
                End Sub)
