@@ -34,7 +34,7 @@ Public MustInherit Class GeotagScreen
         f = fixture.Main
     End Sub
 
-    ' Step 5 on this folder (the reuse question is answered No); waits for the geotag screen unless a refusal is expected.
+    ' Step 5 on this folder (the reuse question is answered No); waits for the geotag screen and its reprojection unless a refusal is expected.
     Protected Sub Open(Optional folder As String = Nothing, Optional refused As String = Nothing)
         Ui.Reset()
         Ui.Answer("DialogForm", Sub(d)
@@ -44,7 +44,7 @@ Public MustInherit Class GeotagScreen
         ClickLater(f.OpenImageFolderButton)
         Wait(Function()
                  g = My.MyProject.Forms.geotg_form
-                 Return If(refused Is Nothing, g.Visible AndAlso g.DataGridView2.RowCount > 0 AndAlso g.DataGridView2(3, 0).Value IsNot Nothing, Saw(refused) OrElse g.Visible)
+                 Return If(refused Is Nothing, g.Visible AndAlso g.DataGridView2.RowCount > 0 AndAlso g.DataGridView2(3, 0).Value IsNot Nothing AndAlso g.imu_panel.Enabled, Saw(refused) OrElse g.Visible)
              End Function)
         If refused Is Nothing Then Return
         If g.Visible Then Back()
@@ -443,12 +443,15 @@ Public Class ImuTests
     End Function
 
     ' The IMU file chosen through the button, by its type in the open dialog: 0 DJI CSV log, 2 text, 3 VectorNav CSV.
+    ' The program shows this dialog on its worker thread: the file is handed over as chosen (Mono's name box, typed into
+    ' from there, waits for an X event that the UI thread takes).
     Private Sub ImportImu(file As String, type As Integer)
         Ui.Answer("DialogForm", Sub(d)
                                     Dim fd = CType(Priv(d, "owner"), FileDialog)
-                                    CType(Priv(fd, "fileTypeComboBox"), ComboBox).SelectedIndex = type
-                                    CType(Priv(fd, "fileNameComboBox"), ComboBox).Text = file
-                                    Click(CType(Priv(fd, "openSaveButton"), Button))
+                                    fd.FilterIndex = type + 1
+                                    GetType(FileDialog).GetField("fileNames", Any).SetValue(fd, {file})
+                                    GetType(FileDialog).GetField("disable_form_closed_event", Any).SetValue(fd, True)
+                                    d.DialogResult = DialogResult.OK
                                 End Sub)
         Ui.Run(Sub() Click(g.IMU_Button))
     End Sub
@@ -467,7 +470,7 @@ Public Class ImuTests
         LoadCamera("Other,0.2,1,0.3,0.4")
         Ui.Answer("MessageBoxForm", Sub(m) m.DialogResult = DialogResult.Yes) ' keep using the current image folder
         ClickLater(f.OpenImageFolderButton)
-        Wait(Function() g.Visible AndAlso g.imu_panel.Visible)
+        Wait(Function() g.Visible AndAlso g.imu_panel.Visible AndAlso g.imu_panel.Enabled)
         Ui.Run(Sub() Click(g.IMU_Button))
         Assert.True(Saw("IMU corrections already applied."))
         Back()

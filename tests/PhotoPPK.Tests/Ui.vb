@@ -66,11 +66,15 @@ Public Module Ui
             handled.Add(f)
             AddHandler f.FormClosed, Sub() handled.Remove(f) ' the same dialog shown again is answered again
             Shown.Add(name & ": " & MessageText(f))
-            Try
-                If reply Is Nothing Then f.Close() Else reply(f)
-            Catch ex As Exception
-                Shown.Add("exception: " & If(ex.InnerException, ex).Message) ' a reply that fails (a click where a user can't click) is seen
-            End Try
+            Dim act As MethodInvoker = Sub()
+                                           Try
+                                               If reply Is Nothing Then f.Close() Else reply(f)
+                                           Catch ex As Exception
+                                               Shown.Add("exception: " & If(ex.InnerException, ex).Message) ' a reply that fails (a click where a user can't click) is seen
+                                           End Try
+                                       End Sub
+            ' A dialog shown by a worker thread of the program (the IMU import) is answered on its own thread.
+            If f.InvokeRequired Then f.BeginInvoke(act) Else act()
         Next
     End Sub
 
