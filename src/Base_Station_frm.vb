@@ -155,6 +155,8 @@ Partial Public Class Base_station_frm
                     coords_conv(1) = cs_app(1)
                     hell(0) = cs_app(2)
                     If (Not gda20) AndAlso Form1.is_aus(coords_conv(1), coords_conv(0)) Then
+                        BaseStationCoordinateSystemPrompt.Latitude = coords_conv(1)
+                        BaseStationCoordinateSystemPrompt.Longitude = coords_conv(0)
                         BaseStationCoordinateSystemPrompt.ShowDialog()
                     End If
                     'Convert co-ordinates to projected GDA2020
@@ -289,7 +291,7 @@ Partial Public Class Base_station_frm
             Form1.ProcessButton.Enabled = False
         End If
         If Form1.AircraftLog.Text <> "" And single_radio.Checked = False Then
-            If BaseLog.Text <> "" Then
+            If BaseLog.Text <> "" And Not Form1.ProcessingPictureBox.Visible Then
                 Form1.ProcessButton.Enabled = True
             Else
                 Form1.ProcessButton.Enabled = False
