@@ -36,9 +36,10 @@ Partial Public Class Base_station_frm
         Dim json = New ArrayList
 
         Try
-            Dim dataSize As Int64 = request.GetResponse().ContentLength
+            Using response As WebResponse = request.GetResponse()
+            Dim dataSize As Int64 = response.ContentLength
 
-            Dim fs As FileStream = New FileStream(saveas, FileMode.Create)
+            Using fs As FileStream = New FileStream(saveas, FileMode.Create)
 
             Dim buffer As Byte() = New Byte(4095) {}
             Dim bytesRead As Integer
@@ -54,6 +55,8 @@ Partial Public Class Base_station_frm
 
             request.GetResponse().GetResponseStream.Close()
             fs.Close()
+            End Using
+            End Using
             System.IO.Compression.ZipFile.ExtractToDirectory(saveas, Form1.cors_dir & "_CORS\")
         Catch ex As System.Net.WebException
         Catch ex As Exception
@@ -170,7 +173,7 @@ Partial Public Class Base_station_frm
 
                     End Using
 
-                    process.Arguments = "e """ + Form1.cors_dir & "_CORS_US\" + name + """ -o" + Form1.cors_dir & "_CORS_US\"""
+                    process.Arguments = "e """ + Form1.cors_dir & "_CORS_US\" + name + """ -o""" + Form1.cors_dir & "_CORS_US\" + """"
 
                     System.Diagnostics.Process.Start(process).WaitForExit()
                     Return 1
@@ -221,6 +224,7 @@ Partial Public Class Base_station_frm
         If tot < 123 Then
 
             MessageBox.Show("着陸後少なくとも2時間はもう一度お試しください。現時点では修正データは入手できません。")
+            Get_cors_btn.Enabled = True
             Return -2
         Else
             t_s = t_s.Replace(" ", "")
@@ -281,6 +285,7 @@ Partial Public Class Base_station_frm
 
                 If Not jpass_txt.Text = "<SERVICE_PASSWORD>" Then
                     MessageBox.Show("間違ったパスワード！")
+                    Get_cors_btn.Enabled = True
                     Label16.Visible = False
                     Return -2
                 Else
@@ -385,7 +390,12 @@ Partial Public Class Base_station_frm
                         ftpclient.close()
                         ftpclient.login()
                         ftpclient.chdir("USER_" & juser_txt.Text)
-                        ftpclient.chdir(t_s)
+                        Try
+                            ftpclient.chdir(t_s)
+                        Catch ex1 As Exception
+                            ftpclient.mkdir(t_s)
+                            ftpclient.chdir(t_s)
+                        End Try
 
                     Catch ex As Exception
                     End Try
@@ -419,6 +429,7 @@ Partial Public Class Base_station_frm
                             End If
                             If result.Contains("Error") Then
                                 MessageBox.Show("エラー!ヘルプはsupport@vrs-service.exampleにお問い合わせください。")
+                                Get_cors_btn.Enabled = True
                                 Label16.Visible = False
                                 Return -1
                             End If
@@ -514,8 +525,8 @@ Partial Public Class Base_station_frm
                                     Return -2
                                 End Try
                             End If
-                            tot1 = tot1 + 1
                         Next
+                        tot1 = tot1 + 1
                         If tot1 >= 30 Then
 
 
