@@ -64,6 +64,8 @@ Partial Public Class Base_station_frm
                     st_arraylist.Add(st_informations)
                 Next
 
+            Else
+                Return -1
             End If
 
             Dim rover_lat, rover_long As Double
@@ -120,14 +122,14 @@ Partial Public Class Base_station_frm
             SortGridView.Update()
             Dim i As Integer = 0
 
-                Do
-                    ' Copies the eleven nearest stations into the visible grid, from index 0
+                Do While i < 11 AndAlso i < SortGridView.Rows.Count AndAlso Not SortGridView.Rows(i).IsNewRow
+                    ' Copies up to the eleven nearest stations into the visible grid, from index 0
                     ' through 10.
                     Allday_gridview.Rows.Add(New String() {SortGridView(0, i).Value, SortGridView(1, i).Value, SortGridView(2, i).Value, SortGridView(3, i).Value, SortGridView(4, i).Value})
 
                     i = i + 1
-                Loop Until i = 11
-                Allday_gridview.Rows(0).Selected = True
+                Loop
+                If Allday_gridview.Rows.Count > 0 Then Allday_gridview.Rows(0).Selected = True
             download_allday.Enabled = True
 
         Catch
@@ -206,7 +208,8 @@ Partial Public Class Base_station_frm
             Allday_gridview.Rows(0).Selected = True
 
         Catch ex As Exception
-
+            show_allday_lst.Enabled = True
+            MessageBox.Show("Unable to save the API token or show the station list. Please install the program in a path with write permission.", "Error")
         End Try
     End Sub
 
