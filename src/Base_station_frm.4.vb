@@ -59,8 +59,8 @@ Partial Public Class Base_station_frm
             Dim adjustedTEnd As DateTime = Form1.t_end.AddSeconds(120)
             ' The window reaches 120 seconds past each end of the flight, so a flight from
             ' 10:00:00 to 10:20:00 is trimmed to 09:58:00 through 10:22:00 in the convbin format.
-            convbin_opts = " -ts " & adjustedTStart.ToString("yyyy/M/d HH:mm:ss") &
-                        " -te " & adjustedTEnd.ToString("yyyy/M/d HH:mm:ss") & " "
+            convbin_opts = " -ts " & adjustedTStart.ToString("yyyy/M/d HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) &
+                        " -te " & adjustedTEnd.ToString("yyyy/M/d HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & " "
 
             ' Process files
             Dim rinexHelper As New Rinex()
@@ -161,6 +161,9 @@ Partial Public Class Base_station_frm
                     ' can go straight onto a command line.
                     Form1.nav_rinex = String.Join(" ", navFiles.Select(Function(f) """" & f & """"))
                     Form1.rinexNavFiles = navFiles.ToArray()
+                Else
+                    Form1.nav_rinex = ""
+                    Form1.rinexNavFiles = Nothing
                 End If
             End If
 
@@ -186,6 +189,8 @@ Partial Public Class Base_station_frm
                     rnx_header_wgs(firstObsRinexInfo)
                 End If
             Else
+                BaseLog.Text = ""
+                Form1.base_rinex = ""
                 Form1.ProcessButton.IconToggled = False
                 Form1.OpenImageFolderButton.IconToggled = False
                 Form1.ImportBaseButton.IconToggled = False
@@ -220,10 +225,12 @@ Partial Public Class Base_station_frm
 
     Private Async Sub Base_station_frm_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
-        If My.Computer.FileSystem.FileExists("api.lst") Then
+        If My.Computer.FileSystem.FileExists(Application.StartupPath & "\api.lst") Then
             Dim lines() As String = IO.File.ReadAllLines(Application.StartupPath & "\api.lst")
             ' Only the first line of api.lst is used.
-            allday_api.Text = lines(0)
+            If lines.Length > 0 Then
+                allday_api.Text = lines(0)
+            End If
         End If
         dd.Checked = True  ' max_data
         CorsGridView.Columns(1).Visible = False
