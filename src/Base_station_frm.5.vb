@@ -60,7 +60,7 @@ Partial Public Class Base_station_frm
         Try
 
 
-            Dim uriString = htp + "://" + Leica.Program.XposHostname + "/xpos/api/Sites/nearest/withData?startTime=" & endTime & "&endTime=" & startTime & "&latitude=" & (rev_cord(1).ToString) & "&Longitude=" & (rev_cord(0).ToString) & "&radiusOfInterest=300000"
+            Dim uriString = htp + "://" + Leica.Program.XposHostname + "/xpos/api/Sites/nearest/withData?startTime=" & endTime & "&endTime=" & startTime & "&latitude=" & (rev_cord(1).ToString(Globalization.CultureInfo.InvariantCulture)) & "&Longitude=" & (rev_cord(0).ToString(Globalization.CultureInfo.InvariantCulture)) & "&radiusOfInterest=300000"
 
             Try
                 streamString = getsite(uriString, XposEndpoint, stok)
@@ -219,7 +219,8 @@ Partial Public Class Base_station_frm
 
             End If
 
-        Catch
+        Catch ex As Exception
+            MessageBox.Show("Sorry, an error occurred when downloading the correction data. Please try again later.")
             Label1.Visible = False
             Get_cors_btn.Enabled = True
             Return -1
@@ -264,6 +265,8 @@ Partial Public Class Base_station_frm
             Form1.base_rinex = baseLogList.First()
             Form1.base_rinex_files = {baseLogList.First()}
             BaseLog.Text = baseLogList.First()
+        Else
+            rxSuccess = False
         End If
 
         Dim navigationLogList As New List(Of String)
@@ -306,7 +309,8 @@ Partial Public Class Base_station_frm
         End If
 
 
-        If apc_text.Text > 0.5 Then
+        Dim apcValue As Double
+        If Not Double.TryParse(apc_text.Text, apcValue) OrElse apcValue > 0.5 Then
             MessageBox.Show("Invalid phase center, the phase center must be entered in meters.")
             Exit Sub
         End If
@@ -335,8 +339,8 @@ Partial Public Class Base_station_frm
                 sw.Write(net_usr.Text & "," & net_pass.Text)
                 sw.Close()
             Else
-                If My.Computer.FileSystem.FileExists("rem.lst") Then
-                    Kill("rem.lst")
+                If My.Computer.FileSystem.FileExists(Application.StartupPath + "\rem.lst") Then
+                    Kill(Application.StartupPath + "\rem.lst")
                 End If
 
 
