@@ -132,6 +132,7 @@ Partial Public Class Base_station_frm
 
             Catch ex As Exception
 
+                Logging.Logger.Warn($"CORS fetch failed for station {stationName}: {ex}")
                 getcors_btn.Enabled = True
                 Label1.Visible = False
                 MessageBox.Show("Failed to fetch the CORS data. The data may not be available for the requested period.", "Failed")
@@ -152,8 +153,8 @@ Partial Public Class Base_station_frm
             objWriter.Write(juser_txt.Text + "," + jpass_txt.Text)
             objWriter.Close()
         Else
-            If My.Computer.FileSystem.FileExists("rem.lst") Then
-                Kill("rem.lst")
+            If My.Computer.FileSystem.FileExists(Application.StartupPath + "\rem.lst") Then
+                Kill(Application.StartupPath + "\rem.lst")
             End If
         End If
 
