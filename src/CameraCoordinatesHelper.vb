@@ -194,6 +194,7 @@ Public Class CameraCoordinatesHelper
 
         If eventEpochs Is Nothing Then
             Logging.Logger.Warn("eventEpochs is Nothing in CameraCoordinatesHelper.Convert")
+            Return cameraCoordinateList
         ElseIf eventEpochs.Count = 0 Then
             Logging.Logger.Warn("eventEpochs is empty in CameraCoordinatesHelper.Convert")
         End If
@@ -220,6 +221,7 @@ Public Class CameraCoordinatesHelper
             ' Stays zero when no bracket is found or the span is zero. It is still added at the
             ' end of the loop, so event_velocities stays aligned with j.
             Dim vel(2) As Double
+            Dim geoCountBefore As Int32 = Form1.coords_geo.Count
             Try
 
                 Dim epoch1 = ResolveBracketWithMissionFallback(epochResults, missionEpochs, epc)
@@ -342,6 +344,9 @@ Public Class CameraCoordinatesHelper
             ' fixed 5 m accuracy. A TriggerInterval of 0 marks these entries.
             If Not processed Then
                 unresolvedCount += 1
+                If Form1.coords_geo.Count > geoCountBefore Then
+                    Form1.coords_geo.RemoveRange(geoCountBefore, Form1.coords_geo.Count - geoCountBefore)
+                End If
                 Dim lat = Form1.marks_offset(j)(3)
                 Dim lon = Form1.marks_offset(j)(4)
                 Dim r = Form1.marks_offset(j)(5)
