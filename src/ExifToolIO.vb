@@ -311,6 +311,7 @@ Public Class ExifToolIO
         Dim res As String = ""
         Dim StartTime As DateTime = Now
         Do
+            _LastErrorMsg = String.Empty
             If Not String.IsNullOrEmpty(cmds) Then
                 CmdStream.Write(cmds)
             End If
@@ -329,7 +330,7 @@ Public Class ExifToolIO
             End If
 
             ' stdout() waits with no timeout, so MaxWait limits only the retries. A reply
-            ' without {ready} blocks here.
+            ' without {ready} blocks here while the process is running.
             res = stdout()
             ' Empty error output, or text containing "warning", counts as success. Any other
             ' error text resends the whole batch.
@@ -349,7 +350,7 @@ Public Class ExifToolIO
             If _LastErrorMsg <> String.Empty Then
                 _LastErrorMsg += vbCrLf
             End If
-            _LastErrorMsg += "Warning: Execute took " & (Tries \ 50) & " tries to succesfully execute"
+            _LastErrorMsg += "Warning: Execute took " & Tries & " tries to succesfully execute"
         End If
         Return res
     End Function
@@ -395,8 +396,9 @@ Public Class ExifToolIO
                     End If
                 End If
 
-                ExifToolProcess.WaitForExit(ProcessExitWaitTime)
-                ExitCode = ExifToolProcess.ExitCode
+                If ExifToolProcess.WaitForExit(ProcessExitWaitTime) Then
+                    ExitCode = ExifToolProcess.ExitCode
+                End If
 
 
                 ' Handlers are removed before Close, so no late output lands in the shared
@@ -467,7 +469,14 @@ Public Class ExifToolIO
             .StartInfo.WindowStyle = ProcessWindowStyle.Hidden
 
             ' Start ExifTool using the command options.
-            .Start()
+            Try
+                .Start()
+            Catch
+                If CmdFn <> StdInpFileName Then
+                    CmdStream.Close()
+                End If
+                Throw
+            End Try
 
             ' Obtain the Standard Input Stream
             If CmdFn = StdInpFileName Then
@@ -590,12 +599,16 @@ Public Class ExifToolIO
     ''' </summary>
     ''' <returns></returns>
     Private Shared Function stdout() As String
-        ' Blocks until {ready} arrives, with no timeout.
-        stdoutReadyHandle.WaitOne()
+        ' Blocks until {ready} arrives, and throws if the process exits first.
+        Do Until stdoutReadyHandle.WaitOne(100)
+            If ExifToolProcess.HasExited Then
+                Throw New Exception("ExifTool process exited before it was ready")
+            End If
+        Loop
         Dim res As String = stdoutString.ToString()
         stdoutString.Clear()
 
-        ' Appended, so error text accumulates across the retries of one Execute.
+        ' Appended, so error text accumulates within one attempt of Execute.
         _LastErrorMsg += stderr()
 
         Return res
