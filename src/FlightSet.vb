@@ -63,6 +63,9 @@ Public Class FlightSet
             If Not String.Equals(sa(i), sb(i), StringComparison.OrdinalIgnoreCase) Then Exit For
             common.Add(sa(i))
         Next
+        If common.Count = 1 AndAlso common(0).EndsWith(System.IO.Path.VolumeSeparatorChar) Then
+            Return common(0) & System.IO.Path.DirectorySeparatorChar
+        End If
         Return String.Join(System.IO.Path.DirectorySeparatorChar, common)
     End Function
 
