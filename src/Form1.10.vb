@@ -180,6 +180,8 @@ Partial Public Class Form1
                                 ' becomes 117.0530, so minutes 05 and seconds 30 give 117 + 5/60 +
                                 ' 30/3600 = 117.091667.
                                 cm = cm / 10000
+                                Dim neg As Boolean = cm < 0
+                                cm = Math.Abs(cm)
                                 ' A whole result, such as 1170000 becoming 117, is already decimal
                                 ' degrees and skips the conversion.
                                 Dim ff As Double = cm - Int(cm)
@@ -191,10 +193,10 @@ Partial Public Class Form1
                                     ' the result is 117.504306.
                                     ff = Math.Round(ff, 2, MidpointRounding.AwayFromZero)
                                     Dim gg As Double = ff - Int(ff)
-                                    Dim hh = ff.ToString
-                                    ' Minutes below 10 leave only three digits before any decimal
-                                    ' part, as with 530. Padding to "0530" keeps the first two
-                                    ' characters as the minutes.
+                                    Dim hh = Int(ff).ToString("0000")
+                                    ' The whole part is written as four digits, so minutes below 10,
+                                    ' as with 530, become "0530" and the first two characters stay
+                                    ' the minutes.
                                     If hh.Length = 3 Then
                                         hh = "0" & hh
                                     End If
@@ -205,6 +207,7 @@ Partial Public Class Form1
                                     nn += gg
                                     cm = Int(cm) + CDbl(ss) / 60 + nn / 3600
                                 End If
+                                If neg Then cm = -cm
                             End If
                             If line.Contains("Scale") Then
                                 line = line.Replace("<", ",")
@@ -231,12 +234,14 @@ Partial Public Class Form1
                                 ' Lat0 uses the same packed degrees, minutes and seconds layout as
                                 ' the central meridian above.
                                 lt = lt / 10000
+                                Dim neg As Boolean = lt < 0
+                                lt = Math.Abs(lt)
                                 Dim ff As Double = lt - Int(lt)
                                 If Not ff = 0 Then
                                     ff *= 10000
                                     ff = Math.Round(ff, 2, MidpointRounding.AwayFromZero)
                                     Dim gg As Double = ff - Int(ff)
-                                    Dim hh = ff.ToString
+                                    Dim hh = Int(ff).ToString("0000")
                                     If hh.Length = 3 Then
                                         hh = "0" & hh
                                     End If
@@ -247,6 +252,7 @@ Partial Public Class Form1
                                     nn += gg
                                     lt = Int(lt) + CDbl(ss) / 60 + nn / 3600
                                 End If
+                                If neg Then lt = -lt
                             End If
                             If line.Contains("East0") Then
                                 line = line.Replace("<", ",")
@@ -315,6 +321,7 @@ Partial Public Class Form1
             ' initialisation.
             DotSpatial.Projections.GridShift.InitializeExternalGrids(Application.StartupPath & "\grids", True)
         Catch ex As Exception
+            Logging.Logger.Error(ex, "Failed to initialise coordinate systems")
         End Try
     End Sub
 
