@@ -434,7 +434,7 @@ Partial Public Class Form1
                 Dim markerName = Path.GetFileNameWithoutExtension(marker)
                 Dim found = folderFiles.FirstOrDefault(Function(f) _
                     String.Equals(FileHelper.StripVersionsFromFileName(f), markerName, StringComparison.OrdinalIgnoreCase) AndAlso
-                        Path.GetExtension(f) = extension)
+                        String.Equals(Path.GetExtension(f), extension, StringComparison.OrdinalIgnoreCase))
                 If found IsNot Nothing Then Return found
 
                 'A log shares the flight's name stem, for example "DJI_0001.MRK" with "DJI_0001_PPKRAW.obs"
@@ -444,7 +444,7 @@ Partial Public Class Form1
                     Dim prefix = markerName.Substring(0, underscoreIndex + 1)
                     found = folderFiles.FirstOrDefault(Function(f) _
                         Path.GetFileNameWithoutExtension(f).StartsWith(prefix, StringComparison.OrdinalIgnoreCase) AndAlso
-                            Path.GetExtension(f) = extension)
+                            String.Equals(Path.GetExtension(f), extension, StringComparison.OrdinalIgnoreCase))
                     If found IsNot Nothing Then Return found
                 End If
             Next
@@ -453,7 +453,7 @@ Partial Public Class Form1
         'A folder with a JSON image log uses its single log file of an extension
         If markers.Any(Function(m) String.Equals(Path.GetFileName(m), "imagelog.json", StringComparison.OrdinalIgnoreCase)) Then
             For Each extension As String In extensions.Distinct()
-                Dim logs = folderFiles.Where(Function(f) Path.GetExtension(f) = extension).ToList()
+                Dim logs = folderFiles.Where(Function(f) String.Equals(Path.GetExtension(f), extension, StringComparison.OrdinalIgnoreCase)).ToList()
                 ' Exactly one log of this extension is used. None moves on to the next extension,
                 ' but several stop the search with Nothing rather than guessing.
                 If logs.Count = 1 Then Return logs(0)
