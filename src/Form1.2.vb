@@ -309,7 +309,8 @@ Partial Public Class Form1
                     ' If that failed, download a new copy
                     If Not success Then
                         GeoidDownloader.Download(srcUri, destDir)
-                        If (GeoidDownloader.ShowDialog() = DialogResult.Cancel Or DialogResult = DialogResult.Abort) Then
+                        Dim downloadResult As DialogResult = GeoidDownloader.ShowDialog()
+                        If (downloadResult = DialogResult.Cancel Or downloadResult = DialogResult.Abort) Then
                             ' When the download dialog is cancelled, heights fall back to the
                             ' ellipsoid so processing does not expect a missing geoid.
                             geoid_name = "Ellipsoid"
@@ -448,7 +449,7 @@ Partial Public Class Form1
             Logging.Logger.Error(ex, "An error occurred fetching the MIA credentials")
         End Try
         Try
-            If My.Computer.FileSystem.FileExists("rem.lst") Then
+            If My.Computer.FileSystem.FileExists(Application.StartupPath & "\rem.lst") Then
                 Dim returnValue() As String = System.IO.File.ReadAllLines(Application.StartupPath & "\rem.lst")
                 ' Only the first line of rem.lst is read, as "user,password". Text after a second
                 ' comma is ignored.
