@@ -10,7 +10,7 @@ Partial Public Class Form1
     Private Sub SaveSettingsButton_Click(sender As Object, e As EventArgs) Handles SaveSettingsButton.Click
 
 
-        Dim sw_ As IO.StreamWriter
+        Dim sw_ As IO.StreamWriter = Nothing
         Dim cs_s = ""
 
 
@@ -93,7 +93,9 @@ Partial Public Class Form1
 
             End If
         Catch ex As Exception
-
+            MessageBox.Show("Unable to save settings: " + ex.Message)
+        Finally
+            If sw_ IsNot Nothing Then sw_.Close()
         End Try
     End Sub
 
@@ -193,7 +195,9 @@ Partial Public Class Form1
                         p.Arguments = "e """ & line & """ -o""" & cors_dir & "_CORS_US\"""
                         ' WaitForExit makes each archive finish extracting before the move step
                         ' below runs.
-                        Process.Start(p).WaitForExit()
+                        Using proc = Process.Start(p)
+                            proc.WaitForExit()
+                        End Using
 
                     Next
                 End If
@@ -387,6 +391,7 @@ Partial Public Class Form1
             Camera_form.lever_x.Text = Camera_form.lever_x.Text.Replace(".", decimal_char)
             Camera_form.lever_y.Text = Camera_form.lever_y.Text.Replace(".", decimal_char)
             Camera_form.RoverHeight.Text = Camera_form.RoverHeight.Text.Replace(".", decimal_char)
+            Camera_form.groundheight.Text = Camera_form.groundheight.Text.Replace(".", decimal_char)
 
             Base_station_frm.TextBox2.Text = Base_station_frm.TextBox2.Text.Replace(".", decimal_char)
             Base_station_frm.TextBox3.Text = Base_station_frm.TextBox3.Text.Replace(".", decimal_char)
@@ -479,6 +484,8 @@ Partial Public Class Form1
             If My.Computer.FileSystem.FileExists(AircraftLog.Text.Substring(0, AircraftLog.Text.Length - 4) + ".obs") Then
                 ' Do nothing if file exists
             Else
+                HideProcessingSpinner()
+                MessageBox.Show("No .obs file was found next to the aircraft log.")
                 Exit Sub
             End If
 
@@ -513,7 +520,7 @@ Partial Public Class Form1
 
         Dim timefilter = ""
         If time_label_gps.Text <> "" Then
-            timefilter = " -ts " & t_start.ToString("yyyy/M/d HH:mm:ss") & " -te " & t_end.ToString("yyyy/M/d HH:mm:ss") & " "
+            timefilter = " -ts " & t_start.ToString("yyyy/M/d HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & " -te " & t_end.ToString("yyyy/M/d HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & " "
         End If
 
 
@@ -543,12 +550,12 @@ Partial Public Class Form1
                 N_WGS = N_min / 60 + N_sec / 3600
                 E_WGS = E_min / 60 + E_sec / 3600
 
-                If N_deg > 0 Then
+                If N_deg > 0 OrElse (N_deg = 0 AndAlso Not Base_station_frm.TextBox1.Text.Trim().StartsWith("-")) Then
                     N_WGS = N_deg + N_WGS
                 Else
                     N_WGS = N_deg - N_WGS
                 End If
-                If E_deg > 0 Then
+                If E_deg > 0 OrElse (E_deg = 0 AndAlso Not Base_station_frm.TextBox6.Text.Trim().StartsWith("-")) Then
                     E_WGS = E_deg + E_WGS
                 Else
                     E_WGS = E_deg - E_WGS
@@ -592,6 +599,8 @@ Partial Public Class Form1
             Try
                 IO.File.Copy("def.conf", IO.Path.Combine(processing_folder, "def.conf"))
             Catch ex As Exception
+                HideProcessingSpinner()
+                ProcessButton.Enabled = True
                 MessageBox.Show("Unable to copy configuration file to the mission folder. Please check permissions.")
                 Exit Sub
             End Try
