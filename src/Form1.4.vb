@@ -253,6 +253,15 @@ Partial Public Class Form1
                     End If
                 Next
 
+                ' Photos that some mark names directly are not handed out in time order.
+                Dim claimedPhotos As New HashSet(Of FileInfo)()
+                For Each mark_line As Object In marks_offset
+                    Dim mark_number As String = TryCast(mark_line(6), String)
+                    If Not String.IsNullOrEmpty(mark_number) AndAlso photosByKey.ContainsKey(mark_number) Then
+                        claimedPhotos.Add(photosByKey(mark_number))
+                    End If
+                Next
+
                 Dim nextPhoto As Integer = 0
                 For Each event_line As Object In marks_offset
                     ' Column 6 of a mark names its photo.
@@ -262,6 +271,9 @@ Partial Public Class Form1
                     If String.IsNullOrEmpty(event_number) OrElse Not photosByKey.ContainsKey(event_number) Then
                         ' Marks with no named photo use the photos in time order. Running out of
                         ' photos ends the run before any state changes.
+                        While nextPhoto < orderedFiles.Count AndAlso claimedPhotos.Contains(orderedFiles(nextPhoto))
+                            nextPhoto += 1
+                        End While
                         If nextPhoto >= orderedFiles.Count Then
                             MessageBox.Show("Number of selected photos(" & photoFiles.Count.ToString & ") does not match with the number of GPS events(" & DataGridView1.RowCount.ToString & "), please check your image counts and folder.")
                             Return
@@ -372,11 +384,13 @@ Partial Public Class Form1
                 .CreateNoWindow = True
             }
 
-            Dim proc As Process = Process.Start(psi)
-            ' Read all of the output before WaitForExit. Waiting first can block once the
-            ' redirected output buffer fills.
-            Dim output As String = proc.StandardOutput.ReadToEnd()
-            proc.WaitForExit()
+            Dim output As String
+            Using proc As Process = Process.Start(psi)
+                ' Read all of the output before WaitForExit. Waiting first can block once the
+                ' redirected output buffer fills.
+                output = proc.StandardOutput.ReadToEnd()
+                proc.WaitForExit()
+            End Using
 
             Dim lines() As String = output.Split(New String() {vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries)
             If lines.Length < 2 Then Return result
