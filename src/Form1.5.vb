@@ -323,9 +323,9 @@ Partial Public Class Form1
     Private Sub save_config()
         Dim projtxt As String = ""
         Dim result_tag As String
+        Dim objWriter As System.IO.StreamWriter = Nothing
         Try
 
-            Dim objWriter As System.IO.StreamWriter
             ' The file is opened with append set to False, so each save replaces the whole
             ' configuration.
             objWriter = My.Computer.FileSystem.OpenTextFileWriter(Application.StartupPath & "\conf.txt", False)
@@ -369,7 +369,9 @@ Partial Public Class Form1
 
             objWriter.Close()
         Catch ex As Exception
-
+            Logging.Logger.[Error](ex)
+        Finally
+            If objWriter IsNot Nothing Then objWriter.Close()
         End Try
     End Sub
 
@@ -616,8 +618,14 @@ Partial Public Class Form1
         xy(0) = xy(0) / 0.3048
         xy(1) = xy(1) / 0.3048
         Dim x_res, y_res As Double
-        x_res = 1.00027266702264 * xy(0) + 0.00262430375023297 * xy(1) - 3064231.255543223
-        y_res = -0.00262430375023297 * xy(0) + 1.00027266702264 * xy(1) - 1187905.3510797059
+        ' Exact inverse of the fit in TTI_to_geo.
+        Dim a As Double = 0.9999487689789374
+        Dim b As Double = 0.00040159830845792
+        Dim det As Double = a * a + b * b
+        Dim dx As Double = xy(0) + 359793.0621337845
+        Dim dy As Double = xy(1) - 11555422.507930612
+        x_res = (a * dx - b * dy) / det
+        y_res = (b * dx + a * dy) / det
 
         res_val(0) = x_res
         res_val(1) = y_res
