@@ -159,7 +159,7 @@ Partial Public Class Form1
                 End If
                 Dim line1 As String() = projection_data(1).Split(CChar(deliminator))
                 lcs_proj = projection_data(5)
-                If line1.Count > 7 Then
+                If line1.Count > 8 Then
                     xshift = line1(7)
                     yshift = line1(8)
                 End If
@@ -410,7 +410,8 @@ Partial Public Class Form1
 
                 Base_station_frm.UpdateBaselineInfo()
 
-            Catch
+            Catch ex As Exception
+                MessageBox.Show("The setting file could not be loaded completely: " & ex.Message)
                 Exit Sub
             End Try
 
@@ -487,8 +488,8 @@ Partial Public Class Form1
             fileLine = lineInd - ((overflow - 1) * 200000)
             temp2 = geoid_lines(fileLine).Split(",")
 
-            Dim longitude As Decimal = CDec(Math.Truncate(Math.Abs(lng - CDbl(temp2(0))) * temp)) / CDec(temp)
-            Dim latitude As Decimal = CDec(Math.Truncate(Math.Abs(lat - CDbl(temp2(1))) * temp)) / CDec(temp)
+            Dim longitude As Decimal = CDec(Math.Truncate(Math.Abs(lng - Double.Parse(temp2(0), System.Globalization.CultureInfo.InvariantCulture)) * temp)) / CDec(temp)
+            Dim latitude As Decimal = CDec(Math.Truncate(Math.Abs(lat - Double.Parse(temp2(1), System.Globalization.CultureInfo.InvariantCulture)) * temp)) / CDec(temp)
 
             ' A node is kept only if it lies within two grid steps on both axes and is not the
             ' no-data value.
