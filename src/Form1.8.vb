@@ -108,7 +108,7 @@ Partial Public Class Form1
             startimgupdate = False
         End If
         If startimgupdate = True Then
-            Dim sw1 As New System.IO.StreamWriter("geoids\i.dat", False, System.Text.Encoding.Default)
+            Dim sw1 As New System.IO.StreamWriter(fileName2 + "\i.dat", False, System.Text.Encoding.Default)
             Dim dmy As Double
             ' Longitude is written as whole degrees, two-digit minutes and seconds padded to two
             ' integer digits. 139.7525 gives 45.15 minutes, seconds 9 and the string "1394509".
@@ -166,6 +166,7 @@ Partial Public Class Form1
             If JProcess.HasExited = False Then
                 JProcess.Kill()
             End If
+            JProcess.Dispose()
 
             Dim lines() As String = IO.File.ReadAllLines(fileName2 + "\o.csv")
 
@@ -554,6 +555,10 @@ Partial Public Class Form1
                                 If job(0).tolower = "failed" Then
                                     MessageBox.Show(
                                         "Sorry, processing failed. Please try again later. If you continue to experience issues please contact support.")
+                                    status.Invoke(Sub()
+                                                      status.Text = ""
+                                                      ProcessingPictureBox.Visible = False
+                                                  End Sub)
                                     Exit Do
                                 ElseIf job(0).tolower = "finished" Then
                                     If (My.Computer.FileSystem.FileExists(IO.Path.Combine(folder_path, "_processing",
@@ -616,6 +621,12 @@ Partial Public Class Form1
                                               ProcessingPictureBox.Visible = False
                                           End Sub)
                         End If
+                    Else
+                        status.Invoke(Sub()
+                                          status.Text = ""
+                                          ProcessingPictureBox.Visible = False
+                                      End Sub)
+                        MessageBox.Show("Unable to upload, please try again.")
                     End If
                 Else
                     status.Invoke(Sub()
@@ -624,6 +635,13 @@ Partial Public Class Form1
                                   End Sub)
                     MessageBox.Show("Unable to upload, please try again.")
                 End If
+            Else
+                status.Invoke(Sub()
+                                  status.Text = ""
+                                  ProcessingPictureBox.Visible = False
+                              End Sub)
+                MessageBox.Show(
+                    "Server not responding, please try again later or contact us for help.")
             End If
         Catch ex As Exception
             status.Invoke(Sub()
