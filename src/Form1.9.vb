@@ -156,17 +156,17 @@ Partial Public Class Form1
     Public Function DownloadFile(ByVal httpPath As String, ByVal storePath As String) As String
         Dim Length As Double
         Dim totalreadbytes As Integer = 0
-        Dim responseStream As IO.Stream
+        Dim responseStream As IO.Stream = Nothing
 
         Dim fileRequest As HttpWebRequest
-        Dim fileResponse As HttpWebResponse
+        Dim fileResponse As HttpWebResponse = Nothing
         Try
             fileRequest = CType(WebRequest.Create(httpPath), HttpWebRequest)
             fileResponse = CType(fileRequest.GetResponse, HttpWebResponse)
 
             Length = fileResponse.ContentLength
             ' FileMode.Create truncates any existing file at storePath.
-            Dim outputFile As IO.FileStream = New IO.FileStream(storePath, IO.FileMode.Create)
+            Using outputFile As IO.FileStream = New IO.FileStream(storePath, IO.FileMode.Create)
 
             responseStream = fileResponse.GetResponseStream
             Dim readbytes(4095) As Byte
@@ -179,9 +179,13 @@ Partial Public Class Form1
             End While
             responseStream.Close()
             outputFile.Close()
+            End Using
             Return True
         Catch ex As Exception
             Return False
+        Finally
+            If responseStream IsNot Nothing Then responseStream.Close()
+            If fileResponse IsNot Nothing Then fileResponse.Close()
         End Try
 
     End Function
@@ -298,8 +302,8 @@ Partial Public Class Form1
                     chunkStream.Close()
                     rcount = fs.Read(b, 0, 5242880)
 
-                    ' A short read means the next request carries the final chunk.
-                    If rcount < 5242880 Then
+                    ' Reaching the file length means the next request carries the final chunk.
+                    If offset + rcount >= CLng(totalsize) Then
                         lastt = "true"
                     End If
                     ' Pumping messages between chunks lets the form repaint during a long upload.
@@ -473,7 +477,10 @@ Partial Public Class Form1
                 TroubleshootResultsLinkLabel.Visible = True
             End If
         Catch ex As Exception
-            'Ignore
+            Logging.Logger.Error(ex, "An error occurred extracting cameras")
+            ProcessingPictureBox.Visible = False
+            ImportBaseButton.Enabled = True
+            Base_station_frm.OpenBase.Enabled = True
         End Try
     End Sub
 
@@ -488,6 +495,12 @@ Partial Public Class Form1
             Catch ex As Exception
                 'Ignore
             End Try
+        End If
+        If cmd IsNot Nothing Then
+            RemoveHandler cmd.ErrorDataReceived, AddressOf Async_Data_Received
+            RemoveHandler cmd.OutputDataReceived, AddressOf Async_Data_Received
+            RemoveHandler cmd.Exited, AddressOf ProcessExited
+            cmd.Dispose()
         End If
 
         Dim inf As New ProcessStartInfo()
