@@ -41,6 +41,10 @@ Public Module GraphicsExtensions
         Dim path As New GraphicsPath()
         ' Arc bounding box is the diameter, so radius 5 gives 10x10 corner boxes.
         Dim d As Int32 = radius * 2
+        If d = 0 Then
+            path.AddRectangle(New Rectangle(x, y, width, height))
+            Return path
+        End If
         path.AddArc(x, y, d, d, 180, 90)
         path.AddArc(x + width - d, y, d, d, 270, 90)
         path.AddArc(x + width - d, y + height - d, d, d, 0, 90)
