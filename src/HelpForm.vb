@@ -1402,7 +1402,7 @@ Public Class HelpForm
                 GraphicsExtensions.FillRoundedRectangle(g, b, 0, 0, Width - 1, Height - 1, 5)
             End Using
 
-            Dim fmt = New StringFormat() With {
+            Using fmt = New StringFormat() With {
                 .Alignment     = StringAlignment.Center,
                 .LineAlignment = StringAlignment.Center
             }
@@ -1410,6 +1410,7 @@ Public Class HelpForm
             Using tb = New SolidBrush(ForeColor)
                 ' DrawString shows Text literally, so "&" is never a mnemonic on these buttons.
                 g.DrawString(Text, Font, tb, New RectangleF(0, 0, Width, Height), fmt)
+            End Using
             End Using
         End Sub
 
