@@ -4,10 +4,11 @@ Imports System.Net.NetworkInformation
 Public Class InternetChecker
     Public Shared Function IsInternetAvailableByPing() As Boolean
         Try
-            Dim pingSender As Ping = New Ping()
-            Dim reply As PingReply = pingSender.[Send]("8.8.8.8", 3000)
-            Dim ok As Boolean = reply.Status = IPStatus.Success
-            Return ok
+            Using pingSender As Ping = New Ping()
+                Dim reply As PingReply = pingSender.[Send]("8.8.8.8", 3000)
+                Dim ok As Boolean = reply.Status = IPStatus.Success
+                Return ok
+            End Using
         Catch
             Return False
         End Try
