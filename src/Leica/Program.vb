@@ -32,7 +32,7 @@ Public Class Program
 
             End Using
         Catch ex As AggregateException
-            ex.Handle(Function(x) True) ' Do nothing.
+            Throw
         Catch ex As Exception
             Throw ex
         End Try
@@ -192,6 +192,7 @@ Public Class Program
         Try
             Try
 
+                client.Dispose()
                 client = New Net.Http.HttpClient With {
                     .BaseAddress = uriBuilder.Uri
                   }
@@ -213,6 +214,7 @@ Public Class Program
                     Catch
                         uriBuilder.Scheme = "http"
                         Base_station_frm.htp = "http"
+                        client.Dispose()
                         client = New Net.Http.HttpClient With {
                        .BaseAddress = uriBuilder.Uri
                      }
@@ -231,10 +233,10 @@ Public Class Program
                     End Try
                 End Using
 
-            Catch timeoutException As TaskCanceledException
+            Catch timeoutException As AggregateException When TypeOf timeoutException.InnerException Is TaskCanceledException
 
             End Try
-        Catch httpException As TaskCanceledException
+        Catch httpException As AggregateException When TypeOf httpException.InnerException Is TaskCanceledException
             Console.WriteLine("Connection on HTTP failed, trying HTTPS")
 
 
