@@ -184,7 +184,7 @@ Public Class MapControl
 
     Private Sub popupLinkLabel_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs)
         ' Build the Google Maps URL with the popup's current latitude and longitude
-        Dim googleMapsUrl As String = String.Format("https://maps.google.com/?q={0},{1}", popupPointLat, popupPointLon)
+        Dim googleMapsUrl As String = String.Format(System.Globalization.CultureInfo.InvariantCulture, "https://maps.google.com/?q={0},{1}", popupPointLat, popupPointLon)
 
         ' Open the link in the default web browser
         Try
