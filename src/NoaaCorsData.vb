@@ -14,9 +14,9 @@ Public Class NoaaCorsData
         ' Expects degrees, minutes and seconds; fewer parts throw. Example: "40 30 36 N" gives 40
         ' + 0.5 + 0.01 = 40.51.
         Dim strs() As String = point.Split({" "}, StringSplitOptions.RemoveEmptyEntries)
-        Dim Degrees As Double = Double.Parse(strs(0))
-        Dim Minutes As Double = Double.Parse(strs(1)) / 60.0
-        Dim Seconds As Double = Double.Parse(strs(2)) / 3600.0
+        Dim Degrees As Double = Double.Parse(strs(0), System.Globalization.CultureInfo.InvariantCulture)
+        Dim Minutes As Double = Double.Parse(strs(1), System.Globalization.CultureInfo.InvariantCulture) / 60.0
+        Dim Seconds As Double = Double.Parse(strs(2), System.Globalization.CultureInfo.InvariantCulture) / 3600.0
         Return Math.Round((Degrees + Minutes + Seconds) * Multiplier, 8)
     End Function
     Private Sub WriteDataToLocalFile()
