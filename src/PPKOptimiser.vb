@@ -1105,7 +1105,7 @@ Public Class PPKOptimiser
         End Try
         If _preferences.EnableOptimisationReport Then
             Try
-                Dim suffix = If(String.IsNullOrEmpty(ReportSuffix), "", "_" & ReportSuffix)
+                Dim suffix = If(String.IsNullOrEmpty(ReportSuffix), "", "_" & String.Join("_", ReportSuffix.Split(IO.Path.GetInvalidFileNameChars())))
                 GenerateReport(IO.Path.Combine(IO.Path.GetDirectoryName(_baseConfigFile), String.Format("optimisation_report{0}.txt", suffix)))
             Catch ex As Exception
                 Logging.Logger.Warn(ex, "Failed writing the optimisation report")
@@ -1336,9 +1336,9 @@ Public Class PPKOptimiser
             ' The base position is passed only when all three coordinates are set; otherwise the
             ' config file's base position applies.
             If BaseLatitude.HasValue AndAlso BaseLongitude.HasValue AndAlso BaseHeight.HasValue Then
-                psi.Arguments = String.Format("-k ""{0}"" -o ""{1}"" -ts {2:yyyy/M/d HH:mm:ss} -te {3:yyyy/M/d HH:mm:ss} ""{4}"" ""{5}"" {6} -l {7} {8} {9}", configFile, outputFile, runStart, runEnd, RoverObsFile, BaseObsFile, String.Join(" ", navSet.Select(Function(nav) """" & nav & """")), BaseLatitude, BaseLongitude, BaseHeight)
+                psi.Arguments = String.Format(System.Globalization.CultureInfo.InvariantCulture, "-k ""{0}"" -o ""{1}"" -ts {2:yyyy/M/d HH:mm:ss} -te {3:yyyy/M/d HH:mm:ss} ""{4}"" ""{5}"" {6} -l {7} {8} {9}", configFile, outputFile, runStart, runEnd, RoverObsFile, BaseObsFile, String.Join(" ", navSet.Select(Function(nav) """" & nav & """")), BaseLatitude, BaseLongitude, BaseHeight)
             Else
-                psi.Arguments = String.Format("-k ""{0}"" -o ""{1}"" -ts {2:yyyy/M/d HH:mm:ss} -te {3:yyyy/M/d HH:mm:ss} ""{4}"" ""{5}"" {6}", configFile, outputFile, runStart, runEnd, RoverObsFile, BaseObsFile, String.Join(" ", navSet.Select(Function(nav) """" & nav & """")))
+                psi.Arguments = String.Format(System.Globalization.CultureInfo.InvariantCulture, "-k ""{0}"" -o ""{1}"" -ts {2:yyyy/M/d HH:mm:ss} -te {3:yyyy/M/d HH:mm:ss} ""{4}"" ""{5}"" {6}", configFile, outputFile, runStart, runEnd, RoverObsFile, BaseObsFile, String.Join(" ", navSet.Select(Function(nav) """" & nav & """")))
             End If
             psi.UseShellExecute = False
             psi.CreateNoWindow = True
