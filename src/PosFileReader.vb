@@ -36,9 +36,9 @@ Public Class PosFileReader
             Dim gpsWeek As Integer
             Dim gpsWeekValue As Double
             Dim gpsTow As Double
-            If Not Double.TryParse(parts(0), gpsWeekValue) Then Return Nothing
+            If Not Double.TryParse(parts(0), Globalization.NumberStyles.Float Or Globalization.NumberStyles.AllowThousands, Globalization.CultureInfo.InvariantCulture, gpsWeekValue) Then Return Nothing
             gpsWeek = CInt(Fix(gpsWeekValue))
-            If Not Double.TryParse(parts(1), gpsTow) Then Return Nothing
+            If Not Double.TryParse(parts(1), Globalization.NumberStyles.Float Or Globalization.NumberStyles.AllowThousands, Globalization.CultureInfo.InvariantCulture, gpsTow) Then Return Nothing
 
             ' Week 2200 with time of week 345600 gives 1330905600 seconds. The week times 604800
             ' product is Integer arithmetic, so a week above 3550 overflows and the line is
