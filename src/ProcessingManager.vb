@@ -136,17 +136,17 @@ Public Class ProcessingManager
         If Not String.IsNullOrEmpty(ConfigFile) Then args.Append($"-k ""{ConfigFile}"" ")
         If Not String.IsNullOrEmpty(OutputFile) Then args.Append($"-o ""{OutputFile}"" ")
 
-        args.Append($"-ts {startTime:yyyy/M/d HH:mm:ss} ")
+        args.AppendFormat(CultureInfo.InvariantCulture, "-ts {0:yyyy/M/d HH:mm:ss} ", startTime)
         ' The end time is rounded up, so an end of 10:00:00.2 becomes 10:00:01 and the final
         ' partial second is still processed.
-        args.Append($"-te {CeilingToWholeSecond(endTime):yyyy/M/d HH:mm:ss} ")
+        args.AppendFormat(CultureInfo.InvariantCulture, "-te {0:yyyy/M/d HH:mm:ss} ", CeilingToWholeSecond(endTime))
 
         ' The base position is passed only when all three parts are set. A partial position is
         ' dropped entirely.
         If BaseLatitude.HasValue AndAlso
                 BaseLongitude.HasValue AndAlso
                 BaseHeight.HasValue Then
-            args.Append($"-l {BaseLatitude.Value:F10} {BaseLongitude.Value:F10} {BaseHeight.Value:F4} ")
+            args.AppendFormat(CultureInfo.InvariantCulture, "-l {0:F10} {1:F10} {2:F4} ", BaseLatitude.Value, BaseLongitude.Value, BaseHeight.Value)
         End If
 
         ' Rover, base and navigation files come last, in that positional order.
@@ -219,11 +219,11 @@ Public Class ProcessingManager
             Dim parts As String() = text.Split("/")
             Dim date_split As String() = parts(0).Split(":")
             Dim day As String() = parts(2).Split(" ")
-            Dim q_part As String() = day(2).Split("=")
+            Dim q_part As String() = day.First(Function(d) d.StartsWith("Q=")).Split("=")
             Dim hours_split As String() = day(1).Split(":")
 
             ' Adjust for leap second
-            If Convert.ToInt16(hours_split(2)) = 60 Then hours_split(2) = "59"
+            If Math.Floor(Double.Parse(hours_split(2), CultureInfo.InvariantCulture)) = 60 Then hours_split(2) = "59"
 
             ' Excplicitly parse that date in a culture independent way
             Dim process_date_gmt As DateTime = DateTime.Parse(
