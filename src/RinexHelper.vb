@@ -231,7 +231,7 @@ Public Class RinexHelper
                 If IO.File.Exists(tempPath) Then
                     IO.File.Delete(tempPath)
                 End If
-                Return False
+                Return Nothing
             End If
 
             Dim convertedFile As String = Path.ChangeExtension(tempPath, ".rnx")
@@ -240,11 +240,12 @@ Public Class RinexHelper
                 If IO.File.Exists(tempPath) Then
                     IO.File.Delete(tempPath)
                 End If
-                Return False
+                Return Nothing
             End If
 
             ' Lines are joined without a trailing newline.
             Dim convertedText As String = String.Join(Environment.NewLine, IO.File.ReadAllLines(convertedFile))
+            IO.File.Delete(convertedFile)
 
             If IO.File.Exists(tempPath) Then
                 IO.File.Delete(tempPath)
@@ -252,7 +253,8 @@ Public Class RinexHelper
 
             Return convertedText
         Catch ex As Exception
-            Return False
+            Logging.Logger.Error(ex, "Exception occurred while converting compact rinex text to rinex")
+            Return Nothing
         End Try
     End Function
 
