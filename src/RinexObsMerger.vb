@@ -49,7 +49,7 @@ Public Class RinexObsMerger
             End If
 
             For Each source In sources
-                If Not source.Version.StartsWith("3") Then
+                If source.Version Is Nothing OrElse Not source.Version.StartsWith("3") Then
                     result.ErrorMessage = $"{Path.GetFileName(source.FilePath)} is RINEX {source.Version}; only RINEX 3 observation files can be merged."
                     Return result
                 End If
