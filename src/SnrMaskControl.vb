@@ -242,6 +242,7 @@ Partial Public Class SnrMaskControl
                 g.DrawPath(borderPen, l1Path)
             End If
         End Using
+        l1Path.Dispose()
 
         ' L1 Text
         Using font As New Font("Segoe UI", 9, FontStyle.Bold)
@@ -277,6 +278,7 @@ Partial Public Class SnrMaskControl
                 g.DrawPath(borderPen, l2Path)
             End If
         End Using
+        l2Path.Dispose()
 
         Using font As New Font("Segoe UI", 9, FontStyle.Bold)
             Using textBrush As New SolidBrush(If(l2Selected, Color.FromArgb(243, 122, 47), Color.FromArgb(100, 100, 100)))
@@ -311,6 +313,7 @@ Partial Public Class SnrMaskControl
                 g.DrawPath(borderPen, l5Path)
             End If
         End Using
+        l5Path.Dispose()
 
         Using font As New Font("Segoe UI", 9, FontStyle.Bold)
             Using textBrush As New SolidBrush(If(l5Selected, Color.FromArgb(243, 122, 47), Color.FromArgb(100, 100, 100)))
@@ -803,7 +806,7 @@ Partial Public Class SnrMaskControl
 
         If snrValues.ContainsKey(elevation) Then
             ' Snap to integer values for cleaner UI
-            snrValue = Math.Round(snrValue, 0)
+            snrValue = Math.Max(_minSnr, Math.Min(_maxSnr, Math.Round(snrValue, 0)))
             Dim oldSnr As Double = snrValues(elevation)
             snrValues(elevation) = Math.Max(_minSnr, Math.Min(_maxSnr, snrValue))
 
@@ -897,7 +900,10 @@ Partial Public Class SnrMaskControl
 
         ' If L1/L2/L5 link is enabled, sync all frequency bands
         If _linkL1L2L5 Then
-            ' When linked, L1 is copied to L2 and L5 regardless of band.
+            ' When linked, the reset band is copied to L1, then L1 to L2 and L5.
+            For Each elevation In snrValues.Keys.ToList()
+                _snrValuesL1(elevation) = snrValues(elevation)
+            Next
             SyncL2ToL1()
             SyncL5ToL1()
         End If
@@ -946,7 +952,10 @@ Partial Public Class SnrMaskControl
 
         ' If L1/L2/L5 link is enabled, sync all frequency bands
         If _linkL1L2L5 Then
-            ' As in ResetToDefault, L1 is copied out whatever band was loaded.
+            ' As in ResetToDefault, the loaded band is copied to L1, then L1 to L2 and L5.
+            For Each elevation In snrValues.Keys.ToList()
+                _snrValuesL1(elevation) = snrValues(elevation)
+            Next
             SyncL2ToL1()
             SyncL5ToL1()
         End If
