@@ -52,15 +52,14 @@ Partial Public Class VerityCloud
 
             For i = 0 To ImageGridView.RowCount - 1
                 Dim uploaded As Integer = i + 1
-                ' Name here is the form's own Name property, so each image overwrites it. The
-                ' label lambda reads Name when it runs, which can already be a later image's name.
-                Name = ImageGridView(0, i).Value
-                ' For example, with 5 rows, i = 2 gives 2/4*100 = 50. With a single row this is
-                ' 0/0, which gives NaN for a Double.
-                Dim value As Double = i / (ImageGridView.RowCount - 1) * 100
+                ' Each iteration holds its own image name, so the label lambda shows this image's
+                ' name whenever it runs.
+                Dim imgName As String = ImageGridView(0, i).Value
+                ' For example, with 5 rows, i = 2 gives 2/4*100 = 50. A single row shows 100.
+                Dim value As Double = If(ImageGridView.RowCount > 1, i / (ImageGridView.RowCount - 1) * 100, 100)
                 value = Math.Round(value, 2, MidpointRounding.AwayFromZero)
                 Label19.BeginInvoke(New u(Sub()
-                                              Label19.Text = value.ToString & " ℅ Done: " + Name
+                                              Label19.Text = value.ToString & " ℅ Done: " + imgName
                                           End Sub))
                 Me.BeginInvoke(New u(Sub()
                                          ' Calls queued with BeginInvoke run in order on the UI
@@ -83,7 +82,7 @@ Partial Public Class VerityCloud
 
             System.Threading.Thread.Sleep(3000)
             ' start_upload writes marks.xml only when mark_list has entries.
-            If My.Computer.FileSystem.FileExists("marks.xml") Then
+            If mark_list.Count <> 0 AndAlso My.Computer.FileSystem.FileExists("marks.xml") Then
                 upload_gcps_rest()
             End If
 
@@ -106,12 +105,19 @@ Partial Public Class VerityCloud
             Label19.BeginInvoke(New u(Sub()
                                           Label19.Text = "Upload for Processing"
                                       End Sub))
-        Catch
+        Catch ex As Exception
+            UploadProgressBar.BeginInvoke(New u(Sub()
+                                                    UploadProgressBar.Visible = False
+                                                End Sub))
+            Me.BeginInvoke(New u(Sub()
+                                     Me.Text = "Photogrammetry Toolkit"
+                                 End Sub))
             upload_button.BeginInvoke(New u(Sub()
                                                 upload_button.ForeColor = Color.White
                                                 upload_button.Text = "Upload"
                                                 upload_button.Enabled = True
                                             End Sub))
+            MessageBox.Show(ex.Message, "Error")
         End Try
 
     End Sub
@@ -164,7 +170,7 @@ Partial Public Class VerityCloud
                 MarkConfig.WriteLine("<markers>")
                 ' Markers built in the form are left with their images block open. The closing
                 ' tags are appended to mark_list itself.
-                If marks_imported = False Then
+                If marks_imported = False AndAlso mark_list(mark_list.Count - 1) <> "</marker>" Then
                     mark_list.Add("</images>")
                     mark_list.Add("</marker>")
                 End If
@@ -189,12 +195,12 @@ Partial Public Class VerityCloud
                 Exit Sub
             End If
         End If
-        ' selected_project, user_email and user_password are copied from the text boxes only after
-        ' to_4dm returns, so to_4dm runs with the values they held before this call.
-        to_4dm()
+        ' selected_project, user_email and user_password are copied from the text boxes before
+        ' to_4dm runs.
         user_password = pass.Text
         selected_project = prjname.Text
         user_email = username.Text
+        to_4dm()
     End Sub
     'Geotag Photos
     Private Sub geotag_photos()
@@ -219,7 +225,7 @@ Partial Public Class VerityCloud
 
             Dim im_count = 0
             For i = 0 To ImageGridView.RowCount - 1
-                e = ImageGridView(0, im_count).Value ' e.g. P060075.JPG
+                e = ImageGridView(0, i).Value ' e.g. P060075.JPG
                 ' In VB a String compared with Nothing also matches "", so rows with an empty name
                 ' cell are skipped.
                 If e <> Nothing Then
@@ -396,8 +402,18 @@ TryAgain:
         End Using
         ' Response
 
-        Dim resp = DirectCast(request.GetResponse(), HttpWebResponse)
-        If resp.StatusCode <> HttpStatusCode.OK Then
+        Dim status As HttpStatusCode = CType(0, HttpStatusCode)
+        Try
+            Using resp = DirectCast(request.GetResponse(), HttpWebResponse)
+                status = resp.StatusCode
+            End Using
+        Catch ex As WebException
+            If ex.Response IsNot Nothing Then
+                status = DirectCast(ex.Response, HttpWebResponse).StatusCode
+                ex.Response.Close()
+            End If
+        End Try
+        If status <> HttpStatusCode.OK Then
             x = x + 1
             If x >= 12 Then
                 MessageBox.Show("No Internet Connection.", "Warning!")
@@ -407,7 +423,7 @@ TryAgain:
             GoTo TryAgain
 
         End If
-        If resp.StatusCode = HttpStatusCode.OK Then
+        If status = HttpStatusCode.OK Then
             sb = New StringBuilder()
             jw = New JsonTextWriter(New StringWriter(sb))
             Using (jw)
@@ -482,14 +498,14 @@ TryAgain:
         Dim url As New Uri(My.Settings.AutodeskApi & "/photo-to-3d/v1/photoscene")
         Dim gpstype = "regular"
         gpstype = "precise"
-        ' selected_project and gsd are inserted without URL encoding. A project name containing
-        ' '&' or '=' would split into extra form fields.
-        Dim postdata As String = "scenename=" + selected_project + "&format=ortho,report&gpstype=" + gpstype + "&metadata_name[0]=orthogsd&metadata_value[0]=" + gsd
+        ' selected_project is URL encoded; gsd is inserted without URL encoding.
+        Dim postdata As String = "scenename=" + Uri.EscapeDataString(selected_project) + "&format=ortho,report&gpstype=" + gpstype + "&metadata_name[0]=orthogsd&metadata_value[0]=" + gsd
         Dim data As Byte() = Encoding.UTF8.GetBytes(postdata)
         Dim request = DirectCast(WebRequest.Create(url), HttpWebRequest)
         request.PreAuthenticate = True
         request.Headers.Add("Authorization", "Bearer " & autodesk_token)
         request.Accept = "application/json"
+        request.ContentType = "application/x-www-form-urlencoded"
         request.Method = "POST"
         request.ContentLength = data.Length
 
@@ -705,6 +721,7 @@ TryAgain:
         ' Response
 
         Dim resp = DirectCast(request.GetResponse(), HttpWebResponse)
+        resp.Close()
 
         Dim request1 As WebRequest
 
