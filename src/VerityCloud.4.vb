@@ -109,11 +109,12 @@ Partial Public Class VerityCloud
     ''' them in the same order as the non-empty lines of pq.txt.
     ''' </summary>
     Public Sub start_updating(nn As Object)
-        ' The Try wraps the whole loop, so the first exception (for example a row index past the
-        ' grid) ends polling for good.
+        ' An exception in one pass (for example a row index past the grid) is swallowed and
+        ' polling carries on with the next pass.
         Try
             If My.Computer.FileSystem.FileExists("pq.txt") Then
                 While True
+                    Try
                     ' Minute runs 0 to 59 and VB Mod keeps the sign of the dividend. With
                     ' start_time 58 at minute 1, -57 Mod 3 = 0. The test holds on every pass
                     ' during a matching minute, and the loop has no sleep.
@@ -178,6 +179,7 @@ Partial Public Class VerityCloud
 
                     End If
 
+                    Catch : End Try
                 End While
             End If
         Catch : End Try
@@ -239,7 +241,12 @@ Partial Public Class VerityCloud
                 ' Once this is non-zero, update_status no longer starts the background poll.
                 update_button.Tag = update_button.Tag + 1
 
-            Catch : End Try
+            Catch
+                MessageBox.Show("Unable to update the status, please try again.", "Warning!")
+            Finally
+                update_button.Text = "Update Status"
+                update_button.Enabled = True
+            End Try
         End If
     End Sub
 
