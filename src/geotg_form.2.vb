@@ -109,6 +109,7 @@ Partial Public Class geotg_form
                         cnt = 0
                     Next
 
+                    Dim writer As StreamWriter = Nothing
                     Try
                         Dim min_time, max_time As Double
                         If ind_roll = -1 Or ind_pitch = -1 Or ind_yaw = -1 Or ind_time = -1 Then
@@ -126,7 +127,7 @@ Partial Public Class geotg_form
                         tab1.Columns.Add("C2", GetType(Double))
                         tab1.Columns.Add("C3", GetType(Double))
                         tab1.Columns.Add("C4", GetType(Double))
-                        For i = 0 To list1.Count - 2
+                        For i = 0 To list1.Count - 1
                             tab1.Rows.Add(list1.Item(i)(0), list1.Item(i)(1), list1.Item(i)(2), list1.Item(i)(3))
                         Next
                         Dim count1 = SortGridView.RowCount
@@ -160,7 +161,7 @@ Partial Public Class geotg_form
                             MsgBox("No time overlap, try importing the correct CSV file for this mission.", 4096, "Warning!")
                             Exit Sub
                         End If
-                        Dim writer = My.Computer.FileSystem.OpenTextFileWriter("imus.txt", False)
+                        writer = My.Computer.FileSystem.OpenTextFileWriter("imus.txt", False)
                         Dim ts_cnt = 0
                         ' Runs of records whose stamps match within 1e-5 s get fractional times so
                         ' the photo search can tell them apart. A run of three records at 100,
@@ -171,7 +172,7 @@ Partial Public Class geotg_form
                             Double.TryParse(list1(j + 1)(0), tmp1)
                             If Abs(tmp1 - tmp) <= 0.00001 Then
                                 simil_count += 1
-                            ElseIf simil_count <> 0 Then
+                            ElseIf simil_count <> -1 Then
                                 For jj = 0 To simil_count
                                     tmp = tmp + (1 / (simil_count + 1))
                                     list1(j - simil_count + jj)(0) = tmp
@@ -221,6 +222,7 @@ Partial Public Class geotg_form
 
 
                     Catch ex As Exception
+                        If writer IsNot Nothing Then writer.Close()
                         PictureBox8.Invoke(Sub() PictureBox8.Visible = False)
                         MessageBox.Show(ex.ToString)
                         Exit Sub
@@ -383,8 +385,8 @@ Partial Public Class geotg_form
                             str5 = Replace(str5, "  ", " ")
                             If (InStr(str5, "  ") <> 0) Then GoTo 789
 999:
-                            str5 = Replace(str5, ",", " ")
-                            If (InStr(str5, ",") <> 0) Then GoTo 999
+                            str5 = Replace(Replace(str5, ",", " "), "  ", " ")
+                            If (InStr(str5, ",") <> 0 Or InStr(str5, "  ") <> 0) Then GoTo 999
                             str2 = str5.Split(" ")
                             ' Zero-based fields 4 to 6 are taken, so every non-blank line needs at
                             ' least seven fields.
@@ -451,6 +453,7 @@ Partial Public Class geotg_form
                         Dim tmp_time = str(i).Split(",")(63)
                         Dim tmp_imu_time = str(i).Split(",")(65)
                         If Form1.decimal_char <> "." Then
+                            tmp_imu_time = tmp_imu_time.Replace(".", Form1.decimal_char)
                             tmp_time = tmp_time.Replace(".", Form1.decimal_char)
                             tmp_roll = tmp_roll.Replace(".", Form1.decimal_char)
                             tmp_pitch = tmp_pitch.Replace(".", Form1.decimal_char)
@@ -483,7 +486,7 @@ Partial Public Class geotg_form
                     tab1.Columns.Add("C2", GetType(Double))
                     tab1.Columns.Add("C3", GetType(Double))
                     tab1.Columns.Add("C4", GetType(Double))
-                    For i = 0 To list1.Count - 2
+                    For i = 0 To list1.Count - 1
                         tab1.Rows.Add(list1.Item(i)(0), list1.Item(i)(1), list1.Item(i)(2), list1.Item(i)(3))
                     Next
                     Dim count1 = SortGridView.RowCount
