@@ -136,16 +136,25 @@ Partial Public Class geotg_form
                 row += 1
             Next
             ' The panel is enabled again only after every row has been written. The catch path
-            ' only logs.
+            ' clears the remaining rows, shows the error and enables the panel as well.
             imu_panel.Invoke(New Action(Sub() imu_panel.Enabled = True))
         Catch ex As Exception
             Logging.Logger.Error(ex, "reproject: coordinate transform failed - remaining photo rows have no coordinates")
+            imu_panel.Invoke(New Action(Sub()
+                                            For r = row To DataGridView2.RowCount - 1
+                                                DataGridView2.Item(3, r).Value = Nothing
+                                                DataGridView2.Item(4, r).Value = Nothing
+                                                DataGridView2.Item(5, r).Value = Nothing
+                                            Next
+                                            imu_panel.Enabled = True
+                                            MessageBox.Show(ex.Message, "Error")
+                                        End Sub))
         End Try
     End Sub
     Sub update_prjs()
         Form1.geo_cnt = 0
         Form1.geoid_0 = 0.0
-        If Form1.geoid_name <> "楕円体高" Or Form1.geoid_name <> "Ellipsoid" Then
+        If Form1.geoid_name <> "楕円体高" And Form1.geoid_name <> "Ellipsoid" Then
             Form1.define_geoid()
         End If
         If DataGridView2.RowCount <> 0 Then
@@ -229,7 +238,7 @@ Partial Public Class geotg_form
         Dim dms_lt As String
 
         ' The input file is rewritten from scratch on each run.
-        Dim objWriter_geoid As New System.IO.StreamWriter("geoids\i.dat", False, System.Text.Encoding.Default)
+        Dim objWriter_geoid As New System.IO.StreamWriter(path2 & "\i.dat", False, System.Text.Encoding.Default)
         With objWriter_geoid
             For i = 0 To geo_coords.Count - 1 Step 3
                 latt = geo_coords(i)
@@ -329,6 +338,7 @@ Partial Public Class geotg_form
 
         PictureBox8.Invoke(New Action(Sub()
                                           PictureBox8.Visible = False
+                                          imu_panel.Enabled = True
                                       End Sub))
         Exit Sub
     End Sub
@@ -385,12 +395,10 @@ Partial Public Class geotg_form
         End If
         Try
             If SaveFileDialog1.ShowDialog = Windows.Forms.DialogResult.OK Then
-                Dim write_file2 As System.IO.StreamWriter
-                Dim write_file As System.IO.StreamWriter
-                write_file2 = My.Computer.FileSystem.OpenTextFileWriter(SaveFileDialog1.FileName, False)
+                Using write_file2 As System.IO.StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(SaveFileDialog1.FileName, False)
                 ' The last four characters, the extension, are replaced: "survey.csv" gives
                 ' "survey_info.txt". Both files are overwritten, not appended.
-                write_file = My.Computer.FileSystem.OpenTextFileWriter(SaveFileDialog1.FileName.Substring(0, SaveFileDialog1.FileName.Length - 4) & "_info.txt", False)
+                Using write_file As System.IO.StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(SaveFileDialog1.FileName.Substring(0, SaveFileDialog1.FileName.Length - 4) & "_info.txt", False)
 
                 Dim ct As Integer = Form1.photo_ori.Count
 
@@ -518,6 +526,8 @@ Partial Public Class geotg_form
                 Next
                 write_file2.Close()
                 write_file.Close()
+                End Using
+                End Using
                 If MessageBox.Show($"Photo coordinates file saved to:{Environment.NewLine}{SaveFileDialog1.FileName}{Environment.NewLine}{Environment.NewLine}Would you like to open the containing folder?", "Export Complete", MessageBoxButtons.YesNo, MessageBoxIcon.Information) = DialogResult.Yes Then
                     Try
                         ' This opens the folder with the saved file selected. Any failure here is
