@@ -48,6 +48,7 @@ Partial Public Class geotg_form
                     SaveFileDialog1.FileName = ""
                     If SaveFileDialog1.ShowDialog() = Windows.Forms.DialogResult.OK Then
                         oWrite = My.Computer.FileSystem.OpenTextFileWriter(SaveFileDialog1.FileName, False)
+                        Try
 
                         Dim xstring, ystring, zstring As String
 
@@ -78,9 +79,9 @@ Partial Public Class geotg_form
                                 'if >=0 then feet else metres
                                 If Form1.is_feet = True Then
                                     'import data value in m
-                                    zrounded = zrounded - (Convert.ToDouble(Camera_form.groundheight.Text) / 0.3048)
+                                    zrounded = zrounded - (g_h / 0.3048)
                                 Else
-                                    zrounded = zrounded - (Convert.ToDouble(Camera_form.groundheight.Text))
+                                    zrounded = zrounded - (g_h)
                                 End If
 
                                 ' Projected eastings, northings and heights keep 3 decimals (mm).
@@ -119,14 +120,16 @@ Partial Public Class geotg_form
                                 hyrounded = Math.Round(hyrounded, 3, MidpointRounding.AwayFromZero)
                                 'write checkpoints rows to file
 
-                                oWrite.WriteLine(photoname + fsep + xstring + fsep + ystring + fsep + zstring + fsep + hxrounded.ToString + fsep + hyrounded.ToString)
+                                oWrite.WriteLine(photoname + fsep + xstring + fsep + ystring + fsep + zstring + fsep + hxrounded.ToString(System.Globalization.CultureInfo.InvariantCulture) + fsep + hyrounded.ToString(System.Globalization.CultureInfo.InvariantCulture))
                                 ' photoname collects digits across the loop and must be cleared
                                 ' per row, or names run together. For example, "DJI_0042.JPG"
                                 ' gives "0042".
                                 photoname = ""
                             End If
                         Next
+                        Finally
                         oWrite.Close()
+                        End Try
 
                         Dim result = MessageBox.Show($"Ground target coordinates file saved to:{Environment.NewLine}{SaveFileDialog1.FileName}{Environment.NewLine}{Environment.NewLine}Would you like to open the containing folder?",
                             "Export Complete", MessageBoxButtons.YesNo, MessageBoxIcon.Information)
