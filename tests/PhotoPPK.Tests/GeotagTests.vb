@@ -347,7 +347,7 @@ Public Class GeotagTests
 
     ' Same photo count as events: a photo named in the marker file goes to that event, the others in capture order;
     ' fewer photos go by exposure time, and are refused when no clock offset puts every photo on its own event.
-    <Theory, InlineData("order"), InlineData("name"), InlineData("time")>
+    <Theory, InlineData("order"), InlineData("name"), InlineData("mixed"), InlineData("time")>
     Public Sub PhotosPairWithEventsByNameElseCaptureOrderElseExposureTime(rule As String)
         Dim refs As Object() = Nothing
         Ui.Run(Sub() refs = f.marks_offset.Cast(Of Object()).Select(Function(m) m(6)).ToArray())
@@ -365,6 +365,15 @@ Public Class GeotagTests
                            End Sub)
                     Open(d)
                     Assert.Equal(Enumerable.Range(0, 8).Select(Function(j) $"M_X_{8 - j:0000}_V.JPG"), Names())
+                Case "mixed" ' two events name no photo: they take, in capture order, the photos that no event names
+                    Dim d = CopyPhotos(rule, Enumerable.Range(1, 8), Function(k) $"M_X_{k:0000}_V.JPG")
+                    Ui.Run(Sub()
+                               For j = 0 To 7
+                                   CType(f.marks_offset(j), Object())(6) = If(j < 2, "", $"{8 - j:0000}_V")
+                               Next
+                           End Sub)
+                    Open(d)
+                    Assert.Equal({7, 8, 6, 5, 4, 3, 2, 1}.Select(Function(k) $"M_X_{k:0000}_V.JPG"), Names())
                 Case "time" ' photo 5 was exposed 1 s later than its event
                     Dim d = CopyPhotos(rule, {1, 2, 3, 5, 6}, Function(k) $"DJI_{k:0000}.JPG")
                     Dim p = Path.Combine(d, "DJI_0005.JPG")

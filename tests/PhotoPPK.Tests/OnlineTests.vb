@@ -183,6 +183,12 @@ Public Class OnlineTests
                    Assert.Equal("ST00", b.Allday_gridview(0, 0).Value)
                    Assert.Equal("token-1", File.ReadAllText("api.lst"))
                End Sub)
+        ' A network of fewer than 11 stations lists them all.
+        File.WriteAllLines(Put("allday/sites.txt"), Enumerable.Range(0, 3).Select(Function(i) $"ST{i:00},{-33.86 - i * 0.1},{151.21 + i * 0.05},{50 + i}"))
+        Ui.Run(Sub()
+                   Ppk.Click(b.show_allday_lst)
+                   Assert.Equal(3, b.Allday_gridview.Rows.Cast(Of DataGridViewRow).Count(Function(r) Not r.IsNewRow))
+               End Sub)
         File.Delete("api.lst")
         Click(b.download_allday, "Successfully downloaded")
         WaitFor(Function() Not b.Visible)
