@@ -227,13 +227,13 @@ Partial Public Class Base_station_frm
 
 		Try
 			'Read the file and find the lowest/highest time
-			Dim timeSpanMins As Double = 0
+			Dim antennaHeight As Double = 0
 
 			' Parsing runs off the UI thread, so the form stays responsive while the files are
 			' read.
-			Await Task.Run(Sub() ParseObservationFilesHelper(files, params, timeSpanMins))
+			Await Task.Run(Sub() ParseObservationFilesHelper(files, params, antennaHeight))
 
-			BaseHeight.Text = timeSpanMins
+			BaseHeight.Text = antennaHeight
 
 			If params.nav Then
 				find_apc()

@@ -5,14 +5,14 @@ Partial Public Class Base_station_frm
     ''' firstObsRinexInfo (nav is set then) and its antenna height (ANTENNA: DELTA H) handed back
     ''' for the base height box.
     ''' </summary>
-    Private Sub ParseObservationFilesHelper(files As String(), params As BaseStationParseParams, ByRef timeSpanMins As Double)
+    Private Sub ParseObservationFilesHelper(files As String(), params As BaseStationParseParams, ByRef antennaHeight As Double)
         firstObsRinexInfo = Nothing
         For Each file In files
             Dim info = params.rinex.Read(file, base_only:=1).RinexInfo
             If info Is Nothing OrElse info.FirstEpoch = DateTime.MinValue Then Continue For
             If firstObsRinexInfo Is Nothing Then
                 firstObsRinexInfo = info
-                timeSpanMins = info.AntennaHeight
+                antennaHeight = info.AntennaHeight
                 params.nav = True
             End If
             If info.FirstEpoch < params.start Then params.start = info.FirstEpoch
