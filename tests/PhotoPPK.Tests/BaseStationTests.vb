@@ -1,6 +1,6 @@
 Imports System.IO
 
-' Issue 3, Step 3: the base station dialog opened from the main window.
+' Step 3: the base station dialog opened from the main window.
 Public Class BaseStationTests
     Implements IClassFixture(Of StandInService)
     Private ReadOnly svc As StandInService

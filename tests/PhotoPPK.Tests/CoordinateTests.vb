@@ -4,7 +4,7 @@ Imports System.Reflection
 Imports System.Globalization
 Imports System.Text.RegularExpressions
 
-' Coordinate systems and geoids (issue 5): CS_form as the program opens it, then the program's conversions.
+' Coordinate systems and geoids: CS_form as the program opens it, then the program's conversions.
 ' Expected values are from PROJ's cs2cs with the same definitions.
 Public Class CoordinateTests
     Implements IClassFixture(Of StandInService), IDisposable

@@ -1,7 +1,7 @@
 Imports System.Globalization
 Imports System.IO
 
-' Issue 4: step 5 and the geotag screen on a gnss-sim flight processed from the program's start (steps 1-4 through
+' Step 5 and the geotag screen on a gnss-sim flight processed from the program's start (steps 1-4 through
 ' the Ppk helpers); each test opens the photo folder through OpenImageFolder and leaves by "<< Back to Processing".
 Public Class ProcessedFlight
     Implements IDisposable
@@ -419,7 +419,7 @@ Public Class GeotagTests
     End Sub
 End Class
 
-' Issue 15: the IMU / lever-arm correction on the geotag screen (its own process, as it reprocesses the flight): the camera
+' The IMU / lever-arm correction on the geotag screen (its own process, as it reprocesses the flight): the camera
 ' and its lever arm loaded from a settings file, photos without DJI's tags, the IMU file chosen through the button.
 Public Class ImuTests
     Inherits GeotagScreen

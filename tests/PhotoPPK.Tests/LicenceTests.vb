@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.IO.Compression
 Imports System.Reflection
 
-' Issue 6: the licence gate at start, activation, the update check and the Help Centre, from the program's start against
+' The licence gate at start, activation, the update check and the Help Centre, from the program's start against
 ' the stand-in (its licence server refuses every key). The machine's trial state (TimeChecker's first-run file, tr.dat) is
 ' put back after each test.
 Public Class LicenceTests

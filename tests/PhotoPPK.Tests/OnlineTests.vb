@@ -4,7 +4,7 @@ Imports System.Net
 Imports System.Net.Sockets
 Imports System.Reflection
 
-' Issue 7: online bases (public CORS, SmartNet, AllDayRTK, Japan VRS), MakeItAccurate cloud processing, ephemeris and
+' Online bases (public CORS, SmartNet, AllDayRTK, Japan VRS), MakeItAccurate cloud processing, ephemeris and
 ' geoid downloads, from the program's start (Form1, Step 1 log import, Step 3 dialog) against the stand-in service.
 Public Class OnlineTests
     Implements IClassFixture(Of StandInService), IDisposable

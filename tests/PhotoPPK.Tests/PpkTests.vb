@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Reflection
 
-' Issue 3: the PPK workflow from the main window on flights made by gnss-sim, click by click from the program's start.
+' The PPK workflow from the main window on flights made by gnss-sim, click by click from the program's start.
 Public Module Ppk
     Public Const Any = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
 

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Reflection
 
-' VerityCloud (issue 8): photogrammetry upload, GCP marking and results, opened from the main window as a user does.
+' VerityCloud: photogrammetry upload, GCP marking and results, opened from the main window as a user does.
 Public Class VerityCloudTests
     Implements IClassFixture(Of StandInService), IDisposable
     Private ReadOnly standIn As StandInService
