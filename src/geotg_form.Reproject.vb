@@ -104,11 +104,11 @@ Partial Public Class geotg_form
 
         Dim cscoor(2) As Double
         Try
-            ' geo_coords is read as latitude, longitude, height triples, one per grid row and in
+            ' geo_coords is read as longitude, latitude, height triples, one per grid row and in
             ' grid order. row advances once per triple.
             For m = 0 To geo_coords.Count - 1 Step 3
-                lt = geo_coords(m)
-                lgd = geo_coords(m + 1)
+                lgd = geo_coords(m)
+                lt = geo_coords(m + 1)
                 hgt = geo_coords(m + 2)
                 ' A zero latitude or longitude marks a photo without a position. SetValue(Nothing)
                 ' on a Double array stores 0, so those rows show 0.
@@ -117,7 +117,7 @@ Partial Public Class geotg_form
                     cscoor.SetValue(Nothing, 0)
                     cscoor.SetValue(Nothing, 2)
                 Else
-                    cscoor = Form1.coords_to_projected(lt, lgd, hgt)
+                    cscoor = Form1.coords_to_projected(lgd, lt, hgt)
                 End If
                 ' Projected values keep 3 decimals and WGS84 degrees keep 8. Height always keeps
                 ' 3.
@@ -231,8 +231,8 @@ Partial Public Class geotg_form
         Dim path As String = My.Application.Info.DirectoryPath & "\geoids\GSIGEO2011.asc"
         Dim path2 As String = Application.StartupPath & "\geoids"
 
-        Dim latt As Double
         Dim longg As Double
+        Dim latt As Double
         Dim outputst As String
         Dim dms_lg As String
         Dim dms_lt As String
@@ -241,9 +241,9 @@ Partial Public Class geotg_form
         Dim objWriter_geoid As New System.IO.StreamWriter(path2 & "\i.dat", False, System.Text.Encoding.Default)
         With objWriter_geoid
             For i = 0 To geo_coords.Count - 1 Step 3
-                latt = geo_coords(i)
-                longg = geo_coords(i + 1)
-                Dim DG As Double = (latt - Int(latt)) * 60
+                longg = geo_coords(i)
+                latt = geo_coords(i + 1)
+                Dim DG As Double = (longg - Int(longg)) * 60
                 Dim DGI As Double = Int(DG)
                 Dim dfi As String
                 If DGI < 10 Then
@@ -261,10 +261,10 @@ Partial Public Class geotg_form
                 Else
                     d22 = Convert.ToString(d2)
                 End If
-                dms_lg = Convert.ToString(Int(latt)) & dfi & d22
+                dms_lg = Convert.ToString(Int(longg)) & dfi & d22
                 dfi = ""
                 d22 = ""
-                Dim DG2 As Double = (longg - Int(longg)) * 60
+                Dim DG2 As Double = (latt - Int(latt)) * 60
                 DGI = Int(DG2)
                 If DGI < 10 Then
                     dfi = Convert.ToString(DGI)
@@ -280,7 +280,7 @@ Partial Public Class geotg_form
                 Else
                     d22 = Convert.ToString(d2)
                 End If
-                dms_lt = Convert.ToString(Int(longg)) & dfi & d22
+                dms_lt = Convert.ToString(Int(latt)) & dfi & d22
                 ' The fractional seconds are padded to exactly four digits, because the Double
                 ' round trip above drops trailing zeros. Example: 35.6789 gives 40 minutes and
                 ' 44.04 seconds, written as "354044.0400".
@@ -294,8 +294,8 @@ Partial Public Class geotg_form
                 If rr1.Length = 3 Then rr1 = rr1 & "0"
                 dms_lt = dms_lt.Split(".")(0) & "." & rr2
                 dms_lg = dms_lg.Split(".")(0) & "." & rr1
-                ' Each input line carries dms_lt, built from longg, before dms_lg, built from
-                ' latt.
+                ' Each input line carries dms_lt, built from latt, before dms_lg, built from
+                ' longg.
                 outputst = " 0             test-0    " & dms_lt & "   " & dms_lg
                 objWriter_geoid.WriteLine(outputst)
             Next
