@@ -283,6 +283,14 @@ Public Class GeotagTests
             Near(Cell(3, 2), Double.Parse(p(1), inv), 0.00000006, "latitude")
             Near(Cell(4, 2), Double.Parse(p(2), inv), 0.00000006, "longitude")
             Near(Math.Round(Cell(5, 2), 2) - 1.5, Double.Parse(p(3), inv), 0.0005, "ground height")
+            ' A blank height counts as 0: the target is exported at the camera.
+            Ui.Answer("CameraGroundHeight", Sub(d)
+                                                CType(d, CameraGroundHeight).CameraToGroundHeightTextBox.Text = ""
+                                                d.DialogResult = DialogResult.OK
+                                            End Sub)
+            AnswerFile(file & ".csv")
+            Ui.Run(Sub() Click(g.exportgroundphotos))
+            Near(Math.Round(Cell(5, 2), 2), Double.Parse(IO.File.ReadAllLines(file & ".csv").Single().Split(","c)(3), inv), 0.0005, "camera height")
         Finally
             Back()
         End Try
