@@ -35,22 +35,21 @@ Partial Public Class Base_station_frm
         Dim Receiver = ""
 
 
-        Dim endTime = Format(Form1.t_start, "yyyy-MM-dd HH:mm:ss").ToString
+        Dim startTime = Format(Form1.t_start, "yyyy-MM-dd HH:mm:ss")
 
 
-        endTime = endTime & "Z"
-        Dim startTime = Format(Form1.t_end, "yyyy-MM-dd HH:mm:ss")
-
-        endTime = endTime.Replace(" ", "T")
-        startTime = startTime.ToString
-        Dim southhem As String = " "
+        startTime = startTime & "Z"
+        Dim endTime = Format(Form1.t_end, "yyyy-MM-dd HH:mm:ss")
 
         startTime = startTime.Replace(" ", "T")
+        Dim southhem As String = " "
+
+        endTime = endTime.Replace(" ", "T")
         Dim pCord(1) As Double
         Dim zCord(0) As Double
         Dim rcord(2) As Double
         Dim rev_cord(2) As Double
-        startTime = startTime & "Z"
+        endTime = endTime & "Z"
 
         rev_cord(0) = Form1.rover_cords(0)
         rev_cord(1) = Form1.rover_cords(1)
@@ -60,7 +59,7 @@ Partial Public Class Base_station_frm
         Try
 
 
-            Dim uriString = htp + "://" + Leica.Program.XposHostname + "/xpos/api/Sites/nearest/withData?startTime=" & endTime & "&endTime=" & startTime & "&latitude=" & (rev_cord(1).ToString(Globalization.CultureInfo.InvariantCulture)) & "&Longitude=" & (rev_cord(0).ToString(Globalization.CultureInfo.InvariantCulture)) & "&radiusOfInterest=300000"
+            Dim uriString = htp + "://" + Leica.Program.XposHostname + "/xpos/api/Sites/nearest/withData?startTime=" & startTime & "&endTime=" & endTime & "&latitude=" & (rev_cord(1).ToString(Globalization.CultureInfo.InvariantCulture)) & "&Longitude=" & (rev_cord(0).ToString(Globalization.CultureInfo.InvariantCulture)) & "&radiusOfInterest=300000"
 
             Try
                 streamString = getsite(uriString, XposEndpoint, stok)
@@ -145,7 +144,7 @@ Partial Public Class Base_station_frm
 
             'Get the File id
 
-            Dim fidurl = htp + "://" + Leica.Program.XposHostname + String.Format("/xpos/api/rinex/zulu/{0}?startTime=", pointr) & endTime & "&endTime=" & startTime
+            Dim fidurl = htp + "://" + Leica.Program.XposHostname + String.Format("/xpos/api/rinex/zulu/{0}?startTime=", pointr) & startTime & "&endTime=" & endTime
 
             Dim filecol As New Collections.ArrayList
             Dim result = MessageBox.Show("Nearest base station is " & Receiver & ", located approximately " & disttext & " km away. Press Ok to receive the correction data.", "Info", MessageBoxButtons.OKCancel)
