@@ -267,10 +267,11 @@ Public Class GeotagTests
             Ui.Run(Sub() Click(g.exportgroundphotos))
             Assert.True(Saw("Please check one or more photos as ground targets"))
             Ui.Run(Sub() g.DataGridView2(7, 2).Value = True)
-            Ui.Answer("CameraGroundHeight", Sub(d)
-                                                CType(d, CameraGroundHeight).CameraToGroundHeightTextBox.Text = "1.5"
-                                                d.DialogResult = DialogResult.OK
-                                            End Sub)
+            Dim height = Sub(h As String) Ui.Answer("CameraGroundHeight", Sub(d)
+                                                                              CType(d, CameraGroundHeight).CameraToGroundHeightTextBox.Text = h
+                                                                              Click(CType(d.AcceptButton, Button))
+                                                                          End Sub)
+            height("1.5")
             Ui.Answer("separtor_form", Sub(d)
                                            CType(Priv(d, "fmt"), ComboBox).SelectedItem = "CSV" ' the dialog keeps an earlier choice
                                            CType(Priv(d, "sep"), ComboBox).SelectedItem = "Comma"
@@ -284,10 +285,7 @@ Public Class GeotagTests
             Near(Cell(4, 2), Double.Parse(p(2), inv), 0.00000006, "longitude")
             Near(Math.Round(Cell(5, 2), 2) - 1.5, Double.Parse(p(3), inv), 0.0005, "ground height")
             ' A blank height counts as 0: the target is exported at the camera.
-            Ui.Answer("CameraGroundHeight", Sub(d)
-                                                CType(d, CameraGroundHeight).CameraToGroundHeightTextBox.Text = ""
-                                                d.DialogResult = DialogResult.OK
-                                            End Sub)
+            height("")
             AnswerFile(file & ".csv")
             Ui.Run(Sub() Click(g.exportgroundphotos))
             Near(Math.Round(Cell(5, 2), 2), Double.Parse(IO.File.ReadAllLines(file & ".csv").Single().Split(","c)(3), inv), 0.0005, "camera height")

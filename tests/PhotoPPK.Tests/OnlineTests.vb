@@ -167,7 +167,8 @@ Public Class OnlineTests
     Public Sub AllDayRtkListsStationsAndDownloadsHatanakaBase()
         File.WriteAllText(Put("allday/tokens.txt"), "token-1")
         ' The listing shows the 11 nearest of the network's stations.
-        File.WriteAllLines(Put("allday/sites.txt"), Enumerable.Range(0, 12).Select(Function(i) $"ST{i:00},{-33.86 - i * 0.1},{151.21 + i * 0.05},{50 + i}"))
+        Dim sites = Sub(n As Integer) File.WriteAllLines(Put("allday/sites.txt"), Enumerable.Range(0, n).Select(Function(i) $"ST{i:00},{-33.86 - i * 0.1},{151.21 + i * 0.05},{50 + i}"))
+        sites(12)
         Put("allday/ST00/Hourly/ST000610.26o", fl.BaseObs)
         Start()
         Ui.Answer("BaseStationCoordinateSystemPrompt", Sub(p) p.DialogResult = DialogResult.No)
@@ -184,7 +185,7 @@ Public Class OnlineTests
                    Assert.Equal("token-1", File.ReadAllText("api.lst"))
                End Sub)
         ' A network of fewer than 11 stations lists them all.
-        File.WriteAllLines(Put("allday/sites.txt"), Enumerable.Range(0, 3).Select(Function(i) $"ST{i:00},{-33.86 - i * 0.1},{151.21 + i * 0.05},{50 + i}"))
+        sites(3)
         Ui.Run(Sub()
                    Ppk.Click(b.show_allday_lst)
                    Assert.Equal(3, b.Allday_gridview.Rows.Cast(Of DataGridViewRow).Count(Function(r) Not r.IsNewRow))
