@@ -196,12 +196,12 @@ Partial Public Class VerityCloud
                 Exit Sub
             End If
             check_marker()
-            If marks_imported = False And has_start = False Then
+            If has_start = False Then
                 Dim entnum As Integer
                 entnum = 1
                 ' Starting a new block first closes the previous one, so the last block in
                 ' mark_list is always left without " </images>" and "</marker>".
-                If mark_list.Count <> 0 Then
+                If mark_list.Count <> 0 AndAlso mark_list(mark_list.Count - 1) <> "</marker>" Then
                     mark_list.Add(" </images>")
                     mark_list.Add("</marker>")
                 End If
@@ -500,11 +500,10 @@ Partial Public Class VerityCloud
 
             End If
             ind_ += 1
-            If imgexist = False Then
-                mark_list.RemoveRange(start_end(0) - 1, 4)
-
-            End If
-            start_end.Clear()
+        Next
+        ' Empty blocks are removed after the loop, last first, so the earlier positions still hold.
+        For k = start_end.Count - 2 To 0 Step -2
+            mark_list.RemoveRange(start_end(k), start_end(k + 1) - start_end(k) + 1)
         Next
 
     End Sub

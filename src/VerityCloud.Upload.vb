@@ -170,7 +170,7 @@ Partial Public Class VerityCloud
                 MarkConfig.WriteLine("<markers>")
                 ' Markers built in the form are left with their images block open. The closing
                 ' tags are appended to mark_list itself.
-                If marks_imported = False AndAlso mark_list(mark_list.Count - 1) <> "</marker>" Then
+                If mark_list(mark_list.Count - 1) <> "</marker>" Then
                     mark_list.Add("</images>")
                     mark_list.Add("</marker>")
                 End If

@@ -123,17 +123,23 @@ Public Class VerityCloudTests
                End Sub)
     End Sub
 
+    ' G2's only mark is cancelled, which leaves its block with no image; G1 is marked on DJI_0005.
     <Fact>
     Public Sub MarkedGcpAndPhotosUploadToAScene()
         Seed("4dmapper/users.txt", "pilot@example.com,secret,u42,100")
         ImportPhotos()
         ImportGcps()
         Ui.Run(Sub()
-                   Raise(v.GCP_GridView, "OnCellClick", New DataGridViewCellEventArgs(0, 0))
-                   Dim item = v.ListView1.Items.Cast(Of ListViewItem).First(Function(i) i.Text = "DJI_0005.JPG")
-                   item.Focused = True : item.Selected = True
                    Dim ic = v.ImageControl2
-                   Raise(ic, "OnMouseDoubleClick", New MouseEventArgs(MouseButtons.Left, 2, CInt(ic.ZoomFactor * 3), CInt(ic.ZoomFactor * 6), 0))
+                   Dim mark = Sub(gcp As Integer, photo As String)
+                                  Raise(v.GCP_GridView, "OnCellClick", New DataGridViewCellEventArgs(0, gcp))
+                                  Dim item = v.ListView1.Items.Cast(Of ListViewItem).First(Function(i) i.Text = photo)
+                                  item.Focused = True : item.Selected = True
+                                  Raise(ic, "OnMouseDoubleClick", New MouseEventArgs(MouseButtons.Left, 2, CInt(ic.ZoomFactor * 3), CInt(ic.ZoomFactor * 6), 0))
+                              End Sub
+                   mark(1, "DJI_0006.JPG")
+                   Click(v.Cancel_mark)
+                   mark(0, "DJI_0005.JPG")
                    Click(v.Upload)
                    v.username.Text = "pilot@example.com" : v.pass.Text = "secret" : v.prjname.Text = "Farm"
                End Sub)
@@ -151,6 +157,7 @@ Public Class VerityCloudTests
         Assert.Contains("<marker id=""0"" name=""G1"">", marks)
         Assert.Contains("<image name=""DJI_0005.JPG"" xpixel=""3"" ypixel=""6""/>", marks)
         Assert.Contains("checkpoint=""false""/>", marks) ' the clicked GCP is ticked as a control point
+        Assert.DoesNotContain("G2", marks) ' a block left with no image is dropped
         Dim pq = File.ReadAllLines("pq.txt").Last().Split(","c)
         Assert.Equal({"Farm", "20"}, {pq(0), pq(2)})
         Dim scene = Path.Combine(standIn.Data, "autodesk", pq(1))
