@@ -59,7 +59,9 @@ Partial Public Class Base_station_frm
             End Using
             System.IO.Compression.ZipFile.ExtractToDirectory(saveas, Form1.cors_dir & "_CORS\")
         Catch ex As System.Net.WebException
+            Throw
         Catch ex As Exception
+            Throw
         End Try
 
 

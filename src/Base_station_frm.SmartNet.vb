@@ -290,10 +290,14 @@ Partial Public Class Base_station_frm
                             "Success")
         Else
             Form1.base_time_labl.Text = Form1.time_label_gps.Text
-            MessageBox.Show("Successfully downloaded the correction data. You can now proceed with the next step.",
-                            "Success")
-            Form1.ImportBaseButton.IconToggled = True
-            Await ParseObservationFiles(baseLogList.ToArray())
+            If Await ParseObservationFiles(baseLogList.ToArray()) Then
+                MessageBox.Show("Successfully downloaded the correction data. You can now proceed with the next step.",
+                                "Success")
+                Form1.ImportBaseButton.IconToggled = True
+            Else
+                MessageBox.Show("There was an issue with the downloaded correction data. Please check and try again later.",
+                                "Success")
+            End If
         End If
 
         Close()
