@@ -212,8 +212,8 @@ Public Class Program
 
 
                     Catch
-                        uriBuilder.Scheme = "http"
-                        Base_station_frm.htp = "http"
+                        uriBuilder.Scheme = "https"
+                        Base_station_frm.htp = "https"
                         client.Dispose()
                         client = New Net.Http.HttpClient With {
                        .BaseAddress = uriBuilder.Uri

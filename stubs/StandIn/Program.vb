@@ -1,6 +1,6 @@
 ' Stand-in for the outside services PhotoPPK calls (not the real services), for tests and offline runs.
 ' StandIn.exe <dataDir> [port ...] listens on http://127.0.0.1:<port>/ (default 8765; SmartNet hosts come from cnts.lst
-' without a port and the client falls back from https to http on 80, or on 443 under Mono: add 80 and 443 for SmartNet).
+' without a port, so add 443 for SmartNet: it is served over https, with a certificate that this machine's Mono trusts).
 ' Everything it serves or keeps is in <dataDir>:
 '   any other GET /x: the file <dataDir>/x (CORS archive, ephemeris, geoids); x.gz is made from x, x.zip from folder x
 '   smartnet/users.txt (user,password[,unpaid]), smartnet/sites.txt (id,name,lat,lon,height), smartnet/<id>/ its RINEX files
@@ -33,7 +33,8 @@ Module Program
         data = Path.GetFullPath(args(0))
         Dim listener As New HttpListener()
         For Each port In If(args.Length > 1, args.Skip(1), {"8765"})
-            listener.Prefixes.Add($"http://127.0.0.1:{port}/")
+            If port = "443" Then Certificate()
+            listener.Prefixes.Add($"{If(port = "443", "https", "http")}://127.0.0.1:{port}/")
         Next
         listener.Start()
         Console.WriteLine("StandIn ready")
@@ -50,6 +51,20 @@ Module Program
                 End Try
             End Try
         Loop
+    End Sub
+
+    ' Mono's HttpListener reads the https certificate and key of port 443 from ~/.config/.mono/httplistener/443.cer and .pvk.
+    ' They are made once with openssl, and the certificate is put in the trust store of this user's Mono clients.
+    Sub Certificate()
+        Dim dir = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), ".mono", "httplistener")
+        If File.Exists(Path.Combine(dir, "443.pvk")) Then Return
+        Directory.CreateDirectory(dir)
+        Directory.CreateDirectory(Path.Combine(dir, "..", "new-certs", "Trust"))
+        Using pr = Process.Start(New ProcessStartInfo("sh", "-c ""openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj /CN=127.0.0.1 -addext subjectAltName=IP:127.0.0.1 -keyout k.pem -out c.pem 2>/dev/null" &
+                                                           " && openssl x509 -in c.pem -outform DER -out 443.cer && openssl rsa -in k.pem -outform PVK -pvk-none -out 443.pvk 2>/dev/null" &
+                                                           " && mv c.pem ../new-certs/Trust/$(openssl x509 -hash -noout -in c.pem).0 && rm k.pem""") With {.UseShellExecute = False, .WorkingDirectory = dir})
+            pr.WaitForExit()
+        End Using
     End Sub
 
     Sub Handle(q As HttpListenerRequest, r As HttpListenerResponse)

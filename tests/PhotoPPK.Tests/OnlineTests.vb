@@ -128,8 +128,8 @@ Public Class OnlineTests
         File.WriteAllText(Put("smartnet/users.txt"), "pilot,secret" & vbLf & "lapsed,secret,unpaid")
         File.WriteAllText(Put("smartnet/sites.txt"), "7,SYD1,-33.86,151.21,50" & vbLf & "8,PER1,-31.95,115.86,20")
         Put("smartnet/7/SYD10610.26o", fl.BaseObs)
-        ' X-POS hosts come from cnts.lst without a port (https on 443, then http): the stand-in listens on 80 and 443.
-        Dim xpos = Process.Start(New ProcessStartInfo("mono", $"StandIn.exe ""{svc.Data}"" 80 443") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        ' X-POS hosts come from cnts.lst without a port (https on 443): the stand-in serves https there.
+        Dim xpos = Process.Start(New ProcessStartInfo("mono", $"StandIn.exe ""{svc.Data}"" 443") With {.UseShellExecute = False, .RedirectStandardOutput = True})
         Dim sh = Process.Start("sh", "-c ""openssl req -x509 -newkey rsa:2048 -nodes -subj /CN=standin -keyout k.pem -out c.pem 2>/dev/null && openssl pkcs12 -export -in c.pem -inkey k.pem -out Xpos.pfx -passout 'pass:<client-certificate-password>' -keypbe PBE-SHA1-3DES -certpbe PBE-SHA1-3DES -macalg sha1 && rm k.pem c.pem""")
         Try
             sh.WaitForExit()
