@@ -353,11 +353,11 @@ Partial Public Class Base_station_frm
                 Try
                     If CheckBox1.Checked = True Then
                         Dim writer As System.IO.StreamWriter
-                        ' The file holds the client id on its first line and the secret on its
-                        ' second; leaving the box unchecked deletes it.
+                        ' The file holds the client id on its first line and the secret, protected for
+                        ' this user, on its second; leaving the box unchecked deletes it.
                         writer = My.Computer.FileSystem.OpenTextFileWriter(Application.StartupPath & "\mrem.dat", False)
                         writer.WriteLine(cID.Text)
-                        writer.WriteLine(Secret.Text)
+                        writer.WriteLine(Convert.ToBase64String(System.Security.Cryptography.ProtectedData.Protect(System.Text.Encoding.UTF8.GetBytes(Secret.Text), Nothing, System.Security.Cryptography.DataProtectionScope.CurrentUser)))
                         writer.Close()
                     Else
                         If My.Computer.FileSystem.FileExists(Application.StartupPath & "\mrem.dat") Then

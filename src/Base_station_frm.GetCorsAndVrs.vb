@@ -150,7 +150,7 @@ Partial Public Class Base_station_frm
 
         If j_rembox.Checked Then
             Dim objWriter As System.IO.StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(Application.StartupPath + "\rem.lst", False)
-            objWriter.Write(juser_txt.Text + "," + jpass_txt.Text)
+            objWriter.Write(Convert.ToBase64String(System.Security.Cryptography.ProtectedData.Protect(System.Text.Encoding.UTF8.GetBytes(juser_txt.Text + "," + jpass_txt.Text), Nothing, System.Security.Cryptography.DataProtectionScope.CurrentUser)))
             objWriter.Close()
         Else
             If My.Computer.FileSystem.FileExists(Application.StartupPath + "\rem.lst") Then

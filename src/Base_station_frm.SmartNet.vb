@@ -339,7 +339,7 @@ Partial Public Class Base_station_frm
             If remem_chk.Checked Then
 
                 Dim sw As IO.StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(Application.StartupPath + "\rem.lst", False)
-                sw.Write(net_usr.Text & "," & net_pass.Text)
+                sw.Write(Convert.ToBase64String(System.Security.Cryptography.ProtectedData.Protect(System.Text.Encoding.UTF8.GetBytes(net_usr.Text & "," & net_pass.Text), Nothing, System.Security.Cryptography.DataProtectionScope.CurrentUser)))
                 sw.Close()
             Else
                 If My.Computer.FileSystem.FileExists(Application.StartupPath + "\rem.lst") Then

@@ -442,7 +442,7 @@ Partial Public Class Form1
             If My.Computer.FileSystem.FileExists(Application.StartupPath & "\mrem.dat") Then
                 Dim returnValue() As String = File.ReadAllLines(Application.StartupPath & "\mrem.dat")
                 Base_station_frm.cID.Text = returnValue(0)
-                Base_station_frm.Secret.Text = returnValue(1)
+                Base_station_frm.Secret.Text = System.Text.Encoding.UTF8.GetString(System.Security.Cryptography.ProtectedData.Unprotect(Convert.FromBase64String(returnValue(1)), Nothing, System.Security.Cryptography.DataProtectionScope.CurrentUser))
                 Base_station_frm.CheckBox1.Checked = True
             End If
         Catch ex As Exception
@@ -451,9 +451,9 @@ Partial Public Class Form1
         Try
             If My.Computer.FileSystem.FileExists(Application.StartupPath & "\rem.lst") Then
                 Dim returnValue() As String = System.IO.File.ReadAllLines(Application.StartupPath & "\rem.lst")
-                ' Only the first line of rem.lst is read, as "user,password". Text after a second
-                ' comma is ignored.
-                returnValue = returnValue(0).Split(New [Char]() {","c})
+                ' Only the first line of rem.lst is read, as "user,password" protected for this user.
+                ' Text after a second comma is ignored.
+                returnValue = System.Text.Encoding.UTF8.GetString(System.Security.Cryptography.ProtectedData.Unprotect(Convert.FromBase64String(returnValue(0)), Nothing, System.Security.Cryptography.DataProtectionScope.CurrentUser)).Split(New [Char]() {","c})
                 Base_station_frm.net_usr.Text = returnValue(0)
                 Base_station_frm.net_pass.Text = returnValue(1)
             End If

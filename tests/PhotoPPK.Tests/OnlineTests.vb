@@ -162,6 +162,9 @@ Public Class OnlineTests
             Click(b.Get_cors_btn, "Successfully downloaded")
             WaitFor(Function() Not b.Visible)
             AssertBase(Path.Combine(fl.Folder, "100_0001", "_CORS", "SYD10610.26o"))
+            Assert.DoesNotContain("secret", File.ReadAllText("rem.lst")) ' remembered, not in plain text
+            Start()
+            Ui.Run(Sub() Assert.Equal({"pilot", "secret"}, {b.net_usr.Text, b.net_pass.Text}))
         Finally
             xpos.Kill()
             File.Delete("Xpos.pfx")
