@@ -555,10 +555,9 @@ Partial Public Class Form1
             res_val(1) = xy(1)
             res_val(2) = z(0)
 
-            ' On an exception the zero-filled res_val is returned, so a failed conversion gives
-            ' 0,0,0 rather than an error.
             Return res_val
         Catch ex As Exception
+            Throw
         End Try
         Return res_val
     End Function

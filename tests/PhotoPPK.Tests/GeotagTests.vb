@@ -207,6 +207,12 @@ Public Class GeotagTests
                        Click(g.geotag)
                    End Sub)
             Assert.True(Saw("Geotagging only enabled for geographic coordinates."))
+            ' Standard parallels on both sides of the equator: the system is taken, but no point can be transformed, and the
+            ' rows get the conversion's failure mark (-1), not zeros.
+            Reproject(Sub(c)
+                          Click(c.Proj4_radio)
+                          c.proj4_string_txt.Text = "+proj=lcc +lat_1=30 +lat_2=-30 +ellps=WGS84"
+                      End Sub, Function() CDbl(g.DataGridView2(3, 0).Value) = -1 AndAlso CDbl(g.DataGridView2(4, 7).Value) = -1)
         Finally
             Reproject(Sub(c) Click(c.geographic_radio), Function() CDbl(g.DataGridView2(3, 7).Value) < 0, g.geotag_lbl2) ' the height reference label
             Near(lat, Cell(3, 0), 0.000000005, "latitude back in WGS84")
