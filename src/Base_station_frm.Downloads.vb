@@ -203,7 +203,7 @@ Partial Public Class Base_station_frm
 
     End Sub
 
-    Private Function getftp()
+    Private Async Function getftp() As Task(Of Integer)
 
         CS_form.ResetCoordinateSystem()
 
@@ -341,6 +341,7 @@ Partial Public Class Base_station_frm
 
                                             My.Computer.FileSystem.DeleteFile(deleted_file2)
                                         Next
+                                        Dim tries As Integer = 0
                                         While True
                                             download_jftp("USER_" & juser_txt.Text & "/" & t_s & "/result.zip", Form1.cors_dir & "_VRS\result.zip")
                                             Try
@@ -353,6 +354,9 @@ Partial Public Class Base_station_frm
                                                     My.Computer.FileSystem.DeleteFile(deleted_file)
 
                                                 Next
+                                                tries += 1
+                                                ' A result.zip that still can't be read after a minute fails the request.
+                                                If tries >= 12 Then Throw
                                                 System.Threading.Thread.Sleep(5000)
 
                                             End Try
@@ -413,7 +417,7 @@ Partial Public Class Base_station_frm
                     ftpclient.upload(Form1.cors_dir & "_VRS\" & t_s & ".state")
                     Dim t As Integer = 0
                     Dim br As Boolean = False
-                    System.Threading.Thread.Sleep(65000)
+                    Await Task.Delay(65000)
                     While True
                         t += 1
                         ftpclient.close()
@@ -442,7 +446,7 @@ Partial Public Class Base_station_frm
 
                             Exit While
                         End If
-                        System.Threading.Thread.Sleep(12000)
+                        Await Task.Delay(12000)
                     End While
                     If My.Computer.FileSystem.FileExists("status.csv") Then
 
@@ -490,6 +494,7 @@ Partial Public Class Base_station_frm
 
 
                                 Try
+                                    Dim tries As Integer = 0
                                     While True
                                         download_jftp("USER_" & juser_txt.Text & "/" & t_s & "/result.zip", Form1.cors_dir & "_VRS\result.zip")
                                         Try
@@ -502,9 +507,12 @@ Partial Public Class Base_station_frm
                                                 My.Computer.FileSystem.DeleteFile(deleted_file)
 
                                             Next
-                                            System.Threading.Thread.Sleep(5000)
+                                            tries += 1
+                                            ' A result.zip that still can't be read after a minute fails the request.
+                                            If tries >= 12 Then Throw
 
                                         End Try
+                                        Await Task.Delay(5000)
                                     End While
                                     If My.Computer.FileSystem.FileExists(Form1.cors_dir & "_VRS\vrs.obs") Then
                                         My.Computer.FileSystem.RenameFile(Form1.cors_dir & "_VRS\vrs.obs", "vrs.18o")
@@ -534,7 +542,7 @@ Partial Public Class Base_station_frm
 
                             Exit While
                         End If
-                        System.Threading.Thread.Sleep(12000)
+                        Await Task.Delay(12000)
                     End While
 
                 End If

@@ -158,7 +158,9 @@ Partial Public Class Base_station_frm
             End If
         End If
 
-        Dim ftpResp As Integer = getftp()
+        get_vrs_btn.Enabled = False ' the form stays responsive while the request runs: no second request meanwhile
+        Dim ftpResp As Integer = Await getftp()
+        get_vrs_btn.Enabled = True
         If ftpResp = 0 Then
             Label16.Visible = False
             Get_cors_btn.Enabled = True
