@@ -35,7 +35,6 @@ Partial Public Class Base_station_frm
 
         Dim json = New ArrayList
 
-        Try
             Using response As WebResponse = request.GetResponse()
             Dim dataSize As Int64 = response.ContentLength
 
@@ -58,11 +57,6 @@ Partial Public Class Base_station_frm
             End Using
             End Using
             System.IO.Compression.ZipFile.ExtractToDirectory(saveas, Form1.cors_dir & "_CORS\")
-        Catch ex As System.Net.WebException
-            Throw
-        Catch ex As Exception
-            Throw
-        End Try
 
 
         Return json

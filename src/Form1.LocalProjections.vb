@@ -527,38 +527,33 @@ Partial Public Class Form1
     End Function
     Public Function to_projected(proj_out As String, xy() As Double, z() As Double) As Object
         Dim res_val(2) As Double
-        Try
-            Dim target As DotSpatial.Projections.ProjectionInfo
-            target = DotSpatial.Projections.KnownCoordinateSystems.Geographic.World.WGS1984
-            If proj_out = "" Then
-                ' For AGD_1984 a geographic aust_SA definition with its own towgs84 parameters is
-                ' used instead of projections. The result is then longitude and latitude, not grid
-                ' metres.
-                If projections.ToString.Contains("AGD_1984") Then
-                    Dim proj_test As DotSpatial.Projections.ProjectionInfo
-                    proj_test = ProjectionInfo.FromProj4String("+proj=longlat +ellps=aust_SA +towgs84=-117.763,-51.51,139.061,0.292,0.443,0.277,-0.191 +no_defs")
-                    Reproject.ReprojectPoints(xy, z, target, proj_test, 0, 1)
-                Else
-
-
-                    Reproject.ReprojectPoints(xy, z, target, projections, 0, 1)
-                End If
+        Dim target As DotSpatial.Projections.ProjectionInfo
+        target = DotSpatial.Projections.KnownCoordinateSystems.Geographic.World.WGS1984
+        If proj_out = "" Then
+            ' For AGD_1984 a geographic aust_SA definition with its own towgs84 parameters is
+            ' used instead of projections. The result is then longitude and latitude, not grid
+            ' metres.
+            If projections.ToString.Contains("AGD_1984") Then
+                Dim proj_test As DotSpatial.Projections.ProjectionInfo
+                proj_test = ProjectionInfo.FromProj4String("+proj=longlat +ellps=aust_SA +towgs84=-117.763,-51.51,139.061,0.292,0.443,0.277,-0.191 +no_defs")
+                Reproject.ReprojectPoints(xy, z, target, proj_test, 0, 1)
             Else
-                Dim local_proj As DotSpatial.Projections.ProjectionInfo
-                local_proj = ProjectionInfo.FromProj4String(proj_out)
-                Reproject.ReprojectPoints(xy, z, target, local_proj, 0, 1)
 
-                'https://github.com/DotSpatial/DotSpatial
 
+                Reproject.ReprojectPoints(xy, z, target, projections, 0, 1)
             End If
-            res_val(0) = xy(0)
-            res_val(1) = xy(1)
-            res_val(2) = z(0)
+        Else
+            Dim local_proj As DotSpatial.Projections.ProjectionInfo
+            local_proj = ProjectionInfo.FromProj4String(proj_out)
+            Reproject.ReprojectPoints(xy, z, target, local_proj, 0, 1)
 
-            Return res_val
-        Catch ex As Exception
-            Throw
-        End Try
+            'https://github.com/DotSpatial/DotSpatial
+
+        End If
+        res_val(0) = xy(0)
+        res_val(1) = xy(1)
+        res_val(2) = z(0)
+
         Return res_val
     End Function
 

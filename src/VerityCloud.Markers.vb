@@ -17,7 +17,6 @@ Partial Public Class VerityCloud
     Dim marker_added As Boolean
     Dim mark_list As New ArrayList
     Dim mark_id As Integer
-    Dim marks_imported As Boolean
     Public Shared selected_project As String
     Public Shared uid As String
     Public Shared token As String
@@ -166,13 +165,8 @@ Partial Public Class VerityCloud
 
                     mark_list.Add(imports_txt(k))
                 Next
-                marks_imported = True
                 undo = False
-            Else
-                marks_imported = False
             End If
-        Else
-            marks_imported = False
         End If
     End Sub
     Private Sub apply_marker()
